@@ -1,0 +1,176 @@
+Imports Microsoft.VisualBasic.Compatibility
+
+Partial Friend Class clsHBody
+    Inherits Object
+    'Need strHBody; Return result, Valid
+    Friend Function Rise(ByRef strHBody As String, ByRef blnValid As Boolean) As String
+        Dim dms As New clsDMS
+        Dim mns As New clsMoon
+        On Error GoTo Err_Renamed
+        blnValid = True
+        Dim dblJup As Double
+        ' For the Sun, Rise passes -90 as the last RiseSet argument and HBSet passes +90; other
+        ' bodies pass 0. Keep the two signs paired when changing either function.
+        If strHBody = "Sun" _
+        Then dblJup = -90 _
+        Else dblJup = 0
+
+        Dim lngDate As Integer
+        ' The result is cleared before the first possible exit, so a failed date conversion
+        ' returns an empty string with blnValid = False.
+        Rise = ""
+        Dim strZone As String = ""
+        lngDate = frmDate.ToLngDate(dblDate + dblTime, blnValid)
+        If Not blnValid Then Exit Function
+
+        Dim DateTime As Double
+        Dim blnRise As Boolean
+        Dim blnSet As Boolean
+        ' DateTime receives the event time, and blnRise or blnSet tells which event it is. When
+        ' neither flag is set, the third wording is used and DateTime is still formatted.
+        RiseSet(strHBody, lngDate, False, DateTime, False, blnSet, blnRise, blnValid, 0, False, dblJup)
+        If Not blnValid Then Exit Function
+
+        ' Text ids step by two and intLanguage is added to each one, so intLanguage must stay 0 or
+        ' 1. A larger value would read the next message's text.
+        If blnRise _
+        Then Rise = strTexts(752 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(754 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+        Else If blnSet _
+        Then Rise = strTexts(758 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(760 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+        Else Rise = strTexts(764 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(766 + intLanguage)
+
+        Dim dteResult As MyDate
+        Dim tmeResult As Mytime
+
+        ' The first event uses lngPrecision and later events use lngPrecision - 1. CorrectTime and
+        ' WriteDateTime get the same precision for each event, so change them together.
+        frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+        If Not blnValid Then Exit Function
+
+        Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
+        ' Further events are searched only while no rise has been found, so the text always ends
+        ' at the first rise, after at most three events.
+        If Not blnRise Then
+            ' Follow-up searches pass True as the fifth argument, continuing from the previous
+            ' event.
+            RiseSet(strHBody, lngDate, False, DateTime, True, blnSet, blnRise, blnValid, 0, False, dblJup)
+            If Not blnValid Then Exit Function
+
+            If blnRise _
+            Then Rise = Rise + vbCrLf + strTexts(768 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(770 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+            Else If blnSet _
+            Then Rise = Rise + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+            Else Rise = Rise + vbCrLf + strTexts(776 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage)
+
+            frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+            If Not blnValid Then Exit Function
+
+            Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
+            If Not blnRise Then
+                ' Only this third search passes True in the tenth RiseSet argument; the earlier
+                ' searches pass False.
+                RiseSet(strHBody, lngDate, False, DateTime, True, blnSet, blnRise, blnValid, 0, True, dblJup)
+                If Not blnValid Then Exit Function
+
+                If blnRise _
+                Then Rise = Rise + vbCrLf + strTexts(780 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(782 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+                Else If blnSet _
+                Then Rise = Rise + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+                Else Rise = Rise + vbCrLf + strTexts(788 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage)
+
+                frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+                If Not blnValid Then Exit Function
+
+                Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
+            End If
+        End If
+        ' This exit keeps the normal path from falling into the error handler below.
+        Exit Function
+Err_Renamed:
+        ' Only this error number is shown to the user and reported as blnValid = False; any other
+        ' error is printed to the debug output and raised again to the caller.
+        If Err.Number = -2147221503 _
+        Then MsgBox("Error in " & Err.Source & ", " & Err.Description) : blnValid = False _
+        Else Debug.Print(VB6.TabLayout(Err.Number, Err.Description)) : Err.Raise(Err.Number)
+    End Function
+
+    'Need strHBody; Return result, Valid
+    Friend Function HBSet(ByRef strHBody As String, ByRef blnValid As Boolean) As String
+        Dim dms As New clsDMS
+        Dim mns As New clsMoon
+        On Error GoTo Err_Renamed
+        blnValid = True
+        Dim dblJup As Double
+        If strHBody = "Sun" _
+        Then dblJup = 90 _
+        Else dblJup = 0
+
+        Dim lngDate As Integer
+        Dim strZone As String = ""
+        blnValid = True
+        lngDate = frmDate.ToLngDate(dblDate + dblTime, blnValid)
+        HBSet = ""
+        If Not blnValid Then Exit Function
+
+        Dim DateTime As Double
+        Dim blnRise As Boolean
+        Dim blnSet As Boolean
+        ' This call differs from the one in Rise only in the third argument, True here and False
+        ' there, and in the sign of dblJup.
+        RiseSet(strHBody, lngDate, True, DateTime, False, blnSet, blnRise, blnValid, 0, False, dblJup)
+        If Not blnValid Then Exit Function
+
+        If blnRise _
+        Then HBSet = strTexts(752 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(754 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+        Else If blnSet _
+        Then HBSet = strTexts(758 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(760 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+        Else HBSet = strTexts(792 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(794 + intLanguage)
+
+        Dim dteResult As MyDate
+        Dim tmeResult As Mytime
+
+        frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+        If Not blnValid Then Exit Function
+
+        HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
+        If Not blnValid Then Exit Function
+
+        If Not blnRise Then
+            RiseSet(strHBody, lngDate, True, DateTime, True, blnSet, blnRise, blnValid, 0, False, dblJup)
+
+            If blnRise _
+            Then HBSet = HBSet + vbCrLf + strTexts(768 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(770 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+            Else If blnSet _
+            Then HBSet = HBSet + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+            Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(778 + intLanguage)
+
+            frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+            If Not blnValid Then Exit Function
+
+            HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
+            ' The third event is looked up only at a location height of zero or more. Below zero,
+            ' HBSet lists at most two events.
+            If Not blnRise And udtLocation.dblHeight >= 0 Then
+                RiseSet(strHBody, lngDate, True, DateTime, True, blnSet, blnRise, blnValid, 0, True, dblJup)
+                If Not blnValid Then Exit Function
+
+                If blnRise _
+                Then HBSet = HBSet + vbCrLf + strTexts(780 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(782 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
+                Else If blnSet _
+                Then HBSet = HBSet + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
+                Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(790 + intLanguage)
+
+                frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+                If Not blnValid Then Exit Function
+
+                HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
+            End If
+        End If
+        Exit Function
+Err_Renamed:
+        If Err.Number = -2147221503 _
+        Then MsgBox("Error in " & Err.Source & ", " & Err.Description) : blnValid = False _
+        Else Debug.Print(VB6.TabLayout(Err.Number, Err.Description)) : Err.Raise(Err.Number)
+    End Function
+
+End Class

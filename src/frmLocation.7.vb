@@ -1,0 +1,91 @@
+Partial Friend Class frmLocation
+    Inherits System.Windows.Forms.Form
+
+#Region "Non-Windows code"
+
+#End Region
+
+#Region "Windows Code"
+    Private Sub cmdDefault_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdDefault.Click
+        Dim shtCountryIndex, shtCityIndex, shtNeighborhoodIndex As Short
+
+        ' Or does not short-circuit, so every operand runs: all text boxes must hold numbers and
+        ' all three combo boxes a selection. The prompt only appears when some field differs from
+        ' the default; otherwise the click does nothing.
+        If CShort(txtLatDeg.Text) <> 31 Or CShort(txtLatMin.Text) <> 46 _
+        Or CDbl(txtLatSec.Text) <> 33.6 Or optNorth.Checked = False _
+        Or CShort(txtLongDeg.Text) <> 35 Or CShort(txtLongMin.Text) <> 14 _
+        Or CDbl(txtLongSec.Text) <> 2.4 Or optEast.Checked = False _
+        Or CShort(txtTZH.Text) <> 2 Or CShort(txtTZM.Text) <> 0 _
+        Or optAhead.Checked = False Or (CDbl(txtLat.Text) <> 31.776 _
+        Or CDbl(txtLong.Text) <> 35.234 Or CDbl(txtTZ.Text) <> 2) _
+        Or CDbl(txtHeight.Text) <> 728 Or optAuto.Checked = False _
+        Or optDST.Checked = False Or blnNameValid = False _
+        Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).strCountryState(0) <> "Israel" _
+        Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).strCity(0) <> "Jerusalem" _
+        Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood(0) <> "Temple Mount" Then
+
+
+            ' The message text is picked by language: entry 20 for intLanguage 0, 21 for 1.
+            strMsgBox = strTexts(20 + intLanguage)
+            MyMsgBox.ShowDialog()
+
+            If MyMsgBox.DialogResult() = System.Windows.Forms.DialogResult.OK Then
+
+                ' Stays False for the whole batch of writes below and is set True again only after
+                ' the names are chosen.
+                blnAllowChange = False
+                ' 31°46'33.6" = 31 + 46/60 + 33.6/3600 = 31.776, matching txtLat below.
+                txtLatDeg.Text = "31"
+                txtLatMin.Text = "46"
+                txtLatSec.Text = "33.6"
+                optNorth.Checked = True
+                optSouth.Checked = False
+                ' 35°14'2.4" = 35 + 14/60 + 2.4/3600 = 35.234, matching txtLong below.
+                txtLongDeg.Text = "35"
+                txtLongMin.Text = "14"
+                txtLongSec.Text = "2.4"
+                optEast.Checked = True
+                optWest.Checked = False
+                txtTZH.Text = "2"
+                txtTZM.Text = "0"
+                optAhead.Checked = True
+                optBehind.Checked = False
+
+                txtLat.Text = "31.776"
+                txtLong.Text = "35.234"
+                ' 2 hours 0 minutes ahead gives 2.
+                txtTZ.Text = "2"
+                txtHeight.Text = "728"
+                optAuto.Checked = True
+                optManual.Checked = False
+                optDST.Checked = True
+                optST.Checked = False
+                blnNameValid = True
+
+                ' Country, city and neighbourhood are set in that order and share the same three
+                ' index variables. Any other intLanguage leaves the names unchanged, though
+                ' blnNameValid is already True.
+                Select Case intLanguage
+                    Case 0
+                        ChangeCountry("Israel", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex, False)
+                        ChangeCity("Jerusalem", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex, True)
+                        ChangeNeighborhood("Temple Mount", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex)
+
+                    Case 1
+                        ChangeCountry("ישראל", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex, False)
+                        ChangeCity("ירושלים", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex, True)
+                        ChangeNeighborhood("הר הבית", shtCountryIndex, shtCityIndex, shtNeighborhoodIndex)
+
+                End Select
+                blnAllowChange = True
+
+
+            End If
+
+        End If
+
+
+    End Sub
+#End Region
+End Class
