@@ -4,7 +4,6 @@ Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Friend Class clsHBody
-    Private Const PI As Double = 3.14159265358979
 
     'Given a heavenly body and a time, this function returns the probability that the body would be visible
     'at least once while it sweeps through the sky near the horizon.

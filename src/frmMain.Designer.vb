@@ -1,0 +1,144 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+        If Disposing Then
+            If Not components Is Nothing Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(Disposing)
+    End Sub
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+    Public WithEvents mnuMain As System.Windows.Forms.MenuStrip
+    Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents lblDate As System.Windows.Forms.Label
+    Public WithEvents txtDate As System.Windows.Forms.TextBox
+    Public WithEvents lblTime As System.Windows.Forms.Label
+    Public WithEvents txtTime As System.Windows.Forms.TextBox
+    Public WithEvents cmdApply As System.Windows.Forms.Button
+    Public WithEvents lblOutput1 As System.Windows.Forms.Label
+    Public WithEvents lblOutput2 As System.Windows.Forms.Label
+    Public WithEvents lblOutput3 As System.Windows.Forms.Label
+
+#Region "Windows Form Designer generated code "
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Me.mnuMain = New System.Windows.Forms.MenuStrip
+        Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem
+        Me.lblDate = New System.Windows.Forms.Label
+        Me.txtDate = New System.Windows.Forms.TextBox
+        Me.lblTime = New System.Windows.Forms.Label
+        Me.txtTime = New System.Windows.Forms.TextBox
+        Me.cmdApply = New System.Windows.Forms.Button
+        Me.lblOutput1 = New System.Windows.Forms.Label
+        Me.lblOutput2 = New System.Windows.Forms.Label
+        Me.lblOutput3 = New System.Windows.Forms.Label
+        Me.mnuMain.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'mnuMain
+        '
+        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile})
+        Me.mnuMain.Location = New System.Drawing.Point(0, 0)
+        Me.mnuMain.Name = "mnuMain"
+        Me.mnuMain.Size = New System.Drawing.Size(640, 24)
+        '
+        'mnuFile
+        '
+        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuExit})
+        Me.mnuFile.Name = "mnuFile"
+        Me.mnuFile.Text = "&File"
+        '
+        'mnuExit
+        '
+        Me.mnuExit.Name = "mnuExit"
+        Me.mnuExit.Text = "E&xit"
+        '
+        'lblDate
+        '
+        Me.lblDate.Location = New System.Drawing.Point(12, 36)
+        Me.lblDate.Name = "lblDate"
+        Me.lblDate.Size = New System.Drawing.Size(150, 20)
+        Me.lblDate.Text = "Date (dd/mm/yyyy)"
+        '
+        'txtDate
+        '
+        Me.txtDate.Location = New System.Drawing.Point(165, 33)
+        Me.txtDate.Name = "txtDate"
+        Me.txtDate.Size = New System.Drawing.Size(100, 20)
+        Me.txtDate.TabIndex = 0
+        '
+        'lblTime
+        '
+        Me.lblTime.Location = New System.Drawing.Point(280, 36)
+        Me.lblTime.Name = "lblTime"
+        Me.lblTime.Size = New System.Drawing.Size(160, 20)
+        Me.lblTime.Text = "Local time (hh:mm[:ss])"
+        '
+        'txtTime
+        '
+        Me.txtTime.Location = New System.Drawing.Point(443, 33)
+        Me.txtTime.Name = "txtTime"
+        Me.txtTime.Size = New System.Drawing.Size(80, 20)
+        Me.txtTime.TabIndex = 1
+        '
+        'cmdApply
+        '
+        Me.cmdApply.Location = New System.Drawing.Point(535, 31)
+        Me.cmdApply.Name = "cmdApply"
+        Me.cmdApply.Size = New System.Drawing.Size(90, 24)
+        Me.cmdApply.TabIndex = 2
+        Me.cmdApply.Text = "Apply"
+        '
+        'lblOutput1
+        '
+        Me.lblOutput1.Location = New System.Drawing.Point(12, 92)
+        Me.lblOutput1.Name = "lblOutput1"
+        Me.lblOutput1.Size = New System.Drawing.Size(613, 20)
+        '
+        'lblOutput2
+        '
+        Me.lblOutput2.Location = New System.Drawing.Point(12, 116)
+        Me.lblOutput2.Name = "lblOutput2"
+        Me.lblOutput2.Size = New System.Drawing.Size(613, 60)
+        '
+        'lblOutput3
+        '
+        Me.lblOutput3.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.lblOutput3.BorderStyle = System.Windows.Forms.BorderStyle.Fixed3D
+        Me.lblOutput3.Location = New System.Drawing.Point(12, 184)
+        Me.lblOutput3.Name = "lblOutput3"
+        Me.lblOutput3.Size = New System.Drawing.Size(613, 290)
+        '
+        'frmMain
+        '
+        Me.AcceptButton = Me.cmdApply
+        Me.ClientSize = New System.Drawing.Size(640, 486)
+        Me.Controls.Add(Me.lblOutput3)
+        Me.Controls.Add(Me.lblOutput2)
+        Me.Controls.Add(Me.lblOutput1)
+        Me.Controls.Add(Me.cmdApply)
+        Me.Controls.Add(Me.txtTime)
+        Me.Controls.Add(Me.lblTime)
+        Me.Controls.Add(Me.txtDate)
+        Me.Controls.Add(Me.lblDate)
+        Me.Controls.Add(Me.mnuMain)
+        Me.Font = New System.Drawing.Font("Arial", 9!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.MainMenuStrip = Me.mnuMain
+        Me.Name = "frmMain"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "Lunar Calendar"
+        Me.mnuMain.ResumeLayout(False)
+        Me.mnuMain.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+#End Region
+End Class

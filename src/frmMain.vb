@@ -1,0 +1,201 @@
+Imports System.IO
+
+Partial Friend Class frmMain
+    Inherits System.Windows.Forms.Form
+    ' The main window: the date, time, place and results the program works with.
+
+    ' the internal names of the Sun, Moon and planets, in the order of their names in Text.dat
+    Private ReadOnly strBodies() As String = {"Sun", "Moon", "Mercury", "Venus", "Mars", "Jupiter", "Saturn"}
+
+    Private Sub frmMain_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+        Dim blnValid As Boolean
+        StartUp(blnValid)
+        If Not blnValid Then End
+        Text = strTexts(22 + intLanguage)
+        lblDate.Text = strTexts(24 + intLanguage)
+        lblTime.Text = strTexts(26 + intLanguage)
+        mnuFile.Text = strTexts(80 + intLanguage)
+        mnuExit.Text = strTexts(82 + intLanguage)
+        cmdApply.Text = strTexts(78 + intLanguage)
+        txtDate.Text = frmDate.WriteDate(udtDate, blnValid, True, False, False, False)
+        txtTime.Text = frmDate.WriteDateTime(udtDate, udtTime, "", -1, True, True)
+        ShowInput()
+    End Sub
+
+    ''' <summary>
+    ''' Reads the program's texts from Text.dat and sets the options, the place (Temple Mount,
+    ''' Jerusalem) and the date and time (now). blnValid ends False when Text.dat cannot be read.
+    ''' </summary>
+    Friend Sub StartUp(ByRef blnValid As Boolean)
+        Dim intFNo As Short
+        Dim strLine As String
+        Dim intI As Short
+        Dim objGregorian As New clsGregorian
+        Dim objDMS As New clsDMS
+        Dim dtmNow As Date = Date.UtcNow
+        Dim dblNow As Double
+
+        On Error GoTo ErrHndl
+        blnValid = True
+        intFNo = FreeFile()
+        FileOpen(intFNo, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Text.dat"), OpenMode.Input, OpenAccess.Read)
+        ReDim strTexts(intListHelpBase)
+        intNTexts = 0
+        Do
+            ' texts keep their "." whatever the decimal symbol
+            strLine = GetNextLine(intFNo, "#", False)
+            If strLine = "" Then Exit Do
+            If intNTexts > UBound(strTexts) Then ReDim Preserve strTexts(2 * intNTexts)
+            strTexts(intNTexts) = strLine
+            intNTexts += 1
+        Loop
+        FileClose(intFNo)
+        ReDim Preserve strTexts(intNTexts - 1)
+
+        ' options
+        intLanguage = 0
+        blnRtl = False
+        strDecimalSymbol = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        strFormat(0) = "0"
+        For intI = 1 To 8
+            strFormat(intI) = "0." & New String("0"c, intI)
+        Next
+        lngPrecision = 0
+        intNIntegrals = 32
+        lngMoonCalcMode = 0
+        udtObserver.blnOverall = True
+        udtObserver.dblLevel = 0
+        udtObserver.blnWomen = False
+        udtObserver.lngNWitnesses = 2
+        udtObserver.lngPopulation = 100000
+        udtCriterion.intType = 1
+
+        ' the place
+        With udtLocation
+            .strCountryState = New String() {"Israel", "ישראל"}
+            .strTownCity = New String() {"Jerusalem", "ירושלים"}
+            .strNeighborhood = New String() {"Temple Mount", "הר הבית"}
+            .blnNameValid = True
+            .dblLatitude = 31.776
+            .dblLongitude = 35.234
+            objDMS.ToDMS(.dblLatitude, .udtLatitude, blnValid)
+            objDMS.ToDMS(.dblLongitude, .udtLongitude, blnValid)
+            .dblHeight = 728
+            .dblTZ = 2
+            .intTZH = 2
+            .intTZM = 0
+            .blnAhead = True
+            .blnDST = True
+            .blnDSTAuto = True
+        End With
+
+        ' the date and time: now
+        udtDate.enmDateType = DateType.gregorian
+        udtTime.enmTimeType = TimeType.localt
+        dblNow = objGregorian.gregorian_fixed(dtmNow.Year, dtmNow.Month, dtmNow.Day) + dtmNow.TimeOfDay.TotalDays
+        ToDateTime(dblNow, udtDate, DateType.gregorian, udtTime, TimeType.localt, blnValid)
+        dblDate = frmDate.EvaluateDate(udtDate, blnValid)
+        dblTime = dblNow - dblDate
+        DefaultDate = udtDate
+        DefaultTime = udtTime
+        Exit Sub
+
+ErrHndl:
+        MsgBox("Error in frmMain.StartUp, " & Err.Description)
+        blnValid = False
+    End Sub
+
+    ''' <summary>
+    ''' The date in the calendar enmDateType and the time of kind enmTimeType (local time, or UT for
+    ''' any other kind) of the UT moment dblFix.
+    ''' </summary>
+    Friend Sub ToDateTime(ByVal dblFix As Double, ByRef udtMyDate As MyDate, ByVal enmDateType As DateType, ByRef udtMyTime As Mytime, _
+        ByVal enmTimeType As TimeType, ByRef blnValid As Boolean)
+        Dim objLocal As New clsLocalTime
+        Dim objDMS As New clsDMS
+        Dim dblClock As Double = dblFix
+        blnValid = True
+        If enmTimeType = TimeType.localt Then dblClock += objLocal.GetTZ(dblFix, blnValid) / 24
+        If Not blnValid Then Exit Sub
+        frmDate.ToDate(Int(dblClock), enmDateType, udtMyDate, blnValid)
+        If Not blnValid Then Exit Sub
+        udtMyTime.enmTimeType = enmTimeType
+        udtMyTime.bln24Hr = True
+        objDMS.ToDMS((dblClock - Int(dblClock)) * 24, udtMyTime.udtDms, blnValid)
+    End Sub
+
+    ''' <summary>
+    ''' A body's name. Without blnDisplay, the internal English name of a body given by either
+    ''' name; with it, the name in the current language, for the Sun and Moon with the article when
+    ''' blnArticle, with a capital first letter when blnCapital. A name not known is returned as
+    ''' it is.
+    ''' </summary>
+    Friend Function TranslateHBody(ByRef strHBody As String, ByRef blnDisplay As Boolean, ByRef blnArticle As Boolean, ByRef blnCapital As Boolean) As String
+        Dim intBody As Short
+        TranslateHBody = strHBody
+        For intBody = 0 To 6
+            If strHBody = strBodies(intBody) Or strHBody = strTexts(864 + 2 * intBody) Or strHBody = strTexts(865 + 2 * intBody) Then
+                If Not blnDisplay Then Return strBodies(intBody)
+                TranslateHBody = strTexts(864 + 2 * intBody + intLanguage)
+                If blnArticle And intBody < 2 Then TranslateHBody = strLanguage("the ", "ה") & TranslateHBody
+            End If
+        Next
+        For intBody = 0 To intNStars - 1
+            If strHBody = udtStar(intBody).strName(0) Or strHBody = udtStar(intBody).strName(1) Then
+                TranslateHBody = udtStar(intBody).strName(If(blnDisplay, intLanguage, 0))
+            End If
+        Next
+        If blnCapital And TranslateHBody <> "" Then TranslateHBody = UCase(Strings.Left(TranslateHBody, 1)) & Mid(TranslateHBody, 2)
+    End Function
+
+    ''' <summary>
+    ''' After a change of date, time, place or body: results kept for the old input are dropped.
+    ''' </summary>
+    Friend Sub InputChanged()
+        Dim intI As Short
+        blnChangedInput = True
+        udtSunSave.Fix_Renamed = 0
+        udtMoonSave.Fix_Renamed = 0
+        For intI = 0 To UBound(udtVisibilitySave)
+            udtVisibilitySave(intI).blnUpdated = False
+        Next
+    End Sub
+
+    ' shows the date, time and place in use
+    Private Sub ShowInput()
+        lblOutput1.Text = strTime(dblDate + dblTime, "", False, False, False, False)
+    End Sub
+
+    Private Sub cmdApply_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApply.Click
+        Dim udtOldDate As MyDate = udtDate
+        Dim udtOldTime As Mytime = udtTime
+        Dim dblOldDate As Double = dblDate
+        Dim dblOldTime As Double = dblTime
+        Dim intDayShift As Short
+        Dim blnValid As Boolean
+        frmDate.DateFromString(txtDate.Text, blnValid)
+        If Not blnValid Then
+            MsgBox(strTexts(72 + intLanguage))
+            Exit Sub
+        End If
+        frmTime.TimeFromString(txtTime.Text, "", intDayShift, blnValid)
+        If blnValid Then
+            dblDate = frmDate.EvaluateDate(udtDate, blnValid) + intDayShift
+            frmTime.EvaluateTime(blnValid)
+        End If
+        If Not blnValid Then
+            udtDate = udtOldDate
+            udtTime = udtOldTime
+            dblDate = dblOldDate
+            dblTime = dblOldTime
+            MsgBox(strTexts(74 + intLanguage))
+            Exit Sub
+        End If
+        InputChanged()
+        ShowInput()
+    End Sub
+
+    Private Sub mnuExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuExit.Click
+        Close()
+    End Sub
+End Class
