@@ -3,7 +3,7 @@ Friend Class clsDMS
 
     ''' <summary>
     ''' Splits dblX into unsigned degrees (or hours), minutes and seconds; blnSign is True for
-    ''' dblX >= 0. The seconds are not rounded, so callers round before calling. blnValid ends
+    ''' dblX >= 0. The seconds are rounded only to 1e-9, so callers round before calling. blnValid ends
     ''' False for a number that is not finite.
     ''' </summary>
     Friend Sub ToDMS(ByRef dblX As Double, ByRef udtDMS As DMS, ByRef blnValid As Boolean)
@@ -13,8 +13,9 @@ Friend Class clsDMS
         udtDMS.blnSign = dblX >= 0
         udtDMS.intDegreesHours = Int(dblAbs)
         udtDMS.intMinutes = Int((dblAbs - udtDMS.intDegreesHours) * 60)
-        udtDMS.dblSeconds = (dblAbs - udtDMS.intDegreesHours - udtDMS.intMinutes / 60) * 3600
-        ' rounding error can leave the seconds a hair below 0 or at 60
+        ' rounded to 1e-9 second, below which the binary fraction only adds noise (31.776 degrees
+        ' would give 33.5999999999991 seconds); that can leave 60 seconds
+        udtDMS.dblSeconds = Math.Round((dblAbs - udtDMS.intDegreesHours - udtDMS.intMinutes / 60) * 3600, 9)
         If udtDMS.dblSeconds < 0 Then udtDMS.dblSeconds = 0
         If udtDMS.dblSeconds >= 60 Then
             udtDMS.dblSeconds -= 60

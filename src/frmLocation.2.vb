@@ -110,7 +110,7 @@ Partial Friend Class frmLocation
 					If intLang = 0 And (udtThisLocation.strCountryState(intLang) <> strCountry(intLang) Or blnForceTZLoad) Then
 						udtThisLocation.intNTZ = udtLocationData.udtCountryState(intJ).intNTZ
 						ReDim udtThisLocation.udtTZ(udtThisLocation.intNTZ - 1)
-						ReDim Preserve udtTZ(udtThisLocation.intNTZ - 1)
+						udtTZ = udtLocationData.udtCountryState(intJ).udtTZ
 						For intTZ = 0 To udtThisLocation.intNTZ - 1
 							udtThisLocation.udtTZ(intTZ).blnLast = udtTZ(intTZ).blnLast
 							If udtThisLocation.udtTZ(intTZ).blnLast Then
@@ -130,6 +130,8 @@ Partial Friend Class frmLocation
 								udtThisLocation.udtTZ(intTZ).udtDSTEnd.intHour = udtTZ(intTZ).udtDSTEnd.intHour
 								udtThisLocation.udtTZ(intTZ).udtDSTEnd.intMonthNo = udtTZ(intTZ).udtDSTEnd.intMonthNo
 								udtThisLocation.udtTZ(intTZ).udtDSTEnd.intWeekNo = udtTZ(intTZ).udtDSTEnd.intWeekNo
+								udtThisLocation.udtTZ(intTZ).udtDSTStart.enmDateType = udtTZ(intTZ).udtDSTStart.enmDateType
+								udtThisLocation.udtTZ(intTZ).udtDSTEnd.enmDateType = udtTZ(intTZ).udtDSTEnd.enmDateType
 							End If
 						Next intTZ
 					End If

@@ -187,9 +187,9 @@ Partial Friend Class frmLocation
                     udtLocation.blnDST = optDST.Checked
                     udtLocation.blnDSTAuto = optAuto.Checked
                     udtLocation.blnNameValid = blnNameValid
-                    udtLocation.strCountryState = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).strCountryState
-                    udtLocation.strTownCity = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).strCity
-                    udtLocation.strNeighborhood = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood
+                    udtLocation.strCountryState = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).strCountryState.Clone()
+                    udtLocation.strTownCity = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).strCity.Clone()
+                    udtLocation.strNeighborhood = udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood.Clone()
 
                     SetTZHistory(dblDate, blnError, udtLocation)
 
@@ -257,8 +257,6 @@ Partial Friend Class frmLocation
                     ' 6, still gives 6.
                     udtLocation.intTZH = Int(CDbl(txtTZ.Text))
                     udtLocation.intTZM = Int(60 * (CDbl(txtTZ.Text) - Int(CDbl(txtTZ.Text))) + 0.5)
-
-                    Me.DialogResult = Windows.Forms.DialogResult.OK
                 End If
 
                 If blnHasErrors Then
@@ -280,8 +278,10 @@ Partial Friend Class frmLocation
 
                     SetTZHistory(dblDate, blnError, udtLocation)
 
+                    ' The result is set last: under Mono setting it closes the dialog at once,
+                    ' and FormClosed must find blnCancelled set and the location complete.
                     blnCancelled = True
-                    Me.Close()
+                    Me.DialogResult = Windows.Forms.DialogResult.OK
                 End If
 
             End If
@@ -296,6 +296,9 @@ Partial Friend Class frmLocation
     ''' </summary>
     Private Function blnChanged() As Boolean
 
+        ' A box that does not hold a number cannot match the stored location, and the checks in
+        ' cmdOK_Click then report it.
+        If Not blnBoxesNumeric() Then Return True
         ' Check to see if the fields have changed
         If optDMS.Checked = True Then
             ' Compares degrees, minutes, seconds and the sign of each coordinate, then time zone
@@ -309,5 +312,15 @@ Partial Friend Class frmLocation
         ' selections.
         blnChanged = blnChanged Or udtLocation.dblHeight <> CDbl(txtHeight.Text) Or udtLocation.blnDSTAuto <> optAuto.Checked Or udtLocation.blnDMSMode <> optDMS.Checked Or udtLocation.blnDST <> optDST.Checked Or udtLocation.blnDSTAuto <> optAuto.Checked Or udtLocation.blnNameValid <> blnNameValid Or udtLocation.strCountryState(intLanguage) <> udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).strCountryState(intLanguage) Or udtLocation.strTownCity(intLanguage) <> udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).strCity(intLanguage) Or udtLocation.strNeighborhood(intLanguage) <> udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood(intLanguage)
 
+    End Function
+
+    ''' <summary>
+    ''' True when every number box of the dialog holds a number.
+    ''' </summary>
+    Private Function blnBoxesNumeric() As Boolean
+        blnBoxesNumeric = True
+        For Each objBox As TextBox In New TextBox() {txtLat, txtLatDeg, txtLatMin, txtLatSec, txtLong, txtLongDeg, txtLongMin, txtLongSec, txtTZ, txtTZH, txtTZM, txtHeight}
+            blnBoxesNumeric = blnBoxesNumeric And IsNumeric(objBox.Text)
+        Next
     End Function
 End Class

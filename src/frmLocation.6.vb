@@ -485,9 +485,10 @@ Partial Friend Class frmLocation
             optManual.RightToLeft = RightToLeft.Yes
         Else : optManual.RightToLeft = RightToLeft.No
         End If
-        ' The buttons end at y 517, leaving 8 design units before the 525 height that the
-        ' height-based scale divides by.
-        setsize(77, 497, 57, 20, FontSize, ClientSize.Width, TempPoint, TempSize)
+        ' The buttons end at y 519, leaving 6 design units before the 525 height that the
+        ' height-based scale divides by. They are 26 units high: Mono draws no caption on a
+        ' button under 22 pixels.
+        setsize(77, 493, 57, 26, FontSize, ClientSize.Width, TempPoint, TempSize)
         cmdDefault.Location = TempPoint
         cmdDefault.Size = TempSize
         cmdDefault.Font = MyFont
@@ -495,7 +496,7 @@ Partial Friend Class frmLocation
             cmdDefault.RightToLeft = RightToLeft.Yes
         Else : cmdDefault.RightToLeft = RightToLeft.No
         End If
-        setsize(142, 497, 57, 20, FontSize, ClientSize.Width, TempPoint, TempSize)
+        setsize(142, 493, 57, 26, FontSize, ClientSize.Width, TempPoint, TempSize)
         cmdCancel.Location = TempPoint
         cmdCancel.Size = TempSize
         cmdCancel.Font = MyFont
@@ -503,7 +504,7 @@ Partial Friend Class frmLocation
             cmdCancel.RightToLeft = RightToLeft.Yes
         Else : cmdCancel.RightToLeft = RightToLeft.No
         End If
-        setsize(207, 497, 57, 20, FontSize, ClientSize.Width, TempPoint, TempSize)
+        setsize(207, 493, 57, 26, FontSize, ClientSize.Width, TempPoint, TempSize)
         cmdOK.Location = TempPoint
         cmdOK.Size = TempSize
         cmdOK.Font = MyFont

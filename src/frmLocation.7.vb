@@ -9,10 +9,10 @@ Partial Friend Class frmLocation
     Private Sub cmdDefault_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdDefault.Click
         Dim shtCountryIndex, shtCityIndex, shtNeighborhoodIndex As Short
 
-        ' Or does not short-circuit, so every operand runs: all text boxes must hold numbers and
-        ' all three combo boxes a selection. The prompt only appears when some field differs from
-        ' the default; otherwise the click does nothing.
-        If CShort(txtLatDeg.Text) <> 31 Or CShort(txtLatMin.Text) <> 46 _
+        ' Or does not short-circuit, so every operand in the brackets runs: all three combo boxes
+        ' must hold a selection. A box without a number differs from the default. The prompt only
+        ' appears when some field differs from the default; otherwise the click does nothing.
+        If Not blnBoxesNumeric() OrElse (CShort(txtLatDeg.Text) <> 31 Or CShort(txtLatMin.Text) <> 46 _
         Or CDbl(txtLatSec.Text) <> 33.6 Or optNorth.Checked = False _
         Or CShort(txtLongDeg.Text) <> 35 Or CShort(txtLongMin.Text) <> 14 _
         Or CDbl(txtLongSec.Text) <> 2.4 Or optEast.Checked = False _
@@ -23,7 +23,7 @@ Partial Friend Class frmLocation
         Or optDST.Checked = False Or blnNameValid = False _
         Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).strCountryState(0) <> "Israel" _
         Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).strCity(0) <> "Jerusalem" _
-        Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood(0) <> "Temple Mount" Then
+        Or udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).udtCity(intCityIndex(cboCity.SelectedIndex)).udtNeighborhood(intNeighborhoodIndex(cboNeighborhood.SelectedIndex)).strNeighborhood(0) <> "Temple Mount") Then
 
 
             ' The message text is picked by language: entry 20 for intLanguage 0, 21 for 1.

@@ -16,6 +16,7 @@ Partial Class frmMain
     Public WithEvents mnuMain As System.Windows.Forms.MenuStrip
     Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuLocation As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents lblDate As System.Windows.Forms.Label
     Public WithEvents txtDate As System.Windows.Forms.TextBox
     Public WithEvents lblTime As System.Windows.Forms.Label
@@ -30,6 +31,7 @@ Partial Class frmMain
         Me.mnuMain = New System.Windows.Forms.MenuStrip
         Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuLocation = New System.Windows.Forms.ToolStripMenuItem
         Me.lblDate = New System.Windows.Forms.Label
         Me.txtDate = New System.Windows.Forms.TextBox
         Me.lblTime = New System.Windows.Forms.Label
@@ -43,7 +45,7 @@ Partial Class frmMain
         '
         'mnuMain
         '
-        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile})
+        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuLocation})
         Me.mnuMain.Location = New System.Drawing.Point(0, 0)
         Me.mnuMain.Name = "mnuMain"
         Me.mnuMain.Size = New System.Drawing.Size(640, 24)
@@ -58,6 +60,11 @@ Partial Class frmMain
         '
         Me.mnuExit.Name = "mnuExit"
         Me.mnuExit.Text = "E&xit"
+        '
+        'mnuLocation
+        '
+        Me.mnuLocation.Name = "mnuLocation"
+        Me.mnuLocation.Text = "&Location..."
         '
         'lblDate
         '

@@ -17,6 +17,7 @@ Partial Friend Class frmMain
         mnuFile.Text = strTexts(80 + intLanguage)
         mnuExit.Text = strTexts(82 + intLanguage)
         cmdApply.Text = strTexts(78 + intLanguage)
+        mnuLocation.Text = strTexts(30 + intLanguage)
         txtDate.Text = frmDate.WriteDate(udtDate, blnValid, True, False, False, False)
         txtTime.Text = frmDate.WriteDateTime(udtDate, udtTime, "", -1, True, True)
         ShowInput()
@@ -31,7 +32,6 @@ Partial Friend Class frmMain
         Dim strLine As String
         Dim intI As Short
         Dim objGregorian As New clsGregorian
-        Dim objDMS As New clsDMS
         Dim dtmNow As Date = Date.UtcNow
         Dim dblNow As Double
 
@@ -70,17 +70,13 @@ Partial Friend Class frmMain
         udtObserver.lngPopulation = 100000
         udtCriterion.intType = 1
 
-        ' the place
+        ' the place, with its time-zone history and weather
+        ReadLocations(blnValid)
+        If Not blnValid Then Exit Sub
+        frmLocation.GetPositionFromName("Israel", "Jerusalem", "Temple Mount", blnValid, udtLocation, True)
+        If Not blnValid Then Exit Sub
         With udtLocation
-            .strCountryState = New String() {"Israel", "ישראל"}
-            .strTownCity = New String() {"Jerusalem", "ירושלים"}
-            .strNeighborhood = New String() {"Temple Mount", "הר הבית"}
             .blnNameValid = True
-            .dblLatitude = 31.776
-            .dblLongitude = 35.234
-            objDMS.ToDMS(.dblLatitude, .udtLatitude, blnValid)
-            objDMS.ToDMS(.dblLongitude, .udtLongitude, blnValid)
-            .dblHeight = 728
             .dblTZ = 2
             .intTZH = 2
             .intTZM = 0
@@ -88,6 +84,8 @@ Partial Friend Class frmMain
             .blnDST = True
             .blnDSTAuto = True
         End With
+        frmLocation.EvaluateLoc(udtLocation)
+        frmWeather.WeatherFromLocation(udtLocation)
 
         ' the date and time: now
         udtDate.enmDateType = DateType.gregorian
@@ -163,7 +161,17 @@ ErrHndl:
 
     ' shows the date, time and place in use
     Private Sub ShowInput()
+        Dim blnValid As Boolean
         lblOutput1.Text = strTime(dblDate + dblTime, "", False, False, False, False)
+        lblOutput2.Text = frmLocation.WriteLocation(blnValid, udtLocation)
+    End Sub
+
+    Private Sub mnuLocation_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuLocation.Click
+        If frmLocation.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
+        frmLocation.EvaluateLoc(udtLocation)
+        frmWeather.WeatherFromLocation(udtLocation)
+        InputChanged()
+        ShowInput()
     End Sub
 
     Private Sub cmdApply_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApply.Click

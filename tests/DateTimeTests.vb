@@ -71,23 +71,18 @@ Public Class DateTimeTests
     End Sub
 
     <Fact>
-    Public Sub LocalTimeFollowsDaylightSavingRules()
+    Public Sub LocalTimeFollowsTheZoneHistory()
         Dim blnValid As Boolean
         Dim objLocal As New clsLocalTime
-        ' Israel since 2013: from the Friday before the last Sunday of March, 02:00, to the last
-        ' Sunday of October, 02:00; in 2026 from 27 March to 25 October
-        udtLocation.intNTZ = 1
-        ReDim udtLocation.udtTZ(0)
-        With udtLocation.udtTZ(0)
-            .dblTZ = 2
-            .blnDST = True
-            .udtDSTStart.intMonthNo = 3 : .udtDSTStart.intWeekNo = 1 : .udtDSTStart.intDayOfWeek = 5 : .udtDSTStart.intDate = 23 : .udtDSTStart.intHour = 2
-            .udtDSTEnd.intMonthNo = 10 : .udtDSTEnd.intWeekNo = 5 : .udtDSTEnd.intDayOfWeek = 0 : .udtDSTEnd.intHour = 2
-        End With
+        ' Jerusalem, as the program starts. Since 2013: from the Friday before the last Sunday of
+        ' March, 02:00, to the last Sunday of October, 02:00; in 2026 from 27 March to 25 October
         Assert.Equal(2.0, objLocal.GetTZ(Fix(2026, 3, 27) - 1 / 1440, blnValid))
         Assert.Equal(3.0, objLocal.GetTZ(Fix(2026, 3, 27) + 1 / 1440, blnValid))
         Assert.Equal(3.0, objLocal.GetTZ(Fix(2026, 10, 24) + 23 / 24 - 1 / 1440, blnValid))
         Assert.Equal(2.0, objLocal.GetTZ(Fix(2026, 10, 24) + 23 / 24 + 1 / 1440, blnValid))
+        ' 2005-2012, a rule in Hebrew dates: until the Sunday before Yom Kippur, 12 September 2010
+        Assert.Equal(3.0, objLocal.GetTZ(Fix(2010, 9, 11) + 22 / 24, blnValid))
+        Assert.Equal(2.0, objLocal.GetTZ(Fix(2010, 9, 12) + 1 / 24, blnValid))
         ' the local date of a late evening in summer is the next UT day's date
         Assert.Equal(Fix(2026, 7, 2), frmDate.ToLngDate(Fix(2026, 7, 1) + 22 / 24, blnValid))
         ' with the zone set by hand the rules are not used

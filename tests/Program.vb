@@ -6,14 +6,37 @@ Friend Module Program
     Friend ReadOnly Property frmMain As frmMain = LunaCal.My.MyProject.Forms.frmMain
     Friend ReadOnly Property frmDate As frmDate = LunaCal.My.MyProject.Forms.frmDate
     Friend ReadOnly Property frmTime As frmTime = LunaCal.My.MyProject.Forms.frmTime
+    Friend ReadOnly Property frmLocation As frmLocation = LunaCal.My.MyProject.Forms.frmLocation
+    Friend ReadOnly Property frmWeather As frmWeather = LunaCal.My.MyProject.Forms.frmWeather
 
     ''' <summary>
     ''' Runs the program's start (texts, options, default place, now) as the main window does.
     ''' </summary>
+    ' Message boxes the program showed; the tests answer them, since no one else is there to.
+    Friend intMessages As Integer
+    Private WithEvents tmrAnswer As Timer
+
     Friend Sub Start()
         Dim blnValid As Boolean
+        If tmrAnswer Is Nothing Then
+            tmrAnswer = New Timer With {.Interval = 50}
+            tmrAnswer.Start()
+        End If
         frmMain.StartUp(blnValid)
         Assert.True(blnValid)
+    End Sub
+
+    ' The timer ticks inside the modal loop of a message box: it counts and closes MsgBox's boxes
+    ' and answers the program's MyMsgBox questions with OK.
+    Private Sub tmrAnswer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAnswer.Tick
+        For Each objForm As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If objForm.Modal And objForm.GetType().Name = "MessageBoxForm" Then
+                intMessages += 1
+                objForm.Close()
+            ElseIf objForm.Modal And TypeOf objForm Is MyMsgBox Then
+                objForm.DialogResult = DialogResult.OK
+            End If
+        Next
     End Sub
 
     ' the program's day number of a Gregorian date

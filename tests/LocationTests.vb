@@ -1,0 +1,58 @@
+Public Class LocationTests
+
+    Public Sub New()
+        Start()
+    End Sub
+
+    <Fact>
+    Public Sub PlaceChosenByNameBringsItsPositionZoneAndWeather()
+        ' as the location dialog's OK and the main window take a place from the database
+        Dim blnValid As Boolean
+        frmLocation.GetPositionFromName("Australia", "Sydney", "Observatory Hill", blnValid, udtLocation, True)
+        Assert.True(blnValid)
+        frmLocation.EvaluateLoc(udtLocation)
+        frmWeather.WeatherFromLocation(udtLocation)
+        Assert.Equal(-33.86, udtPosition.dblLatitude, 6)
+        blnDMSMode = False
+        ' southern summer: daylight saving, 11 h ahead of UT
+        dblDate = Fix(2026, 12, 15)
+        dblTime = 0
+        Assert.Equal("Location: Observatory Hill, Sydney, Australia" & vbNewLine & "33.86° S" & vbNewLine & "151.205° E" & vbNewLine &
+                     "Height 40 m, time zone 11 h ahead of UT", frmLocation.WriteLocation(blnValid, udtLocation))
+        Assert.True(blnValid)
+        ' warmer in January than in July, and by day than by night
+        Dim udtJanuary, udtJuly, udtNight As WeatherNow
+        frmWeather.GetWeatherNow(Fix(2027, 1, 20) + 0.17, udtJanuary, blnValid)
+        frmWeather.GetWeatherNow(Fix(2026, 7, 20) + 0.17, udtJuly, blnValid)
+        frmWeather.GetWeatherNow(Fix(2027, 1, 20) + 0.67, udtNight, blnValid)
+        Assert.True(udtJanuary.dblTemperature > udtJuly.dblTemperature + 5)
+        Assert.True(udtJanuary.dblTemperature > udtNight.dblTemperature + 3)
+        Assert.True(udtJanuary.dblHumidity < udtNight.dblHumidity)
+        ' a place given by coordinates gets its country's climate
+        frmLocation.GetPositionFromName("Israel", "Jerusalem", "Temple Mount", blnValid, udtLocation, True)
+        udtLocation.blnNameValid = False
+        frmWeather.WeatherFromLocation(udtLocation)
+        frmWeather.GetWeatherNow(Fix(2026, 7, 20) + 0.5, udtJuly, blnValid)
+        frmWeather.GetWeatherNow(Fix(2027, 1, 20) + 0.5, udtJanuary, blnValid)
+        Assert.True(udtJuly.dblTemperature > udtJanuary.dblTemperature + 5)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownNamesAndBadHistoriesAreRefused()
+        Dim blnValid As Boolean
+        Dim udtPlace As Location
+        Dim intShown As Integer = intMessages
+        frmLocation.GetPositionFromName("Atlantis", "Poseidonia", "Temple", blnValid, udtPlace, True)
+        Assert.False(blnValid)
+        frmLocation.GetPositionFromName("Israel", "Jerusalem", "Nowhere", blnValid, udtPlace, True)
+        Assert.False(blnValid)
+        ' a daylight-saving end on 31 April
+        frmLocation.GetPositionFromName("Israel", "Jerusalem", "Temple Mount", blnValid, udtPlace, True)
+        udtPlace.udtTZ(1).udtDSTEnd.intMonthNo = 4
+        udtPlace.udtTZ(1).udtDSTEnd.intDate = 31
+        frmLocation.CheckTZHistory("test", udtPlace.intNTZ, udtPlace.udtTZ, blnValid)
+        Assert.False(blnValid)
+        ' each refusal was told to the user
+        Assert.True(intMessages >= intShown + 3)
+    End Sub
+End Class
