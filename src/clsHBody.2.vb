@@ -501,7 +501,7 @@ MoonDone:
                                 (Square(udtHBody.DistanceTopo)) - _
                                     (2.0# * StarRad * 0.433 * _
                                     udtHBody.DistanceTopo * cosD(v)))
-                udtHBody.Phase = (1.0# - (asinD(((StarRad * 0.4332) * _
+                udtHBody.Phase = (1.0# - (asinD(((StarRad * 0.433) * _
                                     sinD(v)) / tot) / y2)) / 2.0#
                 ' For planets the width is the radius scaled by the lit fraction, not the full
                 ' diameter used for the sun and the stars.

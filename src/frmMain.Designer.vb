@@ -17,6 +17,10 @@ Partial Class frmMain
     Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mnuLocation As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuCalculate As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuDistSize As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents lblBody As System.Windows.Forms.Label
+    Public WithEvents cboBody As System.Windows.Forms.ComboBox
     Public WithEvents lblDate As System.Windows.Forms.Label
     Public WithEvents txtDate As System.Windows.Forms.TextBox
     Public WithEvents lblTime As System.Windows.Forms.Label
@@ -32,6 +36,10 @@ Partial Class frmMain
         Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuLocation = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuCalculate = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuDistSize = New System.Windows.Forms.ToolStripMenuItem
+        Me.lblBody = New System.Windows.Forms.Label
+        Me.cboBody = New System.Windows.Forms.ComboBox
         Me.lblDate = New System.Windows.Forms.Label
         Me.txtDate = New System.Windows.Forms.TextBox
         Me.lblTime = New System.Windows.Forms.Label
@@ -45,7 +53,7 @@ Partial Class frmMain
         '
         'mnuMain
         '
-        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuLocation})
+        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuLocation, Me.mnuCalculate})
         Me.mnuMain.Location = New System.Drawing.Point(0, 0)
         Me.mnuMain.Name = "mnuMain"
         Me.mnuMain.Size = New System.Drawing.Size(640, 24)
@@ -65,6 +73,33 @@ Partial Class frmMain
         '
         Me.mnuLocation.Name = "mnuLocation"
         Me.mnuLocation.Text = "&Location..."
+        '
+        'mnuCalculate
+        '
+        Me.mnuCalculate.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDistSize})
+        Me.mnuCalculate.Name = "mnuCalculate"
+        Me.mnuCalculate.Text = "&Calculate"
+        '
+        'mnuDistSize
+        '
+        Me.mnuDistSize.Name = "mnuDistSize"
+        Me.mnuDistSize.Text = "Distance and size"
+        '
+        'lblBody
+        '
+        Me.lblBody.Location = New System.Drawing.Point(12, 66)
+        Me.lblBody.Name = "lblBody"
+        Me.lblBody.Size = New System.Drawing.Size(150, 20)
+        Me.lblBody.Text = "Body"
+        '
+        'cboBody
+        '
+        Me.cboBody.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cboBody.Location = New System.Drawing.Point(165, 63)
+        Me.cboBody.MaxDropDownItems = 16
+        Me.cboBody.Name = "cboBody"
+        Me.cboBody.Size = New System.Drawing.Size(160, 21)
+        Me.cboBody.TabIndex = 3
         '
         'lblDate
         '
@@ -130,6 +165,8 @@ Partial Class frmMain
         Me.Controls.Add(Me.lblOutput3)
         Me.Controls.Add(Me.lblOutput2)
         Me.Controls.Add(Me.lblOutput1)
+        Me.Controls.Add(Me.cboBody)
+        Me.Controls.Add(Me.lblBody)
         Me.Controls.Add(Me.cmdApply)
         Me.Controls.Add(Me.txtTime)
         Me.Controls.Add(Me.lblTime)

@@ -18,6 +18,17 @@ Partial Friend Class frmMain
         mnuExit.Text = strTexts(82 + intLanguage)
         cmdApply.Text = strTexts(78 + intLanguage)
         mnuLocation.Text = strTexts(30 + intLanguage)
+        mnuCalculate.Text = strTexts(32 + intLanguage)
+        mnuDistSize.Text = strTexts(34 + intLanguage)
+        lblBody.Text = strTexts(28 + intLanguage)
+        ' the bodies TrueHBody knows, by their names in the current language
+        For Each strBody As String In strBodies
+            cboBody.Items.Add(TranslateHBody(strBody, True, False, False))
+        Next
+        For intStar As Short = 0 To intNStars - 1
+            cboBody.Items.Add(TranslateHBody(udtStar(intStar).strName(0), True, False, False))
+        Next
+        cboBody.SelectedIndex = 1
         txtDate.Text = frmDate.WriteDate(udtDate, blnValid, True, False, False, False)
         txtTime.Text = frmDate.WriteDateTime(udtDate, udtTime, "", -1, True, True)
         ShowInput()
@@ -25,13 +36,15 @@ Partial Friend Class frmMain
 
     ''' <summary>
     ''' Reads the program's texts from Text.dat and sets the options, the place (Temple Mount,
-    ''' Jerusalem) and the date and time (now). blnValid ends False when Text.dat cannot be read.
+    ''' Jerusalem), the star catalogue and the date and time (now). blnValid ends False when a data
+    ''' file cannot be read.
     ''' </summary>
     Friend Sub StartUp(ByRef blnValid As Boolean)
         Dim intFNo As Short
         Dim strLine As String
         Dim intI As Short
         Dim objGregorian As New clsGregorian
+        Dim objHBody As New clsHBody
         Dim dtmNow As Date = Date.UtcNow
         Dim dblNow As Double
 
@@ -86,6 +99,10 @@ Partial Friend Class frmMain
         End With
         frmLocation.EvaluateLoc(udtLocation)
         frmWeather.WeatherFromLocation(udtLocation)
+
+        ' the star catalogue, for the list of bodies
+        objHBody.ReadHBody("Star", udtMercury, lngMoonLR, lngMoonB, udtStar)
+        blnStarRead = True
 
         ' the date and time: now
         udtDate.enmDateType = DateType.gregorian
@@ -201,6 +218,21 @@ ErrHndl:
         End If
         InputChanged()
         ShowInput()
+    End Sub
+
+    ' the internal name of the body chosen in the list
+    Private Function strBody() As String
+        Return TranslateHBody(cboBody.Text, False, False, False)
+    End Function
+
+    Private Sub cboBody_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboBody.SelectedIndexChanged
+        InputChanged()
+    End Sub
+
+    Private Sub mnuDistSize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDistSize.Click
+        Dim objHBody As New clsHBody
+        Dim blnValid As Boolean
+        lblOutput3.Text = objHBody.DistSize(strBody, blnValid)
     End Sub
 
     Private Sub mnuExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuExit.Click
