@@ -270,7 +270,7 @@ Err_Renamed:
                         If intBins >= intMoonDataFileIndex Then
                             Err.Raise(vbObjectError + 1, "clsHBody.Magnitude", "Error in MoonMag file: File truncated at entry: " & CStr(intBins - 1))
                         End If
-                        If Not GetValue(strMoonData(intBins), "Double", 0, 180, True, False) Then
+                        If Not GetValue(strMoonData(intBins), "Double", 0, 180, True, True) Then
                             Err.Raise(vbObjectError + 1, "clsDeltaT.DeltaT", "Invalid phase angle in file MoonMag, entry " & _
                              CStr(shtMoonPhaseAngle) & ": " & strMoonData(intBins))
                         End If

@@ -120,4 +120,73 @@ Partial Friend Class clsHBody
         dblAlt = asinD(sinD(dblLat) * sinD(dblDecl) + cosD(dblLat) * cosD(dblDecl) * cosD(dblHourAngle))
         dblAz = atn2D(-cosD(dblDecl) * sinD(dblHourAngle), sinD(dblDecl) * cosD(dblLat) - cosD(dblDecl) * cosD(dblHourAngle) * sinD(dblLat))
     End Sub
+    ''' <summary>
+    ''' True when strHBody's apparition on the day lngFix is an evening one: at that day's local
+    ''' evening (18h mean solar time) it stands east of the Sun in ecliptic longitude, so it sets
+    ''' after the Sun; for the Moon, after conjunction.
+    ''' </summary>
+    Friend Function EveningSight(ByRef strHBody As String, ByRef lngFix As Integer, ByRef blnValid As Boolean) As Boolean
+        Dim udtHBody As HBody
+        TrueHBody(strHBody, lngFix + 0.75 - udtLocation.dblLongitude / 360, udtHBody, blnValid)
+        Return udtHBody.EclElong > 0
+    End Function
+
+    ''' <summary>
+    ''' The probability search Visibility makes with HBProbVis between the UT fixes dblT0 and
+    ''' dblT1. With dblPTarget above 1 it finds the greatest probability, from intNIntegrals
+    ''' samples and then a golden-section search about the best one; otherwise the moment the
+    ''' probability crosses dblPTarget, by bisection. Both stop when the probability is known to
+    ''' dblResolution, or the interval is under ten seconds. dblTOut is the moment found; the
+    ''' probability there is returned.
+    ''' </summary>
+    Friend Function FindP(ByRef strHBody As String, ByRef dblT0 As Double, ByRef dblT1 As Double, ByRef dblPTarget As Double, _
+        ByRef blnValid As Boolean, ByRef dblResolution As Double, ByRef dblTOut As Double) As Double
+        Const dblGolden As Double = 0.381966011250105
+        Const dblShortest As Double = 0.0001
+        Dim dblA, dblB, dblTa, dblTb, dblPa, dblPb, dblP As Double
+        Dim intI As Short
+        If dblPTarget > 1 Then
+            dblTOut = dblT0
+            FindP = -1
+            For intI = 0 To intNIntegrals
+                dblTa = dblT0 + (dblT1 - dblT0) * intI / intNIntegrals
+                dblPa = HBProbVis(strHBody, dblTa, blnValid)
+                If Not blnValid Then Exit Function
+                If dblPa > FindP Then
+                    FindP = dblPa
+                    dblTOut = dblTa
+                End If
+            Next
+            dblA = Math.Max(dblT0, dblTOut - (dblT1 - dblT0) / intNIntegrals)
+            dblB = Math.Min(dblT1, dblTOut + (dblT1 - dblT0) / intNIntegrals)
+            Do While dblB - dblA > dblShortest
+                dblTa = dblA + dblGolden * (dblB - dblA)
+                dblTb = dblB - dblGolden * (dblB - dblA)
+                dblPa = HBProbVis(strHBody, dblTa, blnValid)
+                If Not blnValid Then Exit Function
+                dblPb = HBProbVis(strHBody, dblTb, blnValid)
+                If Not blnValid Then Exit Function
+                If Math.Max(dblPa, dblPb) > FindP Then
+                    FindP = Math.Max(dblPa, dblPb)
+                    dblTOut = If(dblPa > dblPb, dblTa, dblTb)
+                End If
+                If Math.Abs(dblPa - dblPb) < dblResolution Then Exit Do
+                If dblPa > dblPb Then dblB = dblTb Else dblA = dblTa
+            Loop
+        Else
+            ' the probability is below the target at one end and above it at the other
+            dblA = dblT0
+            dblB = dblT1
+            dblPa = HBProbVis(strHBody, dblA, blnValid) - dblPTarget
+            If Not blnValid Then Exit Function
+            Do
+                dblTOut = (dblA + dblB) / 2
+                dblP = HBProbVis(strHBody, dblTOut, blnValid)
+                If Not blnValid Then Exit Function
+                If Math.Abs(dblP - dblPTarget) < dblResolution Or dblB - dblA < dblShortest Then Exit Do
+                If (dblP - dblPTarget < 0) = (dblPa < 0) Then dblA = dblTOut Else dblB = dblTOut
+            Loop
+            FindP = dblP
+        End If
+    End Function
 End Class

@@ -19,6 +19,24 @@ Partial Class frmMain
     Public WithEvents mnuLocation As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mnuCalculate As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents mnuDistSize As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEcliptic As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuEquatorial As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHorizon As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuMagnitude As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuRise As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuSet As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuMoon As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFirstVisible As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuProbCurve As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuMoonSet As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuConjunction As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFullMoon As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuNextNewMoon As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuBackToBack As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuCriterion As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuAnalyze As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuNewMoonTable As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuDaysAfterRC As System.Windows.Forms.ToolStripMenuItem
     Public WithEvents lblBody As System.Windows.Forms.Label
     Public WithEvents cboBody As System.Windows.Forms.ComboBox
     Public WithEvents lblDate As System.Windows.Forms.Label
@@ -38,6 +56,24 @@ Partial Class frmMain
         Me.mnuLocation = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuCalculate = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuDistSize = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuEcliptic = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuEquatorial = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuHorizon = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuMagnitude = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuRise = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuSet = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuMoon = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuFirstVisible = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuProbCurve = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuMoonSet = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuConjunction = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuFullMoon = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuNextNewMoon = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuBackToBack = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuCriterion = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuAnalyze = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuNewMoonTable = New System.Windows.Forms.ToolStripMenuItem
+        Me.mnuDaysAfterRC = New System.Windows.Forms.ToolStripMenuItem
         Me.lblBody = New System.Windows.Forms.Label
         Me.cboBody = New System.Windows.Forms.ComboBox
         Me.lblDate = New System.Windows.Forms.Label
@@ -53,7 +89,7 @@ Partial Class frmMain
         '
         'mnuMain
         '
-        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuLocation, Me.mnuCalculate})
+        Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuLocation, Me.mnuCalculate, Me.mnuMoon})
         Me.mnuMain.Location = New System.Drawing.Point(0, 0)
         Me.mnuMain.Name = "mnuMain"
         Me.mnuMain.Size = New System.Drawing.Size(640, 24)
@@ -76,7 +112,7 @@ Partial Class frmMain
         '
         'mnuCalculate
         '
-        Me.mnuCalculate.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDistSize})
+        Me.mnuCalculate.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDistSize, Me.mnuEcliptic, Me.mnuEquatorial, Me.mnuHorizon, Me.mnuMagnitude, Me.mnuRise, Me.mnuSet})
         Me.mnuCalculate.Name = "mnuCalculate"
         Me.mnuCalculate.Text = "&Calculate"
         '
@@ -84,6 +120,97 @@ Partial Class frmMain
         '
         Me.mnuDistSize.Name = "mnuDistSize"
         Me.mnuDistSize.Text = "Distance and size"
+        '
+        'mnuEcliptic
+        '
+        Me.mnuEcliptic.Name = "mnuEcliptic"
+        Me.mnuEcliptic.Text = "Ecliptic coordinates"
+        '
+        'mnuEquatorial
+        '
+        Me.mnuEquatorial.Name = "mnuEquatorial"
+        Me.mnuEquatorial.Text = "Equatorial coordinates"
+        '
+        'mnuHorizon
+        '
+        Me.mnuHorizon.Name = "mnuHorizon"
+        Me.mnuHorizon.Text = "Horizon coordinates"
+        '
+        'mnuMagnitude
+        '
+        Me.mnuMagnitude.Name = "mnuMagnitude"
+        Me.mnuMagnitude.Text = "Magnitude"
+        '
+        'mnuRise
+        '
+        Me.mnuRise.Name = "mnuRise"
+        Me.mnuRise.Text = "Rise"
+        '
+        'mnuSet
+        '
+        Me.mnuSet.Name = "mnuSet"
+        Me.mnuSet.Text = "Set"
+        '
+        'mnuMoon
+        '
+        Me.mnuMoon.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFirstVisible, Me.mnuProbCurve, Me.mnuMoonSet, Me.mnuConjunction, Me.mnuFullMoon, Me.mnuNextNewMoon, Me.mnuBackToBack, Me.mnuCriterion, Me.mnuAnalyze, Me.mnuNewMoonTable, Me.mnuDaysAfterRC})
+        Me.mnuMoon.Name = "mnuMoon"
+        Me.mnuMoon.Text = "&Moon"
+        '
+        'mnuFirstVisible
+        '
+        Me.mnuFirstVisible.Name = "mnuFirstVisible"
+        Me.mnuFirstVisible.Text = "First visibility"
+        '
+        'mnuProbCurve
+        '
+        Me.mnuProbCurve.Name = "mnuProbCurve"
+        Me.mnuProbCurve.Text = "Probability curve"
+        '
+        'mnuMoonSet
+        '
+        Me.mnuMoonSet.Name = "mnuMoonSet"
+        Me.mnuMoonSet.Text = "Moon set scan"
+        '
+        'mnuConjunction
+        '
+        Me.mnuConjunction.Name = "mnuConjunction"
+        Me.mnuConjunction.Text = "Conjunction"
+        '
+        'mnuFullMoon
+        '
+        Me.mnuFullMoon.Name = "mnuFullMoon"
+        Me.mnuFullMoon.Text = "Full moon"
+        '
+        'mnuNextNewMoon
+        '
+        Me.mnuNextNewMoon.Name = "mnuNextNewMoon"
+        Me.mnuNextNewMoon.Text = "Next new moon"
+        '
+        'mnuBackToBack
+        '
+        Me.mnuBackToBack.Name = "mnuBackToBack"
+        Me.mnuBackToBack.Text = "Back-to-back new moons"
+        '
+        'mnuCriterion
+        '
+        Me.mnuCriterion.Name = "mnuCriterion"
+        Me.mnuCriterion.Text = "Criterion"
+        '
+        'mnuAnalyze
+        '
+        Me.mnuAnalyze.Name = "mnuAnalyze"
+        Me.mnuAnalyze.Text = "Analyze sightings..."
+        '
+        'mnuNewMoonTable
+        '
+        Me.mnuNewMoonTable.Name = "mnuNewMoonTable"
+        Me.mnuNewMoonTable.Text = "New moon table"
+        '
+        'mnuDaysAfterRC
+        '
+        Me.mnuDaysAfterRC.Name = "mnuDaysAfterRC"
+        Me.mnuDaysAfterRC.Text = "Days after RC"
         '
         'lblBody
         '

@@ -20,6 +20,24 @@ Partial Friend Class frmMain
         mnuLocation.Text = strTexts(30 + intLanguage)
         mnuCalculate.Text = strTexts(32 + intLanguage)
         mnuDistSize.Text = strTexts(34 + intLanguage)
+        mnuEcliptic.Text = strTexts(36 + intLanguage)
+        mnuEquatorial.Text = strTexts(38 + intLanguage)
+        mnuHorizon.Text = strTexts(40 + intLanguage)
+        mnuMagnitude.Text = strTexts(42 + intLanguage)
+        mnuRise.Text = strTexts(44 + intLanguage)
+        mnuSet.Text = strTexts(46 + intLanguage)
+        mnuMoon.Text = strTexts(48 + intLanguage)
+        mnuFirstVisible.Text = strTexts(50 + intLanguage)
+        mnuProbCurve.Text = strTexts(52 + intLanguage)
+        mnuMoonSet.Text = strTexts(54 + intLanguage)
+        mnuConjunction.Text = strTexts(56 + intLanguage)
+        mnuFullMoon.Text = strTexts(58 + intLanguage)
+        mnuNextNewMoon.Text = strTexts(60 + intLanguage)
+        mnuBackToBack.Text = strTexts(62 + intLanguage)
+        mnuCriterion.Text = strTexts(64 + intLanguage)
+        mnuAnalyze.Text = strTexts(66 + intLanguage)
+        mnuNewMoonTable.Text = strTexts(68 + intLanguage)
+        mnuDaysAfterRC.Text = strTexts(70 + intLanguage)
         lblBody.Text = strTexts(28 + intLanguage)
         ' the bodies TrueHBody knows, by their names in the current language
         For Each strBody As String In strBodies
@@ -229,10 +247,70 @@ ErrHndl:
         InputChanged()
     End Sub
 
-    Private Sub mnuDistSize_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDistSize.Click
+    ' the Calculate menu: a job for the chosen body at the date, time and place in use
+    Private Sub mnuBodyJob_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDistSize.Click, _
+        mnuEcliptic.Click, mnuEquatorial.Click, mnuHorizon.Click, mnuMagnitude.Click, mnuRise.Click, mnuSet.Click
         Dim objHBody As New clsHBody
         Dim blnValid As Boolean
-        lblOutput3.Text = objHBody.DistSize(strBody, blnValid)
+        Cursor = Cursors.WaitCursor
+        If eventSender Is mnuDistSize Then
+            lblOutput3.Text = objHBody.DistSize(strBody, blnValid)
+        ElseIf eventSender Is mnuEcliptic Then
+            lblOutput3.Text = objHBody.EclipticCoordinates(strBody, blnValid)
+        ElseIf eventSender Is mnuEquatorial Then
+            lblOutput3.Text = objHBody.EquatorialCoordinates(strBody, blnValid)
+        ElseIf eventSender Is mnuHorizon Then
+            lblOutput3.Text = objHBody.HorizonCoordinates(strBody, blnValid)
+        ElseIf eventSender Is mnuMagnitude Then
+            lblOutput3.Text = objHBody.MagText(strBody, blnValid)
+        ElseIf eventSender Is mnuRise Then
+            lblOutput3.Text = objHBody.Rise(strBody, blnValid)
+        Else
+            lblOutput3.Text = objHBody.HBSet(strBody, blnValid)
+        End If
+        Cursor = Cursors.Default
+    End Sub
+
+    ' the Moon menu: first visibility and the Moon's phases, criteria, analyses and tables
+    Private Sub mnuMoonJob_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuFirstVisible.Click, _
+        mnuProbCurve.Click, mnuMoonSet.Click, mnuConjunction.Click, mnuFullMoon.Click, mnuNextNewMoon.Click, mnuBackToBack.Click, _
+        mnuCriterion.Click, mnuAnalyze.Click, mnuNewMoonTable.Click, mnuDaysAfterRC.Click
+        Dim objMoon As New clsMoon
+        Dim blnValid As Boolean
+        ' the Moon's calculation mode picks topocentric (2) or photometric (0) first visibility, as
+        ' NextNewMoon does
+        Dim blnTopo As Boolean = lngMoonCalcMode = 2
+        Dim blnPhotometric As Boolean = lngMoonCalcMode = 0
+        Dim strReport As String = strTexts(76 + intLanguage) & " " & Directory.GetCurrentDirectory() & Path.DirectorySeparatorChar
+        Cursor = Cursors.WaitCursor
+        If eventSender Is mnuFirstVisible Then
+            lblOutput3.Text = objMoon.FirstVisible(strBody, dblDate + dblTime, blnTopo, blnPhotometric, blnValid, 0, False)
+        ElseIf eventSender Is mnuProbCurve Then
+            objMoon.FirstVisible(strBody, dblDate + dblTime, blnTopo, blnPhotometric, blnValid, 1, False)
+        ElseIf eventSender Is mnuMoonSet Then
+            lblOutput3.Text = objMoon.FirstVisible(strBody, dblDate + dblTime, blnTopo, blnPhotometric, blnValid, 2, False)
+        ElseIf eventSender Is mnuConjunction Then
+            lblOutput3.Text = objMoon.ConjunctionText()
+        ElseIf eventSender Is mnuFullMoon Then
+            lblOutput3.Text = objMoon.FullText()
+        ElseIf eventSender Is mnuNextNewMoon Then
+            lblOutput3.Text = objMoon.NextNewMoonText()
+        ElseIf eventSender Is mnuBackToBack Then
+            lblOutput3.Text = objMoon.BackToBackText()
+        ElseIf eventSender Is mnuCriterion Then
+            lblOutput3.Text = objMoon.CriterionText()
+        ElseIf eventSender Is mnuAnalyze Then
+            objMoon.AnalyzeSightings()
+            If Not blnCancel Then lblOutput3.Text = strReport & "Output.txt"
+        ElseIf eventSender Is mnuNewMoonTable Then
+            objMoon.NewMoonTable()
+            lblOutput3.Text = strReport & "output.txt"
+        Else
+            objMoon.DaysAfterRC()
+            lblOutput3.Text = strReport & "Output.txt"
+        End If
+        Cursor = Cursors.Default
+        ShowInput()
     End Sub
 
     Private Sub mnuExit_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuExit.Click

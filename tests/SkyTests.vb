@@ -1,0 +1,156 @@
+Imports System.Text.RegularExpressions
+
+Public Class SkyTests
+    ' Rise, set, coordinates, magnitude and the sky model, through the clsHBody members the
+    ' main window's Calculate menu calls.
+
+    Private objHBody As New clsHBody
+    Private objSky As New clsSky
+
+    Public Sub New()
+        Start()
+    End Sub
+
+    ' a place given by coordinates, its zone set by hand, in a plain standard climate
+    Private Sub PlaceAt(ByVal dblLatitude As Double, ByVal dblLongitude As Double, ByVal dblHeight As Double, ByVal dblTZ As Double)
+        With udtLocation
+            .blnNameValid = False
+            .dblLatitude = dblLatitude
+            .dblLongitude = dblLongitude
+            .dblHeight = dblHeight
+            .dblTZ = dblTZ
+            .blnDSTAuto = False
+            .blnDST = False
+        End With
+        udtWeather.udtClimate = New Climate
+        udtWeather.udtClimate.udtPressure.dblMean = 1010
+        udtWeather.udtClimate.udtTemperature.dblMean = 10
+        udtWeather.udtClimate.udtHumidity.dblMean = 50
+        frmMain.InputChanged()
+    End Sub
+
+    ' the first angle written as d°m's" after strLabel in strText, in degrees
+    Private Function Angle(ByVal strText As String, ByVal strLabel As String) As Double
+        Dim objMatch As Match = Regex.Match(strText, Regex.Escape(strLabel) & " (-?)(\d+)°(\d+)'([\d.]+)""")
+        Assert.True(objMatch.Success, strText)
+        Angle = CDbl(objMatch.Groups(2).Value) + CDbl(objMatch.Groups(3).Value) / 60 + CDbl(objMatch.Groups(4).Value) / 3600
+        If objMatch.Groups(1).Value = "-" Then Angle = -Angle
+    End Function
+
+    <Fact>
+    Public Sub RiseAndSetOfVenusAgreeWithMeeus15a()
+        ' Boston, 1988 March 20: Venus rises at 12h25m and sets at 2h55m UT (Meeus, Astronomical
+        ' Algorithms, example 15.a); the set is that of the local evening of 19 March
+        Dim blnValid As Boolean
+        PlaceAt(42.3333, -71.0833, 0, -5)
+        udtTime.enmTimeType = TimeType.utc
+        dblDate = Fix(1988, 3, 20)
+        dblTime = 0.5
+        Assert.Contains("Rise of Venus (apparent: upper limb, with refraction): 12:25 UT", objHBody.Rise("Venus", blnValid))
+        dblDate = Fix(1988, 3, 19)
+        Assert.Contains("Set of Venus (apparent: upper limb, with refraction): 02:55 UT", objHBody.HBSet("Venus", blnValid))
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
+    Public Sub AStarThatNeverSetsSaysSo()
+        ' Deneb, declination +45°, at latitude 51.5° N
+        Dim blnValid As Boolean
+        Dim blnNeverRises, blnNeverSets As Boolean
+        Dim dblTime As Double
+        PlaceAt(51.5, 0, 0, 0)
+        dblDate = Fix(2026, 6, 1)
+        Assert.StartsWith("No set of Deneb", objHBody.HBSet("Deneb", blnValid))
+        objHBody.RiseSet("Deneb", Fix(2026, 6, 1), True, dblTime, True, blnNeverRises, blnNeverSets, blnValid)
+        Assert.True(blnNeverSets)
+        Assert.False(blnNeverRises)
+        ' and Canopus, declination -53°, never rises there
+        objHBody.RiseSet("Canopus", Fix(2026, 6, 1), False, dblTime, True, blnNeverRises, blnNeverSets, blnValid)
+        Assert.True(blnNeverRises)
+    End Sub
+
+    <Fact>
+    Public Sub CoordinatesOfTheMoonAndVenusAgreeWithMeeus()
+        Dim blnValid As Boolean
+        PlaceAt(31.776, 35.234, 728, 2)
+        ' the Moon, 1992 April 12, 0h: longitude 133.1627 (47.a; with nutation 133.1673)
+        dblDate = Fix(1992, 4, 12)
+        dblTime = 0
+        Assert.InRange(Angle(objHBody.EclipticCoordinates("Moon", blnValid), "Longitude"), 133.15, 133.18)
+        ' Venus, 1992 December 20, 0h: right ascension 316.17°, declination -18.889° (33.a)
+        dblDate = Fix(1992, 12, 20)
+        Dim strText As String = objHBody.EquatorialCoordinates("Venus", blnValid)
+        Assert.InRange(Angle(strText, "="), 316.17 - 0.02, 316.17 + 0.02)
+        Assert.InRange(Angle(strText, "Latitude/declination"), -18.889 - 0.02, -18.889 + 0.02)
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
+    Public Sub TheSunIsUpByDayAndDownByNight()
+        Dim blnValid As Boolean
+        PlaceAt(31.776, 35.234, 728, 2)
+        dblDate = Fix(2026, 6, 21)
+        dblTime = 0.4
+        Dim strDay As String = objHBody.HorizonCoordinates("Sun", blnValid)
+        Assert.InRange(Angle(strDay, "Altitude"), 75, 82)
+        Assert.Contains("Altitude with atmospheric refraction", strDay)
+        Assert.Contains("Probability of seeing it", objHBody.MagText("Sun", blnValid))
+        dblTime = 0.9
+        Assert.True(Angle(objHBody.HorizonCoordinates("Sun", blnValid), "Altitude") < -30)
+        Assert.Contains("below the horizon", objHBody.MagText("Sun", blnValid))
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
+    Public Sub RefractionAndTheSeaLevelHorizon()
+        Dim blnValid, blnRefrValid As Boolean
+        Dim udtWeatherNow As WeatherNow
+        PlaceAt(31.776, 35.234, 0, 2)
+        frmWeather.GetWeatherNow(Fix(2026, 1, 1), udtWeatherNow, blnValid)
+        ' about 34' at the apparent horizon, none at the zenith, less in thinner air
+        Assert.InRange(objHBody.Refract(0, False, udtWeatherNow, blnRefrValid, blnValid), 0.55, 0.6)
+        Assert.InRange(objHBody.Refract(90, True, udtWeatherNow, blnRefrValid, blnValid), -0.001, 0.001)
+        Assert.InRange(objSky.SeaLevelHorizon(udtWeatherNow, blnValid), -0.6, -0.55)
+        udtLocation.dblHeight = 728
+        Assert.True(objSky.SeaLevelHorizon(udtWeatherNow, blnValid) < -1.3)
+        ' a body 1° below the horizon can be seen from 728 m, not 3° below
+        objHBody.Refract(-1, True, udtWeatherNow, blnRefrValid, blnValid)
+        Assert.True(blnRefrValid)
+        objHBody.Refract(-3, True, udtWeatherNow, blnRefrValid, blnValid)
+        Assert.False(blnRefrValid)
+    End Sub
+
+    <Fact>
+    Public Sub SkyBrightnessByDayInTwilightAndAtNight()
+        ' Jerusalem, 20 March 2026, looking north-east 40° up: noon, the Sun 5° down, midnight
+        Dim blnValid As Boolean
+        PlaceAt(31.776, 35.234, 0, 2)
+        Dim dblNoon As Double = Fix(2026, 3, 20) + 0.4
+        Dim dblDay As Double = objSky.BSky(dblNoon, 40, 45, 2, blnValid, False, 0)
+        Dim dblTwilight As Double = objSky.BSky(Fix(2026, 3, 20) + 0.667, 40, 45, 2, blnValid, False, 0)
+        Dim dblNight As Double = objSky.BSky(Fix(2026, 3, 20) + 0.9, 40, 45, 2, blnValid, False, 0)
+        Assert.InRange(dblDay, 1000, 20000)
+        Assert.InRange(dblTwilight, 0.1, 100)
+        Assert.InRange(dblNight, 0.00001, 0.001)
+        ' extinction grows toward the horizon
+        Assert.True(objSky.DeltaM(dblNoon, 5, 45, 2, blnValid) > 5 * objSky.DeltaM(dblNoon, 90, 45, 2, blnValid))
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
+    Public Sub TheMoonsMagnitudeComesFromTheMoonMagTable()
+        ' near full moon (2026 March 3) and near first quarter (2026 March 25)
+        Dim blnValid As Boolean
+        Dim udtMoon As HBody
+        PlaceAt(31.776, 35.234, 0, 2)
+        blnMoonMagRead = False
+        dblDate = Fix(2026, 3, 3)
+        dblTime = 0.5
+        objHBody.TrueHBody("Moon", dblDate + dblTime, udtMoon, blnValid)
+        Assert.InRange(objHBody.Magnitude("Moon", udtMoon, dblDate + dblTime, blnValid), -13, -12.3)
+        dblDate = Fix(2026, 3, 25)
+        objHBody.TrueHBody("Moon", dblDate + dblTime, udtMoon, blnValid)
+        Assert.InRange(objHBody.Magnitude("Moon", udtMoon, dblDate + dblTime, blnValid), -10.6, -9.4)
+        Assert.True(blnValid)
+    End Sub
+End Class
