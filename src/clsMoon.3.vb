@@ -337,7 +337,7 @@ Partial Friend Class clsMoon
                               blnRefract, dblBestAzm, blnWest, False, False, blnOption, True, False)
 
             If udtDate.intMonth = 1 And udtDate.intYear Mod 100 = 0 Then
-                PrintLine(2, strTexts(1172 + intLanguage), udtDate.intYear)
+                strTab = strTab & strTexts(1172 + intLanguage) & " " & udtDate.intYear & vbCrLf
             End If
 
             If (blnEnableTest And (dblMeanJDE > Int(dblDate) + 0.40212777778 Or

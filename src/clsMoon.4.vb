@@ -42,6 +42,7 @@ Partial Friend Class clsMoon
         Dim strcMoonExtract() As String
         Dim dblTemp As Double
 
+        On Error GoTo ErrHndl
         ' udtCriterion is filled before the dialog opens. blnCancel, set by the dialog, ends the
         ' run before any file is opened.
         SetCriterion(udtCriterion, blnLeapYear, False)
@@ -59,7 +60,7 @@ Partial Friend Class clsMoon
         datestr = ""
         'Read sighting data from Sightings.txt.
         ReDim strcMoonExtract(0)
-        If Not My.Computer.FileSystem.FileExists(strFileName) Then
+        If udtAnalyze.intDataBase < 2 And Not My.Computer.FileSystem.FileExists(strFileName) Then
             Err.Raise(vbObjectError + 1, "clsMoon.AnalyzeSightings", strFileName & " not found")
         End If
         If udtAnalyze.intDataBase < 2 Then
@@ -110,6 +111,9 @@ Partial Friend Class clsMoon
         ' Values 0 and 1 read the sightings file above, and even values read this extract. So 0
         ' reads both, with extract records stored after the file's records.
         If (udtAnalyze.intDataBase Mod 2) = 0 Then
+            If Not My.Computer.FileSystem.FileExists("SAAO extract.txt") Then
+                Err.Raise(vbObjectError + 1, "clsMoon.AnalyzeSightings", "SAAO extract.txt not found")
+            End If
             FileOpen(2, "SAAO extract.txt", OpenMode.Input, OpenAccess.Read)
 
             ' The first three lines of the extract are skipped before the data rows.
@@ -542,7 +546,16 @@ Partial Friend Class clsMoon
             End If
         Next fnum
         FileClose(2)
+        Exit Sub
 
+ErrHndl:
+        ' A missing file is told to the user; any other error is passed up.
+        If Err.Number = vbObjectError + 1 Then
+            MsgBox("Error in " & Err.Source & ", " & Err.Description)
+        Else
+            Debug.Print(VB6.TabLayout(Err.Number, Err.Description))
+            Err.Raise(Err.Number)
+        End If
     End Sub
 
 End Class

@@ -707,6 +707,8 @@ Partial Friend Class clsMoon
                 ProbCurve(frmMain.TranslateHBody(strBody, False, False, False), lngFixNow)
 
             Case 2
+                lngFixNow = frmDate.ToLngDate(dblFix, blnValid)
+                If Not blnValid Then Return strMessage
                 ConstellationRS.RiseSet("Moon", lngFixNow, False, dblMoonSet, True, blnEverAdded, blnSet, blnValid, -1, False, 0)
                 If Not blnValid Then Return strMessage
                 ConstellationRS.RiseSet("Moon", lngFixNow, True, dblMoonRise, True, blnEverAdded, blnSet, blnValid, -1, False, 0)

@@ -8,6 +8,7 @@ Friend Module Program
     Friend ReadOnly Property frmTime As frmTime = LunaCal.My.MyProject.Forms.frmTime
     Friend ReadOnly Property frmLocation As frmLocation = LunaCal.My.MyProject.Forms.frmLocation
     Friend ReadOnly Property frmWeather As frmWeather = LunaCal.My.MyProject.Forms.frmWeather
+    Friend ReadOnly Property frmGraph As frmGraph = LunaCal.My.MyProject.Forms.frmGraph
 
     ''' <summary>
     ''' Runs the program's start (texts, options, default place, now) as the main window does.
@@ -26,15 +27,14 @@ Friend Module Program
         Assert.True(blnValid)
     End Sub
 
-    ' The timer ticks inside the modal loop of a message box: it counts and closes MsgBox's boxes
-    ' and answers the program's MyMsgBox questions with OK.
+    ' The timer ticks inside the modal loop of a message box or dialog: it counts MsgBox's boxes
+    ' and answers every box and dialog with OK.
     Private Sub tmrAnswer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrAnswer.Tick
         For Each objForm As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If objForm.Modal And objForm.GetType().Name = "MessageBoxForm" Then
-                intMessages += 1
-                objForm.Close()
-            ElseIf objForm.Modal And TypeOf objForm Is MyMsgBox Then
+            If objForm.Modal Then
+                If objForm.GetType().Name = "MessageBoxForm" Then intMessages += 1
                 objForm.DialogResult = DialogResult.OK
+                If objForm.AcceptButton IsNot Nothing Then objForm.AcceptButton.PerformClick()
             End If
         Next
     End Sub

@@ -1,0 +1,136 @@
+Imports System.Text.RegularExpressions
+
+Public Class MoonTests
+    ' The Moon menu's jobs through the clsMoon members the main window calls, for Jerusalem
+    ' around the new moon of 18 January 2026 (19:52 UT) and the full moon of 1 February 2026
+    ' (22:09 UT).
+
+    Private objMoon As New clsMoon
+
+    Public Sub New()
+        Start()
+    End Sub
+
+    ' the local time written after strLabel in strText, as a day fraction
+    Private Function ClockAfter(ByVal strText As String, ByVal strLabel As String) As Double
+        Dim objMatch As Match = Regex.Match(strText, Regex.Escape(strLabel) & "[^\r\n]*?(\d\d):(\d\d)")
+        Assert.True(objMatch.Success, strText)
+        Return (CDbl(objMatch.Groups(1).Value) + CDbl(objMatch.Groups(2).Value) / 60) / 24
+    End Function
+
+    <Fact>
+    Public Sub FirstVisibilityReportGraphAndOutputFile()
+        ' as the main window runs it: photometric, as lngMoonCalcMode 0 gives
+        Dim blnValid As Boolean
+        dblDate = Fix(2026, 1, 20)
+        dblTime = 15 / 24
+        Dim strReport As String = objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 0, False)
+        Assert.True(blnValid)
+        Assert.StartsWith("Crescent Moon - Tuesday 20/01/2026", strReport)
+        Assert.Matches("in the SW sky.*at azimuth 236½°.*spans", strReport)
+        Assert.Contains("very easy to see", strReport)
+        Assert.Equal(strReport & vbCrLf, IO.File.ReadAllText("Output.txt"))
+        Assert.True(frmGraph.Visible)
+        ' the probability curve and the scan of moon sets over the same evening
+        objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 1, False)
+        Assert.True(blnValid And frmGraph.Visible)
+        Assert.Equal("", objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 2, False))
+        Assert.True(blnValid And frmGraph.Visible)
+        frmGraph.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub ConjunctionAndFullMoonAgreeWithPublishedPhases()
+        dblDate = Fix(2026, 1, 10)
+        dblTime = 0.5
+        ' 18 January 2026, 19:52 UT is 21:52 in Jerusalem; 1 February, 22:09 UT is 00:09 on 2 February
+        Assert.InRange(ClockAfter(objMoon.ConjunctionText(), "Conjunction (geocentric): 18/01/2026"), (21 * 60 + 49) / 1440, (21 * 60 + 55) / 1440)
+        Assert.InRange(ClockAfter(objMoon.FullText(), "Full moon (geocentric): 02/02/2026"), 6 / 1440, 12 / 1440)
+    End Sub
+
+    <Fact>
+    Public Sub FindPhaseAgreesWithPublishedNewAndFullMoons()
+        ' new moon 6 January 2000, 18:14 UT; full moon 21 January 2000, 04:40 UT (a total
+        ' eclipse); new moon 8 April 2024, 18:21 UT (a total solar eclipse)
+        Dim blnValid As Boolean
+        Assert.InRange(objMoon.FindPhase(Fix(2000, 1, 5), 0, False, blnValid) - Fix(2000, 1, 6), (18 * 60 + 10) / 1440, (18 * 60 + 18) / 1440)
+        Assert.InRange(objMoon.FindPhase(Fix(2000, 1, 20), 180, False, blnValid) - Fix(2000, 1, 21), (4 * 60 + 36) / 1440, (4 * 60 + 44) / 1440)
+        Assert.InRange(objMoon.FindPhase(Fix(2024, 4, 7), 0, False, blnValid) - Fix(2024, 4, 8), (18 * 60 + 17) / 1440, (18 * 60 + 25) / 1440)
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
+    Public Sub NextNewMoonAndBackToBackGiveTheirDates()
+        dblDate = Fix(2026, 1, 15)
+        dblTime = 0.5
+        ' the first evening after the conjunction of 18 January
+        Assert.Equal("Monday 19/01/2026", objMoon.NextNewMoonText())
+        Assert.Matches("^\w+day \d\d/\d\d/\d{4}$", objMoon.BackToBackText())
+    End Sub
+
+    <Fact>
+    Public Sub CriterionForTheCrescentsOfJanuary2026()
+        ' q, the criterion value, is negative for the Moon of 19 January and well above zero for
+        ' the easily seen one of 20 January
+        dblDate = Fix(2026, 1, 20)
+        dblTime = 0.5
+        Dim strText As String = objMoon.CriterionText()
+        Assert.Matches("Criterion value q: 2\.\d", strText)
+        dblDate = Fix(2026, 1, 19)
+        Assert.Matches("Criterion value q: -0\.\d", objMoon.CriterionText())
+    End Sub
+
+    <Fact>
+    Public Sub FingersBands()
+        Dim blnValid As Boolean = True
+        Assert.Equal(strTexts(1212), objMoon.Fingers(3.0, blnValid))
+        Assert.Equal(strTexts(1234), objMoon.Fingers(28.0, blnValid))
+        Assert.Equal(strTexts(1242), objMoon.Fingers(90.0, blnValid))
+        Assert.True(objMoon.FingersStartsWithNumber(3.0))
+        Assert.False(objMoon.FingersStartsWithNumber(50.0))
+        Dim intShown As Integer = intMessages
+        Assert.Equal("", objMoon.Fingers(200.0, blnValid))
+        Assert.False(blnValid)
+        Assert.Equal(intShown + 1, intMessages)
+    End Sub
+
+    <Fact>
+    Public Sub AnalyzeSightingsWritesItsRowsAndTellsOfAMissingFile()
+        ' a sightings file in the working folder: a sighting on 20 January, none on 19 January
+        Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "LunaCal.Tests")
+        Dim strWorking As String = Environment.CurrentDirectory
+        IO.Directory.CreateDirectory(strFolder)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "Sightings.txt"), IO.Path.Combine(strFolder, "Sightings.txt"), True)
+        Environment.CurrentDirectory = strFolder
+        Try
+            ' the dialog opens on these choices and is answered OK: the sightings file only,
+            ' evening, all sightings, one row per observer
+            udtAnalyze.intDataBase = 1
+            udtAnalyze.blnEvening = True
+            udtAnalyze.intApparition = 10
+            udtAnalyze.intCriterion = 0
+            objMoon.AnalyzeSightings()
+            Dim strRows() As String = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(3, strRows.Length)
+            Assert.StartsWith("A. Observer,31.78,35.23,728,20/01/2026,2,Y,17:25,18,", strRows(1))
+            Assert.EndsWith(",2.48", strRows(1))
+            Assert.StartsWith("B. Observer,31.78,35.23,728,19/01/2026,2,N,17:15,,", strRows(2))
+            ' morning sightings come from Old_Sightings.txt, which is not there
+            Dim intShown As Integer = intMessages
+            udtAnalyze.blnEvening = False
+            objMoon.AnalyzeSightings()
+            Assert.Equal(intShown + 1, intMessages)
+        Finally
+            Environment.CurrentDirectory = strWorking
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MeanLunationOfTheTables()
+        ' the mean new moon of Meeus' example 49.a, lunation -283: JDE 2443192.94102, 1977
+        ' February 18, 10:35 (12:35 in Jerusalem), as ConjunctionText writes it
+        dblDate = Fix(1977, 2, 10)
+        dblTime = 0.5
+        Assert.InRange(ClockAfter(objMoon.ConjunctionText(), "Mean conjunction:"), (12 * 60 + 34) / 1440, (12 * 60 + 36) / 1440)
+    End Sub
+End Class
