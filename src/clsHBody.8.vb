@@ -32,7 +32,6 @@ Partial Friend Class clsHBody
         Dim strFile As String           ' name of the data file
         Dim strPath As String           ' full path of the data file
         Dim intFNo As Short             ' file number
-        Dim strSymbol As String         ' decimal symbol that CDbl expects
 
         Select Case strWhat
             Case "Moon" : strFile = MOONFILE
@@ -48,19 +47,13 @@ Partial Friend Class clsHBody
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", "File not found: " & strPath)
         End If
 
-        ' The files write numbers with a ".". Like GetNextLine's own conversion, the "." becomes the
-        ' user's decimal symbol, so that GetValue and CDbl read it; when no symbol has been chosen
-        ' yet, the system's is used, because an empty symbol would silently drop every point.
-        strSymbol = strDecimalSymbol
-        If strSymbol = "" Then strSymbol = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-
         intFNo = FreeFile()
         FileOpen(intFNo, strPath, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
         Try
             Select Case strWhat
-                Case "Moon" : ReadMoonFile(intFNo, strFile, strSymbol, lngMoonLR, lngMoonB)
-                Case "Star" : ReadStarFile(intFNo, strFile, strSymbol, udtStar)
-                Case Else : ReadVSOPFile(intFNo, strFile, strSymbol, strWhat, udtVSOP)
+                Case "Moon" : ReadMoonFile(intFNo, strFile, lngMoonLR, lngMoonB)
+                Case "Star" : ReadStarFile(intFNo, strFile, udtStar)
+                Case Else : ReadVSOPFile(intFNo, strFile, strWhat, udtVSOP)
             End Select
         Finally
             FileClose(intFNo)
@@ -69,7 +62,7 @@ Partial Friend Class clsHBody
 
     ' Reads Moon.dat: a count (60) and 60 rows of six integers, then a count (60) and 60 rows of
     ' five integers. Nothing but comments may follow.
-    Private Sub ReadMoonFile(ByRef intFNo As Short, ByRef strFile As String, ByRef strSymbol As String, _
+    Private Sub ReadMoonFile(ByRef intFNo As Short, ByRef strFile As String, _
                              ByRef lngMoonLR(,) As Integer, ByRef lngMoonB(,) As Integer)
         Dim lngLR(5, MOONTERMS - 1) As Integer
         Dim lngB(4, MOONTERMS - 1) As Integer
@@ -83,30 +76,30 @@ Partial Friend Class clsHBody
         Dim dblMaxArg() As Double = {6, 2, 6, 6}
 
         ' longitude and distance
-        If ReadHBodyLong(intFNo, strFile, strSymbol, "number of terms of the longitude and distance", 0, 32767) <> MOONTERMS Then
+        If ReadHBodyLong(intFNo, strFile, "number of terms of the longitude and distance", 0, 32767) <> MOONTERMS Then
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", strFile & ": the longitude and distance table must have " & _
                       CStr(MOONTERMS) & " terms")
         End If
         For intX = 0 To MOONTERMS - 1
             strWhere = "longitude and distance term " & CStr(intX + 1)
             For intY = 0 To 3
-                lngLR(intY, intX) = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere, dblMinArg(intY), dblMaxArg(intY))
+                lngLR(intY, intX) = ReadHBodyLong(intFNo, strFile, strWhere, dblMinArg(intY), dblMaxArg(intY))
             Next intY
-            lngLR(4, intX) = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere, -100000000, 100000000)
-            lngLR(5, intX) = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere, -100000000, 100000000)
+            lngLR(4, intX) = ReadHBodyLong(intFNo, strFile, strWhere, -100000000, 100000000)
+            lngLR(5, intX) = ReadHBodyLong(intFNo, strFile, strWhere, -100000000, 100000000)
         Next intX
 
         ' latitude
-        If ReadHBodyLong(intFNo, strFile, strSymbol, "number of terms of the latitude", 0, 32767) <> MOONTERMS Then
+        If ReadHBodyLong(intFNo, strFile, "number of terms of the latitude", 0, 32767) <> MOONTERMS Then
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", strFile & ": the latitude table must have " & _
                       CStr(MOONTERMS) & " terms")
         End If
         For intX = 0 To MOONTERMS - 1
             strWhere = "latitude term " & CStr(intX + 1)
             For intY = 0 To 3
-                lngB(intY, intX) = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere, dblMinArg(intY), dblMaxArg(intY))
+                lngB(intY, intX) = ReadHBodyLong(intFNo, strFile, strWhere, dblMinArg(intY), dblMaxArg(intY))
             Next intY
-            lngB(4, intX) = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere, -100000000, 100000000)
+            lngB(4, intX) = ReadHBodyLong(intFNo, strFile, strWhere, -100000000, 100000000)
         Next intX
 
         If GetNextLine(intFNo, "#", False) <> "" Then
@@ -118,7 +111,7 @@ Partial Friend Class clsHBody
     End Sub
 
     ' Reads Stars.dat: one record of ten fields a star, up to the end of the file.
-    Private Sub ReadStarFile(ByRef intFNo As Short, ByRef strFile As String, ByRef strSymbol As String, _
+    Private Sub ReadStarFile(ByRef intFNo As Short, ByRef strFile As String, _
                              ByRef udtStar() As StarData)
         Dim udtNew() As StarData
         Dim intN As Short               ' number of stars read
@@ -149,15 +142,15 @@ Partial Friend Class clsHBody
             With udtNew(intN)
                 ReDim .strName(1)
                 .strName(0) = strName
-                .strName(1) = ReadHBodyField(intFNo, strFile, strWhere & " Hebrew name", "", False)
-                .dblRA = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " right ascension", 0, 360, True, False)
-                .dblDec = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " declination", -90, 90)
-                .dblDist = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " distance", 0, 1000000000.0#, False)
-                .dblDRA = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " proper motion in right ascension", -1000, 1000)
-                .dblDDec = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " proper motion in declination", -100, 100)
-                .dblDDist = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " radial velocity", -10000, 10000)
-                .dblMag = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " magnitude", -30, 30)
-                .dblDiam = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " diameter", 0, 1.0E+12, False)
+                .strName(1) = ReadHBodyField(intFNo, strFile, strWhere & " Hebrew name", False)
+                .dblRA = ReadHBodyDouble(intFNo, strFile, strWhere & " right ascension", 0, 360, True, False)
+                .dblDec = ReadHBodyDouble(intFNo, strFile, strWhere & " declination", -90, 90)
+                .dblDist = ReadHBodyDouble(intFNo, strFile, strWhere & " distance", 0, 1000000000.0#, False)
+                .dblDRA = ReadHBodyDouble(intFNo, strFile, strWhere & " proper motion in right ascension", -1000, 1000)
+                .dblDDec = ReadHBodyDouble(intFNo, strFile, strWhere & " proper motion in declination", -100, 100)
+                .dblDDist = ReadHBodyDouble(intFNo, strFile, strWhere & " radial velocity", -10000, 10000)
+                .dblMag = ReadHBodyDouble(intFNo, strFile, strWhere & " magnitude", -30, 30)
+                .dblDiam = ReadHBodyDouble(intFNo, strFile, strWhere & " diameter", 0, 1.0E+12, False)
             End With
             intN += 1
         Loop
@@ -174,7 +167,7 @@ Partial Friend Class clsHBody
     ' then for L, B and R in turn the number of powers of tau and, for each power, the number of
     ' terms followed by the terms A, B, C. The records of the other planets are read past (and
     ' checked as well).
-    Private Sub ReadVSOPFile(ByRef intFNo As Short, ByRef strFile As String, ByRef strSymbol As String, _
+    Private Sub ReadVSOPFile(ByRef intFNo As Short, ByRef strFile As String, _
                              ByRef strPlanet As String, ByRef udtVSOP As VSOP)
         Dim udtNew As New VSOP
         Dim udtSeries() As Vector       ' the powers of one coordinate
@@ -207,19 +200,19 @@ Partial Friend Class clsHBody
                 ' L and B in radians, R in AU; the amplitudes of L1 are the mean motions in radians a
                 ' millennium (26088 for Mercury)
                 If intC = 0 Then dblAMax = 100000 Else dblAMax = 100
-                intNPow = ReadHBodyLong(intFNo, strFile, strSymbol, strName & " " & strCoord & " number of powers", 1, 10)
+                intNPow = ReadHBodyLong(intFNo, strFile, strName & " " & strCoord & " number of powers", 1, 10)
                 ReDim udtSeries(intNPow - 1)
                 For intP = 0 To intNPow - 1
                     strWhere = strName & " " & strCoord & CStr(intP)
-                    intN = ReadHBodyLong(intFNo, strFile, strSymbol, strWhere & " number of terms", 0, 32767)
+                    intN = ReadHBodyLong(intFNo, strFile, strWhere & " number of terms", 0, 32767)
                     udtSeries(intP).N = intN
                     ReDim udtSeries(intP).A(intN - 1)
                     ReDim udtSeries(intP).B(intN - 1)
                     ReDim udtSeries(intP).C(intN - 1)
                     For intT = 0 To intN - 1
-                        udtSeries(intP).A(intT) = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " term " & CStr(intT + 1), -dblAMax, dblAMax)
-                        udtSeries(intP).B(intT) = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " term " & CStr(intT + 1), -7, 7)
-                        udtSeries(intP).C(intT) = ReadHBodyDouble(intFNo, strFile, strSymbol, strWhere & " term " & CStr(intT + 1), -10000000.0#, 10000000.0#)
+                        udtSeries(intP).A(intT) = ReadHBodyDouble(intFNo, strFile, strWhere & " term " & CStr(intT + 1), -dblAMax, dblAMax)
+                        udtSeries(intP).B(intT) = ReadHBodyDouble(intFNo, strFile, strWhere & " term " & CStr(intT + 1), -7, 7)
+                        udtSeries(intP).C(intT) = ReadHBodyDouble(intFNo, strFile, strWhere & " term " & CStr(intT + 1), -10000000.0#, 10000000.0#)
                     Next intT
                 Next intP
                 Select Case intC
@@ -235,23 +228,23 @@ Partial Friend Class clsHBody
 
     ' Returns the next field of the file; a file that ends first raises an error.
     Private Function ReadHBodyField(ByRef intFNo As Short, ByRef strFile As String, ByRef strWhere As String, _
-                                    ByRef strSymbol As String, ByVal blnNumber As Boolean) As String
+                                    ByVal blnNumber As Boolean) As String
         Dim strField As String
 
-        strField = GetNextLine(intFNo, "#", False)
+        ' the files write numbers with a ".", which GetNextLine turns into the decimal symbol
+        strField = GetNextLine(intFNo, "#", blnNumber)
         If strField = "" Then
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", strFile & ": the file ends too soon, at " & strWhere)
         End If
-        If blnNumber And strSymbol <> "." Then strField = Replace(strField, ".", strSymbol)
         Return strField
     End Function
 
     ' Returns the next field as a whole number between dblMin and dblMax.
-    Private Function ReadHBodyLong(ByRef intFNo As Short, ByRef strFile As String, ByRef strSymbol As String, _
+    Private Function ReadHBodyLong(ByRef intFNo As Short, ByRef strFile As String, _
                                    ByVal strWhere As String, ByVal dblMin As Double, ByVal dblMax As Double) As Integer
         Dim strField As String
 
-        strField = ReadHBodyField(intFNo, strFile, strWhere, strSymbol, True)
+        strField = ReadHBodyField(intFNo, strFile, strWhere, True)
         If Not GetValue(strField, "Long", dblMin, dblMax) Then
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", strFile & ": invalid value at " & strWhere & ": " & strField)
         End If
@@ -259,12 +252,12 @@ Partial Friend Class clsHBody
     End Function
 
     ' Returns the next field as a number between dblMin and dblMax.
-    Private Function ReadHBodyDouble(ByRef intFNo As Short, ByRef strFile As String, ByRef strSymbol As String, _
+    Private Function ReadHBodyDouble(ByRef intFNo As Short, ByRef strFile As String, _
                                      ByVal strWhere As String, ByVal dblMin As Double, ByVal dblMax As Double, _
                                      Optional ByVal blnIncludeMin As Boolean = True, Optional ByVal blnIncludeMax As Boolean = True) As Double
         Dim strField As String
 
-        strField = ReadHBodyField(intFNo, strFile, strWhere, strSymbol, True)
+        strField = ReadHBodyField(intFNo, strFile, strWhere, True)
         If Not GetValue(strField, "Double", dblMin, dblMax, blnIncludeMin, blnIncludeMax) Then
             Err.Raise(vbObjectError + 1, "clsHBody.ReadHBody", strFile & ": invalid value at " & strWhere & ": " & strField)
         End If

@@ -16,10 +16,9 @@ Friend Class clsReadResource
     ''' Basic's " _". Each line is then cut at chrSeparator into fields, and each field, with the
     ''' spaces and tabs around it trimmed, is an entry; an empty field (as between two
     ''' separators) is an empty entry.
-    ''' When blnDecimal is True, a field that is a number written with "." as its decimal point
-    ''' (as the resources are) gets the decimal separator of the current culture instead, so that
-    ''' IsNumeric, CDbl and GetValue read it right whatever the culture (as modLocations does for
-    ''' Locations.dat); other fields are left as they are.
+    ''' When blnDecimal is True, the "." of each field (numbers are written with one) becomes
+    ''' the decimal symbol, through ToIntNum as GetNextLine does, so that IsNumeric, CDbl and
+    ''' GetValue read it.
     ''' For example the text "' angle, magnitude" + CR LF + "0, -12.73, _" + LF + " -9.16" gives
     ''' the three entries "0", "-12.73" and "-9.16".
     ''' A text that is Nothing gives the error vbObjectError + 1, shown here, and 0 entries.
@@ -31,7 +30,6 @@ Friend Class clsReadResource
         Dim colEntries As New System.Collections.Generic.List(Of String)
         Dim blnPending As Boolean
         Dim intLine As Integer
-        Dim strDecimal As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         Dim chrBlank() As Char = {" "c, ControlChars.Tab}
 
         On Error GoTo ErrHndl
@@ -59,10 +57,10 @@ Friend Class clsReadResource
             strLine = strPending & strLine
             strPending = ""
             blnPending = False
-            AddFields(strLine, colEntries, chrBlank, blnDecimal, chrSeparator, strDecimal)
+            AddFields(strLine, colEntries, chrBlank, blnDecimal, chrSeparator)
         Next
         ' a continuation on the last line ends the text
-        If blnPending Then AddFields(strPending, colEntries, chrBlank, blnDecimal, chrSeparator, strDecimal)
+        If blnPending Then AddFields(strPending, colEntries, chrBlank, blnDecimal, chrSeparator)
 
         intCount = colEntries.Count
         If intCount = 0 Then
@@ -86,17 +84,14 @@ ErrHndl:
 
     ' cuts one logical line into its fields and adds them to colEntries; a blank line adds none
     Private Sub AddFields(ByVal strLine As String, ByVal colEntries As System.Collections.Generic.List(Of String), _
-        ByVal chrBlank() As Char, ByVal blnDecimal As Boolean, ByVal chrSeparator As Char, ByVal strDecimal As String)
+        ByVal chrBlank() As Char, ByVal blnDecimal As Boolean, ByVal chrSeparator As Char)
         Dim strField As String
-        Dim dblNumber As Double
 
         If strLine.Trim(chrBlank) = "" Then Exit Sub
         For Each strField In strLine.Split(chrSeparator)
             strField = strField.Trim(chrBlank)
-            If blnDecimal AndAlso strDecimal <> "." AndAlso strField.Contains(".") AndAlso _
-                Double.TryParse(strField, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dblNumber) Then
-                strField = strField.Replace(".", strDecimal)
-            End If
+            ' the "." of a number becomes the decimal symbol, as GetNextLine does
+            If blnDecimal Then strField = ToIntNum(strField)
             colEntries.Add(strField)
         Next
     End Sub

@@ -95,18 +95,17 @@ Friend Class clsSky
     ''' dip of the horizon, minus the astronomical refraction of a ray seen at that dip. The dip
     ''' is the geometric one, acos(R / (R + h)), shrunk by terrestrial refraction to
     ''' √(1 − k) of it, with the coefficient k = 503 P / T² (0.0343 − 0.0065) for the standard
-    ''' lapse rate (P in mbar, T in kelvin; about 0.17 at sea level). The refraction is Bennett's
-    ''' formula for an apparent altitude, scaled by P / 1010 × 283 / (273 + t) as in
-    ''' clsHBody.Refract, so at a height of 0 m or below (the astronomical horizon, no dip) the
-    ''' result is minus clsHBody.Refract(0) exactly: about −0.57° at 1010 mbar and 10 °C; at 728 m,
-    ''' 932 mbar and 17.5 °C it is −1.49° (dip 0.80°, refraction 0.70°). Bennett's
-    ''' formula peaks at an apparent altitude of −1.7°, and is held there for greater dips (heights
-    ''' above about 3 km).
+    ''' lapse rate (P in mbar, T in kelvin; about 0.17 at sea level). The refraction is
+    ''' clsHBody.Refract's for that apparent altitude, so at a height of 0 m or below (the
+    ''' astronomical horizon, no dip) the result is minus clsHBody.Refract(0): about −0.57° at
+    ''' 1010 mbar and 10 °C; at 728 m, 932 mbar and 17.5 °C it is −1.49° (dip 0.80°, refraction
+    ''' 0.70°).
     ''' </summary>
     Friend Function SeaLevelHorizon(ByRef udtWeatherNow As WeatherNow, ByRef blnValid As Boolean) As Double
         Const LapseRate As Double = 0.0065          ' K/m, the standard atmosphere
-        Const BennettPeak As Double = -1.696        ' apparent altitude of the greatest refraction in Bennett's formula
-        Dim dblKelvin, dblKTerr, dblDip, dblApparent, dblRefr As Double
+        Dim dblKelvin, dblKTerr, dblDip As Double
+        Dim blnRefrValid As Boolean
+        Dim objHBody As New clsHBody
 
         On Error GoTo ErrHndl
         blnValid = True
@@ -123,11 +122,9 @@ Friend Class clsSky
                 If dblKTerr > 0.5 Then dblKTerr = 0.5
                 dblDip = acosD(EarthRadius / (EarthRadius + udtLocation.dblHeight / 1000)) * Math.Sqrt(1 - dblKTerr)
             End If
-            dblApparent = Math.Max(-dblDip, BennettPeak)
-            dblRefr = 1 / tanD(dblApparent + 7.31 / (dblApparent + 4.4)) / 60
-            dblRefr *= .dblPressure / 1010 * 283 / (273 + .dblTemperature)
         End With
-        Return -dblDip - dblRefr
+        ' the refraction at the apparent altitude of the horizon
+        Return -dblDip - objHBody.Refract(-dblDip, False, udtWeatherNow, blnRefrValid, blnValid)
         Exit Function
 
 ErrHndl:
@@ -189,6 +186,7 @@ ErrHndl:
         ByRef dblAltRefr As Double, ByRef blnValid As Boolean, ByRef blnStore As Boolean)
         Dim udtWeatherNow As WeatherNow
         Dim dblKR, dblKA, dblKOz, dblKW, dblEps, dblDecl, dblLat As Double
+        Dim objHBody As New clsHBody
 
         On Error GoTo ErrHndl
         blnValid = True
@@ -205,7 +203,7 @@ ErrHndl:
 
         ' the Sun's declination on the ecliptic from its right ascension: tan δ = sin α tan ε,
         ' with the mean obliquity of the date
-        dblEps = 23.4392911 - 0.0130041667 * (dblFix - 730120.5) / 36525
+        dblEps = objHBody.Eps(objHBody.ToJ2000(dblFix, blnValid), blnValid)
         dblDecl = Math.Atan(sinD(dblRA) * tanD(dblEps)) * RADCON
         dblLat = udtLocation.dblLatitude
         dblCosI = sinD(dblLat) * sinD(dblDecl) + cosD(dblLat) * cosD(dblDecl) * cosD(dblHA)

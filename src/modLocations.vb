@@ -126,12 +126,11 @@ ErrHndl:
     End Sub
 
     ''' <summary>
-    ''' The next field as a number from dblMin to dblMax, a whole one if blnWhole. The field keeps
-    ''' its "." and this turns it into the decimal separator that CDbl expects here.
+    ''' The next field as a number from dblMin to dblMax, a whole one if blnWhole. GetNextLine
+    ''' turns the field's "." into the decimal symbol that CDbl expects.
     ''' </summary>
     Private Function ReadNumber(ByRef intFNo As Short, ByRef strWhat As String, ByVal dblMin As Double, ByVal dblMax As Double, ByVal blnWhole As Boolean) As Double
-        Dim strField As String = GetNextLine(intFNo, "#", False)
-        strField = Replace(strField, ".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+        Dim strField As String = GetNextLine(intFNo, "#", True)
         If Not GetValue(strField, If(blnWhole, "Long", "Double"), dblMin, dblMax) Then
             Err.Raise(vbObjectError + 1, "modLocations.ReadLocations", "Invalid or missing " & strWhat & ": " & strField)
         End If
