@@ -5,8 +5,9 @@ Friend Class frmGraph
     Inherits System.Windows.Forms.Form
     ' The probability curve: the probability of seeing the body chosen on the main window against
     ' local time, across the evening or morning that clsHBody.Visibility last worked on for it,
-    ' from what Visibility saved in udtVisibilitySave. The samples are taken when the window is
-    ' shown or frmGraph_Resize is called by the program, and kept for the Paint event.
+    ' from what Visibility saved in udtVisibilitySave (worked out for the date in use when
+    ' nothing is saved). The samples are taken when the window is shown or frmGraph_Resize is
+    ' called by the program, and kept for the Paint event.
 
     Private blnHaveCurve As Boolean             ' true if the samples below can be drawn
     Private strCaption As String = ""           ' shown instead of the curve when there is none
@@ -51,8 +52,8 @@ Friend Class frmGraph
     ''' Takes intNIntegrals + 1 samples of HBProbVis for the chosen body over the span that
     ''' Visibility's saved times give: for an evening apparition from sunset to the body's set,
     ''' for a morning one from the body's rise to sunrise (for the Sun from its rise to its set).
-    ''' Without an updated saved result, or on an error, blnHaveCurve is False and strCaption
-    ''' says so.
+    ''' Without a saved result Visibility is run for the date in use; when it fails, the body
+    ''' never rises or on an error, blnHaveCurve is False and strCaption says so.
     ''' </summary>
     Private Sub CalcCurve()
         Dim objHBody As New clsHBody
@@ -64,6 +65,8 @@ Friend Class frmGraph
         Dim dblMinutes() As Double = {5, 10, 15, 20, 30, 60, 120, 180, 240, 360}
         Dim dblTick As Double
         Dim blnNeverRises, blnNeverSets, blnValid As Boolean
+        Dim dblQ, dblProbVis, dblT(5) As Double
+        Dim blnEvening, blnEasy, blnNotVisible As Boolean
 
         On Error GoTo ErrHndl
         blnHaveCurve = False
@@ -90,6 +93,13 @@ Friend Class frmGraph
         If intSlot < 0 Then Exit Sub
         Text = strTexts(intListfrmGraphDrawProbBase + intLanguage) & frmMain.TranslateHBody(strBody, True, True, False)
 
+        ' nothing saved for the date in use: work it out as the main window's First visibility does
+        If Not udtVisibilitySave(intSlot).blnUpdated Then
+            lngDay = frmDate.ToLngDate(dblDate + dblTime, blnValid)
+            If Not blnValid Then Exit Sub
+            objHBody.Visibility(strBody, lngDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, lngMoonCalcMode = 2, lngMoonCalcMode = 0, blnNeverRises)
+            If Not blnValid Then Exit Sub
+        End If
         With udtVisibilitySave(intSlot)
             If Not .blnUpdated Or .dblT Is Nothing Or .blnNeverRises Then Exit Sub
             If strBody = "Sun" Then

@@ -40,6 +40,33 @@ Public Class MoonTests
     End Sub
 
     <Fact>
+    Public Sub ProbabilityCurveAloneDrawsTheCurve()
+        ' as after Apply on the main window, whose list has the Moon chosen: nothing saved, then
+        ' Moon > Probability curve
+        Dim blnValid As Boolean
+        frmMain.Show()
+        dblDate = Fix(2026, 1, 21)
+        dblTime = 0.5
+        frmMain.InputChanged()
+        frmGraph.Hide()
+        objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 1, False)
+        Assert.True(blnValid And frmGraph.Visible)
+        ' the curve is drawn in blue
+        Dim intBlue As Integer
+        Using bmpGraph As New System.Drawing.Bitmap(frmGraph.ClientSize.Width, frmGraph.ClientSize.Height)
+            frmGraph.DrawToBitmap(bmpGraph, New System.Drawing.Rectangle(0, 0, bmpGraph.Width, bmpGraph.Height))
+            For intX As Integer = 0 To bmpGraph.Width - 1 Step 2
+                For intY As Integer = 0 To bmpGraph.Height - 1
+                    If bmpGraph.GetPixel(intX, intY).ToArgb() = System.Drawing.Color.Blue.ToArgb() Then intBlue += 1
+                Next
+            Next
+        End Using
+        frmGraph.Hide()
+        frmMain.Hide()
+        Assert.True(intBlue > 100, intBlue.ToString())
+    End Sub
+
+    <Fact>
     Public Sub ConjunctionAndFullMoonAgreeWithPublishedPhases()
         dblDate = Fix(2026, 1, 10)
         dblTime = 0.5
