@@ -292,6 +292,7 @@ Err_Renamed:
                         shtMoonPhaseAngle = shtMoonPhaseAngle + 1
                     Loop Until shtMoonPhaseAngle > 180
                     ReDim strMoonData(-1)
+                    blnMoonMagRead = True
                 End If
                 ' shtHAX is the lowest of the three table entries fed to Interp, and Interp
                 ' receives dblPhaseAngle - shtHAX as the offset. A negative index mirrors the

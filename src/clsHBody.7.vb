@@ -267,8 +267,9 @@ Partial Friend Class clsHBody
                 dblProbVis = 0
             End If
             ' If body never rises on given date or Moon photometric, cannot use ICE Ch.15 approach
+            ' unless the Moon criterion is forced
             ' Moon:
-            If (Not blnNeverRises And Not blnPhotometric And strHBody = "Moon") Then
+            If (Not blnNeverRises And (Not blnPhotometric Or blnByCriterion) And strHBody = "Moon") Then
                 ' Use ICE Ch.15. Start by using criterion approach, then modify.
                 If blnByCriterion Then
                     ' udtCriterion must be filled before Moon.Criterion reads it.

@@ -221,8 +221,8 @@ Partial Friend Class clsMoon
                     CInt(Int(dblTime)), blnWest) Or dblARCV < 0 Then
                         flag2 = False
                     ElseIf dblARCV < 1 Then
-                        ' Example: ARCV 0.005 gives dblCRAMP 0.5, shown as "P =50%".
-                        dblCRAMP = dblARCV * 100
+                        ' Between 0 and 1 the probability is q itself: 0.5 is shown as "P =50%".
+                        dblCRAMP = dblARCV
                         If dblCRAMP >= 0.01 And dblCRAMP <= 0.99 Then
                             strBestText = "P =" &
                               VB6.Format(100 * dblCRAMP, "##0") & "%"

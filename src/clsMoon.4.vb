@@ -245,7 +245,6 @@ Partial Friend Class clsMoon
                     End If
                 End If
             Loop
-            fnum += 1
             FileClose(2)
         End If
         n = fnum

@@ -88,11 +88,18 @@ Public Class MoonTests
 
     <Fact>
     Public Sub NextNewMoonAndBackToBackGiveTheirDates()
-        dblDate = Fix(2026, 1, 15)
+        ' q, the criterion value, is below 0 on 19 January and not on 20 January: from noon on the
+        ' 20th the crescent of that evening is the next new moon
+        dblDate = Fix(2026, 1, 20)
         dblTime = 0.5
-        ' the first evening after the conjunction of 18 January
-        Assert.Equal("Monday 19/01/2026", objMoon.NextNewMoonText())
-        Assert.Matches("^\w+day \d\d/\d\d/\d{4}$", objMoon.BackToBackText())
+        Assert.Equal("Tuesday 20/01/2026", objMoon.NextNewMoonText())
+        ' from the 21st, the first evening after the conjunction of 17 February (14:03 local)
+        ' whose q is not below 0: -1.7 on the 17th, 1.1 on the 18th
+        dblDate = Fix(2026, 1, 21)
+        Assert.Equal("Wednesday 18/02/2026", objMoon.NextNewMoonText())
+        ' the search for a last old crescent and a first new one a day apart runs on past the
+        ' February pair
+        Assert.Equal("Saturday 16/05/2026", objMoon.BackToBackText())
     End Sub
 
     <Fact>
@@ -127,7 +134,9 @@ Public Class MoonTests
         Dim strFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "LunaCal.Tests")
         Dim strWorking As String = Environment.CurrentDirectory
         IO.Directory.CreateDirectory(strFolder)
-        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "Sightings.txt"), IO.Path.Combine(strFolder, "Sightings.txt"), True)
+        For Each strFile As String In {"Sightings.txt", "SAAO extract.txt"}
+            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", strFile), IO.Path.Combine(strFolder, strFile), True)
+        Next
         Environment.CurrentDirectory = strFolder
         Try
             ' the dialog opens on these choices and is answered OK: the sightings file only,
@@ -142,8 +151,16 @@ Public Class MoonTests
             Assert.StartsWith("A. Observer,31.78,35.23,728,20/01/2026,2,Y,17:25,18,", strRows(1))
             Assert.EndsWith(",2.48", strRows(1))
             Assert.StartsWith("B. Observer,31.78,35.23,728,19/01/2026,2,N,17:15,,", strRows(2))
-            ' morning sightings come from Old_Sightings.txt, which is not there
+            ' the extract only: one row for each of its three sightings, and no message
             Dim intShown As Integer = intMessages
+            udtAnalyze.intDataBase = 2
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(4, strRows.Length)
+            Assert.StartsWith("ObsC,31.78,35.23,728,19/01/2026,2,N,", strRows(3))
+            Assert.Equal(intShown, intMessages)
+            ' morning sightings come from Old_Sightings.txt, which is not there
+            udtAnalyze.intDataBase = 1
             udtAnalyze.blnEvening = False
             objMoon.AnalyzeSightings()
             Assert.Equal(intShown + 1, intMessages)
