@@ -101,7 +101,7 @@ Friend Class frmGraph
             If Not blnValid Then Exit Sub
         End If
         With udtVisibilitySave(intSlot)
-            If Not .blnUpdated Or .dblT Is Nothing Or .blnNeverRises Then Exit Sub
+            If .dblT Is Nothing Or .blnNeverRises Then Exit Sub
             If strBody = "Sun" Then
                 dblStart = .dblT(4)
                 dblEnd = .dblT(5)
