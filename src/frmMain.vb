@@ -47,8 +47,9 @@ Partial Friend Class frmMain
             cboBody.Items.Add(TranslateHBody(udtStar(intStar).strName(0), True, False, False))
         Next
         cboBody.SelectedIndex = 1
-        txtDate.Text = frmDate.WriteDate(udtDate, blnValid, True, False, False, False)
-        txtTime.Text = frmDate.WriteDateTime(udtDate, udtTime, "", -1, True, True)
+        ' the boxes hold the date and time in use as the line below them shows it, rounded
+        txtDate.Text = strTime(dblDate + dblTime, "", True)
+        txtTime.Text = strTime(dblDate + dblTime, "", False, True)
         ShowInput()
     End Sub
 
