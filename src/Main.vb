@@ -692,12 +692,14 @@ Err:
         Dim dblSDX As Double = 0    ' sum of dblX
         Dim dblSXY As Double = 0  ' sum of dblX * dblY
         Dim dblSDY As Double = 0    ' sum of dblY
+        Dim dblSYY As Double = 0    ' sum of squares of dblY
         Dim i As Short
         For i = 0 To intN - 1
             DBLSS += Square(dblX(i))
             dblSDX += dblX(i)
             dblSXY += dblX(i) * dblY(i)
             dblSDY += dblY(i)
+            dblSYY += Square(dblY(i))
         Next
         ' dblD is 0 when intN < 2 or all dblX are equal. Double division then gives Infinity
         ' or NaN rather than raising an error.
@@ -710,7 +712,7 @@ Err:
         Next
         ' Divides by intN, so this is the root-mean-square residual about the fitted line.
         dblSD = Sqrt(dblSD / intN)
-        dblR2 = Square(dblSDX) / intN / DBLSS
+        dblR2 = Square(intN * dblSXY - dblSDX * dblSDY) / dblD / (intN * dblSYY - Square(dblSDY))
         dblCOV = -dblSDX / dblD
     End Sub
 
