@@ -305,7 +305,8 @@ Partial Friend Class frmLocation
             ' hours, minutes and direction.
             blnChanged = udtLocation.udtLatitude.intDegreesHours <> CShort(txtLatDeg.Text) Or udtLocation.udtLatitude.intMinutes <> CShort(txtLatMin.Text) Or udtLocation.udtLatitude.dblSeconds <> CDbl(txtLatSec.Text) Or udtLocation.udtLatitude.blnSign <> optNorth.Checked Or udtLocation.udtLongitude.intDegreesHours <> CShort(txtLongDeg.Text) Or udtLocation.udtLongitude.intMinutes <> CShort(txtLongMin.Text) Or udtLocation.udtLongitude.dblSeconds <> CDbl(txtLongSec.Text) Or udtLocation.udtLongitude.blnSign <> optEast.Checked Or udtLocation.intTZH <> CShort(txtTZH.Text) Or udtLocation.intTZM <> CShort(txtTZM.Text) Or udtLocation.blnAhead <> optAhead.Checked
         Else
-            blnChanged = udtLocation.dblLatitude <> CDbl(txtLat.Text) Or udtLocation.dblLongitude <> CDbl(txtLong.Text) Or udtLocation.dblTZ <> CDbl(txtTZ.Text)
+            ' The boxes hold magnitudes, so each value is compared with the sign its option gives.
+            blnChanged = udtLocation.dblLatitude <> CDbl(txtLat.Text) And optNorth.Checked Or -udtLocation.dblLatitude <> CDbl(txtLat.Text) And optSouth.Checked Or udtLocation.dblLongitude <> CDbl(txtLong.Text) And optEast.Checked Or -udtLocation.dblLongitude <> CDbl(txtLong.Text) And optWest.Checked Or udtLocation.dblTZ <> CDbl(txtTZ.Text) And optAhead.Checked Or -udtLocation.dblTZ <> CDbl(txtTZ.Text) And optBehind.Checked
         End If
         ' Height, the DST options, display mode, name validity and the current-language names are
         ' compared in both modes. The names are found through the index arrays for the current

@@ -55,4 +55,22 @@ Public Class LocationTests
         ' each refusal was told to the user
         Assert.True(intMessages >= intShown + 3)
     End Sub
+
+    <Fact>
+    Public Sub DialogTakesWhatTheUserChanges()
+        ' by coordinates in decimal degrees, then North switched to South alone
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.optlatlong.Checked = True
+            frmDialog.optDeg.Checked = True
+            frmDialog.cmdOK.PerformClick()
+        End Using
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.optDeg.Checked = True
+            frmDialog.optSouth.Checked = True
+            frmDialog.cmdOK.PerformClick()
+        End Using
+        Assert.Equal(-31.776, udtLocation.dblLatitude, 6)
+    End Sub
 End Class
