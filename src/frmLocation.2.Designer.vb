@@ -103,6 +103,7 @@ Partial Class frmLocation
 		'
 		Me.cboCountry.BackColor = System.Drawing.SystemColors.Window
 		Me.cboCountry.Cursor = System.Windows.Forms.Cursors.Default
+		Me.cboCountry.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 		Me.cboCountry.Font = New System.Drawing.Font("Arial", 8!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cboCountry.ForeColor = System.Drawing.SystemColors.WindowText
 		Me.cboCountry.Location = New System.Drawing.Point(89, 57)
@@ -116,6 +117,7 @@ Partial Class frmLocation
 		'
 		Me.cboCity.BackColor = System.Drawing.SystemColors.Window
 		Me.cboCity.Cursor = System.Windows.Forms.Cursors.Default
+		Me.cboCity.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 		Me.cboCity.Font = New System.Drawing.Font("Arial", 8!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cboCity.ForeColor = System.Drawing.SystemColors.WindowText
 		Me.cboCity.Location = New System.Drawing.Point(89, 87)
@@ -757,6 +759,7 @@ Partial Class frmLocation
 		'
 		Me.cboNeighborhood.BackColor = System.Drawing.SystemColors.Window
 		Me.cboNeighborhood.Cursor = System.Windows.Forms.Cursors.Default
+		Me.cboNeighborhood.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
 		Me.cboNeighborhood.Font = New System.Drawing.Font("Arial", 8!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
 		Me.cboNeighborhood.ForeColor = System.Drawing.SystemColors.WindowText
 		Me.cboNeighborhood.Location = New System.Drawing.Point(89, 117)

@@ -297,13 +297,14 @@ Partial Friend Class frmLocation
     Private Function blnChanged() As Boolean
 
         ' A box that does not hold a number cannot match the stored location, and the checks in
-        ' cmdOK_Click then report it.
+        ' cmdOK_Click then report it. The boxes are read as Double, as those checks read them, so
+        ' a number out of range is reported too.
         If Not blnBoxesNumeric() Then Return True
         ' Check to see if the fields have changed
         If optDMS.Checked = True Then
             ' Compares degrees, minutes, seconds and the sign of each coordinate, then time zone
             ' hours, minutes and direction.
-            blnChanged = udtLocation.udtLatitude.intDegreesHours <> CShort(txtLatDeg.Text) Or udtLocation.udtLatitude.intMinutes <> CShort(txtLatMin.Text) Or udtLocation.udtLatitude.dblSeconds <> CDbl(txtLatSec.Text) Or udtLocation.udtLatitude.blnSign <> optNorth.Checked Or udtLocation.udtLongitude.intDegreesHours <> CShort(txtLongDeg.Text) Or udtLocation.udtLongitude.intMinutes <> CShort(txtLongMin.Text) Or udtLocation.udtLongitude.dblSeconds <> CDbl(txtLongSec.Text) Or udtLocation.udtLongitude.blnSign <> optEast.Checked Or udtLocation.intTZH <> CShort(txtTZH.Text) Or udtLocation.intTZM <> CShort(txtTZM.Text) Or udtLocation.blnAhead <> optAhead.Checked
+            blnChanged = udtLocation.udtLatitude.intDegreesHours <> CDbl(txtLatDeg.Text) Or udtLocation.udtLatitude.intMinutes <> CDbl(txtLatMin.Text) Or udtLocation.udtLatitude.dblSeconds <> CDbl(txtLatSec.Text) Or udtLocation.udtLatitude.blnSign <> optNorth.Checked Or udtLocation.udtLongitude.intDegreesHours <> CDbl(txtLongDeg.Text) Or udtLocation.udtLongitude.intMinutes <> CDbl(txtLongMin.Text) Or udtLocation.udtLongitude.dblSeconds <> CDbl(txtLongSec.Text) Or udtLocation.udtLongitude.blnSign <> optEast.Checked Or udtLocation.intTZH <> CDbl(txtTZH.Text) Or udtLocation.intTZM <> CDbl(txtTZM.Text) Or udtLocation.blnAhead <> optAhead.Checked
         Else
             ' The boxes hold magnitudes, so each value is compared with the sign its option gives.
             blnChanged = udtLocation.dblLatitude <> CDbl(txtLat.Text) And optNorth.Checked Or -udtLocation.dblLatitude <> CDbl(txtLat.Text) And optSouth.Checked Or udtLocation.dblLongitude <> CDbl(txtLong.Text) And optEast.Checked Or -udtLocation.dblLongitude <> CDbl(txtLong.Text) And optWest.Checked Or udtLocation.dblTZ <> CDbl(txtTZ.Text) And optAhead.Checked Or -udtLocation.dblTZ <> CDbl(txtTZ.Text) And optBehind.Checked

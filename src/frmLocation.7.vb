@@ -10,13 +10,14 @@ Partial Friend Class frmLocation
         Dim shtCountryIndex, shtCityIndex, shtNeighborhoodIndex As Short
 
         ' Or does not short-circuit, so every operand in the brackets runs: all three combo boxes
-        ' must hold a selection. A box without a number differs from the default. The prompt only
+        ' must hold a selection. A box without a number differs from the default, and the boxes
+        ' are read as Double, so a number of any size can be compared. The prompt only
         ' appears when some field differs from the default; otherwise the click does nothing.
-        If Not blnBoxesNumeric() OrElse (CShort(txtLatDeg.Text) <> 31 Or CShort(txtLatMin.Text) <> 46 _
+        If Not blnBoxesNumeric() OrElse (CDbl(txtLatDeg.Text) <> 31 Or CDbl(txtLatMin.Text) <> 46 _
         Or CDbl(txtLatSec.Text) <> 33.6 Or optNorth.Checked = False _
-        Or CShort(txtLongDeg.Text) <> 35 Or CShort(txtLongMin.Text) <> 14 _
+        Or CDbl(txtLongDeg.Text) <> 35 Or CDbl(txtLongMin.Text) <> 14 _
         Or CDbl(txtLongSec.Text) <> 2.4 Or optEast.Checked = False _
-        Or CShort(txtTZH.Text) <> 2 Or CShort(txtTZM.Text) <> 0 _
+        Or CDbl(txtTZH.Text) <> 2 Or CDbl(txtTZM.Text) <> 0 _
         Or optAhead.Checked = False Or (CDbl(txtLat.Text) <> 31.776 _
         Or CDbl(txtLong.Text) <> 35.234 Or CDbl(txtTZ.Text) <> 2) _
         Or CDbl(txtHeight.Text) <> 728 Or optAuto.Checked = False _

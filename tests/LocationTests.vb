@@ -72,5 +72,35 @@ Public Class LocationTests
             frmDialog.cmdOK.PerformClick()
         End Using
         Assert.Equal(-31.776, udtLocation.dblLatitude, 6)
+        ' an empty box, or a number out of range, is told to the user, and the place is kept
+        Dim intShown As Integer = intMessages
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.txtHeight.Text = ""
+            frmDialog.cmdOK.PerformClick()
+            frmDialog.txtHeight.Text = "728"
+            frmDialog.optDMS.Checked = True
+            frmDialog.txtLatMin.Text = "46000"
+            frmDialog.cmdOK.PerformClick()
+            Assert.True(frmDialog.Visible)
+            frmDialog.cmdCancel.PerformClick()
+        End Using
+        Assert.True(intMessages >= intShown + 2)
+        Assert.Equal(728, udtLocation.dblHeight)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultButtonRestoresTheTempleMount()
+        ' from a cleared box, and from a number out of range
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.txtHeight.Text = ""
+            frmDialog.cmdDefault.PerformClick()
+            Assert.Equal("728", frmDialog.txtHeight.Text)
+            frmDialog.txtLatMin.Text = "46000"
+            frmDialog.cmdDefault.PerformClick()
+            Assert.Equal("46", frmDialog.txtLatMin.Text)
+            frmDialog.cmdCancel.PerformClick()
+        End Using
     End Sub
 End Class
