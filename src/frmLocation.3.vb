@@ -155,8 +155,10 @@ Partial Friend Class frmLocation
 				intCountry = intCountry + 1
 			End If
 		Loop 
+		' Without the country there is no history to take: the location keeps the one it has.
 		If Not blnValid Then
 			MsgBox(strTexts(306 + intLanguage))
+			Exit Sub
 		End If
 		intNTZ = udtLocationData.udtCountryState(intCountry).intNTZ
 		' ReDim without Preserve drops the old entries. The slot at index intNTZ is never filled

@@ -12,7 +12,7 @@ Partial Friend Class frmLocation
 		Dim i As Short
 		Dim strCountries(0) As String
 		Dim strSortedCountries(0) As String
-		Dim udtTZHistory() As Object
+		Dim udtTZHistory() As TimeZone
 		ReDim intCityIndex(0)
 		ReDim intCityInverseIndex(0)
 		
@@ -113,7 +113,7 @@ Partial Friend Class frmLocation
 		i = 0
 		' Compares names in the current language. When nothing matches, i ends equal to
 		' intNStatesCountries, which the next test treats as not found.
-		While udtLocationData.udtCountryState(i).strCountryState(CShort(intLanguage)) <> udtLocation.strCountryState(CShort(intLanguage)) And i < udtLocationData.intNStatesCountries
+		While i < udtLocationData.intNStatesCountries AndAlso udtLocationData.udtCountryState(i).strCountryState(CShort(intLanguage)) <> udtLocation.strCountryState(CShort(intLanguage))
 			i = i + 1
 		End While
 		

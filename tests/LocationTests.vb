@@ -52,8 +52,19 @@ Public Class LocationTests
         udtPlace.udtTZ(1).udtDSTEnd.intDate = 31
         frmLocation.CheckTZHistory("test", udtPlace.intNTZ, udtPlace.udtTZ, blnValid)
         Assert.False(blnValid)
+        ' a country that is not in the database has no zone history to take
+        udtPlace.strCountryState(0) = "Atlantis"
+        frmLocation.SetTZHistory(dblDate, blnValid, udtPlace)
+        Assert.False(blnValid)
+        ' the dialog opened on such a place starts from the first country of the database
+        udtLocation.strCountryState(0) = "Atlantis"
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            Assert.Equal("Israel", frmDialog.cboCountry.Text)
+            frmDialog.cmdCancel.PerformClick()
+        End Using
         ' each refusal was told to the user
-        Assert.True(intMessages >= intShown + 3)
+        Assert.True(intMessages >= intShown + 6)
     End Sub
 
     <Fact>
