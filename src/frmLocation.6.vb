@@ -16,10 +16,11 @@ Partial Friend Class frmLocation
         ' again when the form is shown, so the layout is applied then.
         If Visible = False Then Exit Sub
         '''''''''''''''''calculate a font size based on form size
-        If ClientSize.Width < 0.603 * ClientSize.Height Then
-            ' When the client area is narrower than 0.603 of its height, the scale comes from the
-            ' width; otherwise it comes from the height. For example, 544 by 1050 gives 544 / 272
-            ' = 2, so the font is 16 pt, and 600 by 525 gives 525 / 525 = 1, so the font is 8 pt.
+        If ClientSize.Width < 272 / 525 * ClientSize.Height Then
+            ' When the client area is narrower than the design's 272 / 525 of its height, the scale
+            ' comes from the width; otherwise it comes from the height, so the whole design fits.
+            ' For example, 500 by 1050 gives 500 / 272 = 1.84, so the font is 14.7 pt, and 600 by
+            ' 525 gives 525 / 525 = 1, so the font is 8 pt.
             FontSize = ClientSize.Width / 272
         Else : FontSize = ClientSize.Height / 525
         End If

@@ -114,4 +114,15 @@ Public Class LocationTests
             frmDialog.cmdCancel.PerformClick()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DialogFitsItsWindow()
+        ' a window a little wider than the design's shape keeps its buttons inside
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.ClientSize = New Drawing.Size(300, 525)
+            Assert.True(frmDialog.cmdOK.Bottom <= frmDialog.ClientSize.Height)
+            frmDialog.cmdCancel.PerformClick()
+        End Using
+    End Sub
 End Class
