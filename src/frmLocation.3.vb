@@ -130,10 +130,12 @@ Partial Friend Class frmLocation
 	
 	Private Sub cboCity_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboCity.SelectedIndexChanged
 		' The flag blocks re-entry: ChangeCity sets cboCity.SelectedIndex, which raises this event
-		' again. It must be restored afterwards, or all three combo handlers stop reacting.
+		' again. It must be restored afterwards, or all three combo handlers stop reacting. The
+		' position boxes then take the city's first neighbourhood, as a country change does.
 		If blnAllowChange Then
 			blnAllowChange = False
 			ChangeCity("", CShort(intCountryIndex(cboCountry.SelectedIndex)), CShort(intCityIndex(cboCity.SelectedIndex)), 0, False)
+			ChangePosition()
 			blnAllowChange = True
 		End If
 	End Sub

@@ -35,6 +35,16 @@ Public Class LocationTests
         frmWeather.GetWeatherNow(Fix(2026, 7, 20) + 0.5, udtJuly, blnValid)
         frmWeather.GetWeatherNow(Fix(2027, 1, 20) + 0.5, udtJanuary, blnValid)
         Assert.True(udtJuly.dblTemperature > udtJanuary.dblTemperature + 5)
+        ' in the dialog, by name: another city of the country brings its own position
+        Using frmDialog As New frmLocation
+            frmDialog.Show()
+            frmDialog.optName.Checked = True
+            frmDialog.cboCountry.SelectedIndex = frmDialog.cboCountry.FindStringExact("United Kingdom")
+            frmDialog.cboCity.SelectedIndex = frmDialog.cboCity.FindStringExact("London")
+            frmDialog.cmdOK.PerformClick()
+        End Using
+        Assert.Equal("Greenwich", udtLocation.strNeighborhood(0))
+        Assert.Equal(51.4779, udtLocation.dblLatitude, 4)
     End Sub
 
     <Fact>
