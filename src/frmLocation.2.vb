@@ -189,9 +189,11 @@ ErrHndl:
 				Err.Raise(vbObjectError + 1, strSubroutine, "Invalid end date of zone in time zone history " & intI & ": " & udtTZ(intI).dblLast)
 			End If
 			' The changeover rules are checked only for entries that use daylight saving.
+			' CheckDSTChangeover tells its own failure, so the check stops after it.
 			If udtTZ(intI).blnDST Then
 				CheckDSTChangeover(strSubroutine, udtTZ(intI).udtDSTStart, intI, False, blnValid)
-				CheckDSTChangeover(strSubroutine, udtTZ(intI).udtDSTEnd, intI, True, blnValid)
+				If blnValid Then CheckDSTChangeover(strSubroutine, udtTZ(intI).udtDSTEnd, intI, True, blnValid)
+				If Not blnValid Then Exit Sub
 				If udtTZ(intI).udtDSTEnd.enmDateType <> DateType.gregorian And udtTZ(intI).udtDSTEnd.enmDateType <> DateType.Hebrew Then
 					Err.Raise(vbObjectError + 1, strSubroutine, "Invalid end date type in time zone history " & intI & ": " & udtTZ(intI).udtDSTEnd.enmDateType)
 				End If

@@ -47,7 +47,8 @@ Partial Friend Class frmLocation
 			For intCity = 0 To udtLocationData.udtCountryState(intCountryIndex(cboCountry.SelectedIndex)).intNCities - 1
 				cboCity.Items.Add(strCitiesSorted(intCity))
 			Next intCity
-			cboCity.SelectedIndex = intCityIndex(0)
+			' The alphabetically first city is the first in the sorted list.
+			cboCity.SelectedIndex = 0
 			cboCity.Text = udtLocationData.udtCountryState(intCountry).udtCity(intCityIndex(0)).strCity(intLanguage)
 			
 			If blnZeroCity Then
