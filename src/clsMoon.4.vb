@@ -126,7 +126,8 @@ Partial Friend Class clsMoon
 
                 Input(2, datestr)
 
-                If Not EOF(2) Then
+                ' The last line is the closing line, unless it is a sighting that ends the file.
+                If Not EOF(2) Or IsNumeric(Left(datestr, 4)) Then
                     ' Column 57 is a space for evening entries and "(" for morning ones, and only
                     ' entries of the chosen kind are converted.
                     If (udtAnalyze.blnEvening And Mid(datestr, 57, 1) = " ") Or (Not udtAnalyze.blnEvening And Mid(datestr, 57, 1) = "(") Then
@@ -148,12 +149,12 @@ Partial Friend Class clsMoon
                         strcMoonExtract(fnum * 24 + 1) = "N"
                         strcMoonExtract(fnum * 24 + 2) = ""
                         k = 25
-                        Do While Mid(datestr, k, 1) = " " Or Mid(datestr, k, 1) = ")" Or Mid(datestr, k, 1) = "l"
+                        Do While k < 32 And (Mid(datestr, k, 1) = " " Or Mid(datestr, k, 1) = ")" Or Mid(datestr, k, 1) = "l")
                             k += 1
                         Loop
                         strcMoonExtract(fnum * 24 + 3) = Mid(datestr, k, 32 - k) 'Observatory
                         k = 33
-                        Do While Mid(datestr, k, 1) = " "
+                        Do While k < 40 And Mid(datestr, k, 1) = " "
                             k += 1
                         Loop
                         strcMoonExtract(fnum * 24 + 4) = Mid(datestr, k, 40 - k)   'Observer Name
@@ -297,8 +298,8 @@ Partial Friend Class clsMoon
                 blnHit = (strcMoonExtract(idx + 10) = "Y" And strcMoonExtract(idx + 16) <> "" And strcMoonExtract(idx + 17) = "Y" And strcMoonExtract(idx + 18) = "N" And strcMoonExtract(idx + 19) = "N")
                 blnHit2 = (strcMoonExtract(idx + 10) = "Y" And strcMoonExtract(idx + 11) <> "" And strcMoonExtract(idx + 12) = "Y" And strcMoonExtract(idx + 13) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N")
                 blnHit3 = (strcMoonExtract(idx + 10) = "Y" And (strcMoonExtract(idx + 13) = "N" Or strcMoonExtract(idx + 18) = "N"))
-                blnEasy = ((strcMoonExtract(idx + 10) = "N" Or strcMoonExtract(idx + 11) = "O") And ((strcMoonExtract(idx + 12) = "Y" And strcMoonExtract(idx + 13) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N") Or (strcMoonExtract(idx + 12) = "Y" And strcMoonExtract(idx + 13) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N")))
-                blnHard1 = (strcMoonExtract(idx + 10) = "O" And ((strcMoonExtract(idx + 11) = "Y" And strcMoonExtract(idx + 12) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N") Or (strcMoonExtract(idx + 17) = "Y" And strcMoonExtract(idx + 18) = "N" And strcMoonExtract(idx + 19) = "N")))
+                blnEasy = ((strcMoonExtract(idx + 10) = "N" Or strcMoonExtract(idx + 10) = "O") And ((strcMoonExtract(idx + 12) = "Y" And strcMoonExtract(idx + 13) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N") Or (strcMoonExtract(idx + 17) = "Y" And strcMoonExtract(idx + 18) = "N" And strcMoonExtract(idx + 19) = "N")))
+                blnHard1 = (strcMoonExtract(idx + 10) = "O" And ((strcMoonExtract(idx + 12) = "Y" And strcMoonExtract(idx + 13) = "N" And strcMoonExtract(idx + 14) = "N" And strcMoonExtract(idx + 15) = "N") Or (strcMoonExtract(idx + 17) = "Y" And strcMoonExtract(idx + 18) = "N" And strcMoonExtract(idx + 19) = "N")))
             End If
 
             Select Case udtAnalyze.intApparition
@@ -447,9 +448,9 @@ Partial Friend Class clsMoon
                             ' position at the first sighting.
                             If Not blnHit Then Call objHBody.TrueHBody("Moon", dblDate + dblTime, udtHBody, blnLeapYear)
                         End If
-                        ' For unsuccessful records, the Moon position is taken at the instant
-                        ' Visibility returns in udtResultSave(2).
-                        If blnLeapYear And blnEasy Then
+                        ' For records without a sighting time, the Moon position is taken at the
+                        ' instant Visibility returns in udtResultSave(2).
+                        If blnLeapYear And Not (blnHit Or blnHit2) Then
                             udtVisibilitySave(1).blnUpdated = False
                             Call objHBody.Visibility("Moon", dblDate + 0.5 - udtLocation.dblLongitude / 360, udtAnalyze.blnEvening, dblSemiDiameter, udtResultSave, blnFirst, blnHit6, dblProbVision, blnLeapYear, True, True, False, False, False)
                             Call objHBody.TrueHBody("Moon", udtResultSave(2), udtHBody, blnLeapYear)
@@ -461,6 +462,8 @@ Partial Friend Class clsMoon
                                 PrintLine(2, strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(udtHBody.Phase) & ", " & CStr(dblProbVision) & ", , " & "Y")
                             ElseIf blnHit2 Then
                                 PrintLine(2, strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(udtHBody.Phase) & ", , " & CStr(dblProbVision2) & ", " & "Y")
+                            ElseIf blnHit3 Then
+                                PrintLine(2, strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(udtHBody.Phase) & ", " & CStr(dblProbVision) & ", , " & "Y")
                             Else
                                 PrintLine(2, strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(udtHBody.Phase) & ", " & CStr(dblProbVision) & ", , " & "N")
                             End If

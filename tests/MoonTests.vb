@@ -137,6 +137,7 @@ Public Class MoonTests
         For Each strFile As String In {"Sightings.txt", "SAAO extract.txt"}
             IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", strFile), IO.Path.Combine(strFolder, strFile), True)
         Next
+        IO.File.Delete(IO.Path.Combine(strFolder, "Old_Sightings.txt"))
         Environment.CurrentDirectory = strFolder
         Try
             ' the dialog opens on these choices and is answered OK: the sightings file only,
@@ -164,6 +165,51 @@ Public Class MoonTests
             udtAnalyze.blnEvening = False
             objMoon.AnalyzeSightings()
             Assert.Equal(intShown + 1, intMessages)
+            ' with it, from both files: the unsuccessful ones are D. Observer, whose flags follow
+            ' its time in field 16, and the extract's ObsD, graded C (optional); ObsD alone is
+            ' optional
+            IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "Old_Sightings.txt"), "Old_Sightings.txt")
+            udtAnalyze.intDataBase = 0
+            udtAnalyze.intApparition = 6
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(3, strRows.Length)
+            Assert.StartsWith("D. Observer,31.78,35.23,728,17/01/2026,2,N,,,05:50,", strRows(1))
+            Assert.StartsWith("ObsD,31.78,35.23,728,17/01/2026,2,O,", strRows(2))
+            udtAnalyze.intApparition = 7
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(2, strRows.Length)
+            Assert.StartsWith("ObsD,", strRows(1))
+            ' by country, the successful sightings of the extract: ObsA's phase and probability,
+            ' seen
+            udtAnalyze.intDataBase = 2
+            udtAnalyze.blnEvening = True
+            udtAnalyze.intApparition = 5
+            udtAnalyze.intCriterion = 1
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(2, strRows.Length)
+            Assert.Matches("^ObsA, 20/01/2026, 0\.0[23]\d*, (0\.9\d*|1), , Y$", strRows(1))
+            ' an extract whose last sighting ends the file, with no closing line, and ones whose
+            ' ObsB has columns 33 to 40 or 25 to 32 blank: the other sightings are all written
+            udtAnalyze.intApparition = 10
+            udtAnalyze.intCriterion = 0
+            Dim strExtract() As String = IO.File.ReadAllLines("SAAO extract.txt")
+            IO.File.WriteAllText("SAAO extract.txt", String.Join(vbLf, strExtract.Take(strExtract.Length - 1)))
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Equal(4, strRows.Length)
+            Assert.StartsWith("ObsC,", strRows(3))
+            For Each intColumn As Integer In {33, 25}
+                Dim strBlanked() As String = CType(strExtract.Clone(), String())
+                strBlanked(4) = Left(strBlanked(4), intColumn - 1) & Space(8) & Mid(strBlanked(4), intColumn + 8)
+                IO.File.WriteAllLines("SAAO extract.txt", strBlanked)
+                objMoon.AnalyzeSightings()
+                strRows = IO.File.ReadAllLines("Output.txt")
+                Assert.StartsWith("ObsA,", strRows(1))
+                Assert.StartsWith("ObsC,", strRows.Last())
+            Next
         Finally
             Environment.CurrentDirectory = strWorking
         End Try
