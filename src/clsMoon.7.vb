@@ -283,7 +283,7 @@ L0:     If Err.Number = vbObjectError + 1 Then
                     dblA(1) = dblWorldInt(intIndex + 1)
                     dblA(2) = dblWorldInt(intIndex + 2)
                 End If
-                dblSemiDiaMoon = Interp(dblA, dblDiffDeg / 5 - intIndex, 3, False)
+                dblSemiDiaMoon = Interp(dblA, Math.Abs(dblDiffDeg) / 5 - intIndex, 3, False)
             Else
                 ' From 60° on, the last table value 4.1 is used without interpolation.
                 dblSemiDiaMoon = 4.1

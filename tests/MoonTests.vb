@@ -112,6 +112,16 @@ Public Class MoonTests
         Assert.Matches("Criterion value q: 2\.\d", strText)
         dblDate = Fix(2026, 1, 19)
         Assert.Matches("Criterion value q: -0\.\d", objMoon.CriterionText())
+        ' the test by the Moon's altitude above the Sun against their azimuth difference, at Cape
+        ' Town, where at sunset on 21 January the Moon stands 21.8° above the Sun and 27° of
+        ' azimuth north of it: the table gives 4.9° at 27°
+        Dim blnValid As Boolean
+        frmLocation.GetPositionFromName("South Africa", "Cape Town", "City Centre", blnValid, udtLocation, True)
+        frmLocation.EvaluateLoc(udtLocation)
+        frmWeather.WeatherFromLocation(udtLocation)
+        udtCriterion.intType = 4
+        dblDate = Fix(2026, 1, 21)
+        Assert.EndsWith("q: 3.4", objMoon.CriterionText())
     End Sub
 
     <Fact>
