@@ -263,7 +263,7 @@ Partial Friend Class clsMoon
                 End If
 
                 ' Jupiter.
-                If strBody = "Moon" And udtGraph.blnJupiter Then
+                If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnJupiter Then
                     ConstellationRS.TrueHBody("Jupiter", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
                     dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr

@@ -31,6 +31,11 @@ Public Class MoonTests
         Assert.Contains("very easy to see", strReport)
         Assert.Equal(strReport & vbCrLf, IO.File.ReadAllText("Output.txt"))
         Assert.True(frmGraph.Visible)
+        ' with Jupiter shown and the Moon named in Hebrew: where the Moon stands from Jupiter
+        udtGraph.blnJupiter = True
+        strReport = objMoon.FirstVisible(strTexts(867), dblDate + dblTime, False, True, blnValid, 0, False)
+        udtGraph.blnJupiter = False
+        Assert.Matches("Jupiter: at [^\r\n]*the Moon will be [^\r\n]*\(144°\) to the right and [^\r\n]*\(68°\) higher\.", strReport)
         ' the probability curve and the scan of moon sets over the same evening
         objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 1, False)
         Assert.True(blnValid And frmGraph.Visible)
