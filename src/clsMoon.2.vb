@@ -445,7 +445,7 @@ BLErrorHandler:
         ' there. Values at or below -1 from rounding are mapped to 180 rather than passed to
         ' acosD.
         If dblARCL > 0.999995 Then
-            dblARCL = Math.Sqrt(Square(dblDAZ) * cosD((udtSun.AltGeo + udtMoon.AltGeo) / 2) + Square(dblARCL))
+            dblARCL = Math.Sqrt(Square(dblDAZ) * cosD((udtSun.AltGeo + udtMoon.AltGeo) / 2) + Square(dblARCV))
         ElseIf dblARCL <= -1 Then
             dblARCL = 180
         Else

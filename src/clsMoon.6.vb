@@ -156,6 +156,9 @@ Partial Friend Class clsMoon
                 ' This overwrites any intMoonUp set in the intWhen step above.
                 intMoonUp = IsUp(blnUp, blnDown)
                 objHBody.RiseSet("Sun", lngFix, blnEvening, dblSS, False, blnUp, blnDown, blnValid, 0.0#, False, 0.0#)
+                If Not blnValid Then
+                    Exit Sub
+                End If
                 ' The 0.05 day (72 minute) margin tolerates small ordering differences. Only a
                 ' sunset more than 72 minutes after moonset moves to the previous day's sunset,
                 ' and only a moonrise more than 72 minutes after sunrise moves to the next day's
@@ -390,7 +393,7 @@ Partial Friend Class clsMoon
                                 Exit Sub
                             End If
                         Else
-                            dblBrightness = (dblSunRise - FindPhase(dblDate + dblTime, 0.0#, True, blnValid)) * 24.0#
+                            dblBrightness = (dblSunRise - FindPhase(dblSunRise, 0.0#, True, blnValid)) * 24.0#
                             If Not blnValid Then
                                 Exit Sub
                             End If
