@@ -220,6 +220,8 @@ Partial Friend Class clsMoon
                         End If
                     End If
                     dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
+                    If dblDif > 180 Then dblDif -= 360
+                    If dblDif < -180 Then dblDif += 360
                     arrstrAzimuth(2) = strAngleHalfDeg(dblDif)
                     arrstrAngle(2) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(2) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -250,6 +252,7 @@ Partial Friend Class clsMoon
                     End If
                     dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
                     If dblDif > 180 Then dblDif -= 360
+                    If dblDif < -180 Then dblDif += 360
                     arrstrAzimuth(3) = strAngleHalfDeg(dblDif)
                     arrstrAngle(3) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(3) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -280,6 +283,7 @@ Partial Friend Class clsMoon
                     End If
                     dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
                     If dblDif > 180 Then dblDif -= 360
+                    If dblDif < -180 Then dblDif += 360
                     arrstrAzimuth(5) = strAngleHalfDeg(dblDif)
                     arrstrAngle(5) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(5) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -383,10 +387,16 @@ Partial Friend Class clsMoon
                         ' 100000 people and no witnesses that is 1/5.6 = 0.18. The k for women is
                         ' twice the other one.
                         dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000046 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
-                        If Not blnValid Then Return strMessage
+                        If Not blnValid Then
+                            udtObserver.blnOverall = blnOldOverall
+                            Return strMessage
+                        End If
                     Else
                         dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000023 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
-                        If Not blnValid Then Return strMessage
+                        If Not blnValid Then
+                            udtObserver.blnOverall = blnOldOverall
+                            Return strMessage
+                        End If
                     End If
                     udtObserver.blnOverall = blnOldOverall
                     If dblProbNaked >= 0.01 And dblProbNaked <= 0.99 Then
@@ -626,7 +636,7 @@ Partial Friend Class clsMoon
                         If blnRise Then
                             strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1080 + intLanguage) & arrstrAngleInFingers(1) & " (" & arrstrAltitude(1) & strTexts(1082 + intLanguage) & vbNewLine & vbNewLine
                         Else
-                            strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1080 + intLanguage) & arrstrAngleInFingers(1) & " (" & arrstrAltitude(1) & strTexts(1082 + intLanguage) & vbNewLine & vbNewLine
+                            strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1086 + intLanguage) & arrstrAngleInFingers(1) & " (" & arrstrAltitude(1) & strTexts(1082 + intLanguage) & vbNewLine & vbNewLine
                         End If
                         If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" Then
                             If udtGraph.blnMercury Then
