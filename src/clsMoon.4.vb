@@ -449,10 +449,12 @@ Partial Friend Class clsMoon
                             If Not blnHit Then Call objHBody.TrueHBody("Moon", dblDate + dblTime, udtHBody, blnLeapYear)
                         End If
                         ' For records without a sighting time, the Moon position is taken at the
-                        ' instant Visibility returns in udtResultSave(2).
+                        ' instant Visibility returns in udtResultSave(2). Visibility sets its third
+                        ' argument to the apparition it finds, so it gets a copy of the choice of
+                        ' evening or morning.
                         If blnLeapYear And Not (blnHit Or blnHit2) Then
                             udtVisibilitySave(1).blnUpdated = False
-                            Call objHBody.Visibility("Moon", dblDate + 0.5 - udtLocation.dblLongitude / 360, udtAnalyze.blnEvening, dblSemiDiameter, udtResultSave, blnFirst, blnHit6, dblProbVision, blnLeapYear, True, True, False, False, False)
+                            Call objHBody.Visibility("Moon", dblDate + 0.5 - udtLocation.dblLongitude / 360, (udtAnalyze.blnEvening), dblSemiDiameter, udtResultSave, blnFirst, blnHit6, dblProbVision, blnLeapYear, True, True, False, False, False)
                             Call objHBody.TrueHBody("Moon", udtResultSave(2), udtHBody, blnLeapYear)
                         End If
                         If blnLeapYear Then

@@ -206,6 +206,15 @@ Public Class MoonTests
             strRows = IO.File.ReadAllLines("Output.txt")
             Assert.Equal(2, strRows.Length)
             Assert.Matches("^ObsA, 20/01/2026, 0\.0[23]\d*, (0\.9\d*|1), , Y$", strRows(1))
+            ' and from the sightings file after a search on the evening of 18 January, before the
+            ' conjunction: A. Observer's sighting is still taken as an evening one, at 17:25
+            IO.File.WriteAllText("Sightings.txt", """C. Observer"",N,,Israel,Jerusalem,Temple Mount,,18/01/2026,2,Y,N,17:00,Y,N,N,,,,,,1,,," & vbCrLf & IO.File.ReadAllText("Sightings.txt"))
+            udtAnalyze.intDataBase = 1
+            udtAnalyze.intApparition = 10
+            objMoon.AnalyzeSightings()
+            strRows = IO.File.ReadAllLines("Output.txt")
+            Assert.Matches("^A\. Observer, 20/01/2026, 0\.0307\d*, 1, , Y$", strRows(2))
+            udtAnalyze.intDataBase = 2
             ' an extract whose last sighting ends the file, with no closing line, and ones whose
             ' ObsB has columns 33 to 40 or 25 to 32 blank: the other sightings are all written
             udtAnalyze.intApparition = 10
