@@ -78,8 +78,8 @@ Partial Friend Class clsHBody
 		
 		intDayShift = 0
 		' Moves the estimate back one day when it lies further past dblEndDay than the moved value
-		' would lie before dblBeginDay. intDayShift goes with it, so RiseSet2 still evaluates
-		' position, LST and weather at dblFix - intDayShift, the unshifted moment.
+		' would lie before dblBeginDay. intDayShift counts the move; RiseSet2 takes position, LST
+		' and weather at the moved estimate itself, so the event found is that day's.
 		If dblRiseSetTime > dblEndDay And dblRiseSetTime - dblEndDay > dblBeginDay - dblRiseSetTime + 1 Then
 			dblRiseSetTime = dblRiseSetTime - 1
 			intDayShift = -1
@@ -186,7 +186,7 @@ errHandler:
 		'If the object never rises or never sets on the day ("circumpolar") blnNeverRises or blnNeverSets
 		'are set an rise or set time returns closest approach.
 		'Accounts for object's changing RA and declination over course of day.
-		'Differs from RiseSet by maintaining separate day for each HB position
+		'Differs from RiseSet by taking the HB position at each estimate
 		
 		On Error GoTo errHandler
 		
@@ -209,14 +209,14 @@ errHandler:
 			VB.Information.Err.Raise(vbObjectError + 1, "cHBody.RiseSet", "Object name not found: " & strHBody)
 		End If
 		
-		' All positions here are taken at dblFix - intDayShift, while the answer is built on
-		' dblFix.
-		dblLSTFix = clsLST.FixToLST(dblFix - intDayShift, False, blnValid) 'establishing LST for fix time on fix's day - which is below fix time, not necessarily this day
+		' Position, LST and weather are taken at dblFix, the moment the answer is built on, also
+		' when RiseSet has moved the estimate a day (intDayShift).
+		dblLSTFix = clsLST.FixToLST(dblFix, False, blnValid) 'establishing LST for fix time
 		
-		clsHBody.TrueHBody(frmMain.TranslateHBody(strHBody, False, False, False), dblFix - intDayShift, locHB, blnValid)
+		clsHBody.TrueHBody(frmMain.TranslateHBody(strHBody, False, False, False), dblFix, locHB, blnValid)
 		If Not blnValid Then Exit Function
 		
-		frmWeather.GetWeatherNow(dblFix - intDayShift, udtWeatherNow, blnValid)
+		frmWeather.GetWeatherNow(dblFix, udtWeatherNow, blnValid)
 		If Not blnValid Then Exit Function
 		
 		'Evaluate cos(H) for body, where H is body's hour angle in effect

@@ -53,6 +53,25 @@ Public Class SkyTests
     End Sub
 
     <Fact>
+    Public Sub ASetNearMidnightIsOneThatHappens()
+        ' Jerusalem: the Moon sets about midnight after 24 March 2026 and Sirius about midnight
+        ' before 21 March 2026, where the search moves its estimate a day
+        Dim blnValid, blnNeverRises, blnNeverSets, blnRefrValid As Boolean
+        Dim dblSet As Double
+        Dim udtBody As HBody
+        Dim udtWeatherNow As WeatherNow
+        PlaceAt(31.776, 35.234, 0, 2)
+        For Each strBody As String In {"Moon", "Sirius"}
+            objHBody.RiseSet(strBody, If(strBody = "Moon", Fix(2026, 3, 24), Fix(2026, 3, 21)), True, dblSet, True, blnNeverRises, blnNeverSets, blnValid)
+            Assert.True(blnValid)
+            ' then the upper limb, lifted by refraction, is on the horizon
+            objHBody.TrueHBody(strBody, dblSet, udtBody, blnValid)
+            frmWeather.GetWeatherNow(dblSet, udtWeatherNow, blnValid)
+            Assert.InRange(udtBody.AltTopo + udtBody.Radius + objHBody.Refract(0, False, udtWeatherNow, blnRefrValid, blnValid), -0.05, 0.05)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AStarThatNeverSetsSaysSo()
         ' Deneb, declination +45°, at latitude 51.5° N
         Dim blnValid As Boolean
