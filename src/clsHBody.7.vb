@@ -171,7 +171,6 @@ Partial Friend Class clsHBody
             blnNeverRises = udtVisibilitySave(shtHBody).blnNeverRises
             blnNeverSets = udtVisibilitySave(shtHBody).blnNeverSets
         Else
-            udtVisibilitySave(shtHBody).blnUpdated = True
             blnChangedInput = False
 
             ' Find dusk meridian crossing time and height (the 'dusk event')
@@ -668,6 +667,8 @@ Partial Friend Class clsHBody
             udtVisibilitySave(shtHBody).blnPhotometric = blnPhotometric
             udtVisibilitySave(shtHBody).blnNeverRises = blnNeverRises
             udtVisibilitySave(shtHBody).blnNeverSets = blnNeverSets
+            ' marked updated only now, so a calculation that stopped early is not reused
+            udtVisibilitySave(shtHBody).blnUpdated = True
         End If
 
         Exit Sub
