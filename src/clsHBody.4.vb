@@ -221,7 +221,7 @@ Err_Renamed:
                 If dblDiff > 0 Then 'Eclipse is total
                     dblFracVisible = 0.00000001
                 ElseIf dblDiff < 0 Then
-                    dblFracVisible = Square((udtHBody.Radius - udtMoon.Radius) / udtHBody.Radius)
+                    dblFracVisible = 1 - Square(udtMoon.Radius / udtHBody.Radius)
                     If dblFracVisible < 0.00000001 Then dblFracVisible = 0.00000001
                 Else
                     If dblDark > 0 Then

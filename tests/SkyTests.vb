@@ -175,6 +175,20 @@ Public Class SkyTests
     End Sub
 
     <Fact>
+    Public Sub TheSunDimsByTheShareOfItsDiscTheMoonCovers()
+        ' the annular eclipse of 15 January 2010 from Male, Maldives: at 7:28 UT the Moon's disc
+        ' (radius 0.2492 degrees) lies inside the Sun's (0.2710), so 1 - (0.2492 / 0.2710)^2 =
+        ' 15.4% of the Sun shows, 2.03 magnitudes fainter than the uncovered Sun's -26.77
+        Dim blnValid As Boolean
+        Dim udtSun As HBody
+        PlaceAt(4.17, 73.51, 0, 5)
+        Dim dblFix As Double = Fix(2010, 1, 15) + 7.4667 / 24
+        objHBody.TrueHBody("Sun", dblFix, udtSun, blnValid)
+        Assert.InRange(objHBody.Magnitude("Sun", udtSun, dblFix, blnValid), -26.77 + 2.03 - 0.05, -26.77 + 2.03 + 0.05)
+        Assert.True(blnValid)
+    End Sub
+
+    <Fact>
     Public Sub TheMoonsMagnitudeComesFromTheMoonMagTable()
         ' near full moon (2026 March 3) and near first quarter (2026 March 25)
         Dim blnValid As Boolean
