@@ -227,9 +227,9 @@ Err_Renamed:
                     If dblDark > 0 Then
                         'Find the dblAngle of each segment covered by the Moon.
                         dblAngleEarth = 2 * acosD((Square(udtHBody.Radius) + Square(udtMoon.ElongationTopo) - _
-                         Square(udtMoon.Radius)) / 2 / udtHBody.Radius) / 57.2957795130823
+                         Square(udtMoon.Radius)) / 2 / udtHBody.Radius / udtMoon.ElongationTopo) / 57.2957795130823
                         dblAngleMoon = 2 * acosD((Square(udtMoon.Radius) + Square(udtMoon.ElongationTopo) - _
-                         Square(udtHBody.Radius)) / 2 / udtMoon.Radius) / 57.2957795130823
+                         Square(udtHBody.Radius)) / 2 / udtMoon.Radius / udtMoon.ElongationTopo) / 57.2957795130823
                         dblFracVisible = 1 - _
                          (Square(udtHBody.Radius) * (dblAngleEarth - Math.Sin(dblAngleEarth)) + _
                          Square(udtMoon.Radius) * (dblAngleMoon - Math.Sin(dblAngleMoon))) / _

@@ -178,13 +178,18 @@ Public Class SkyTests
     Public Sub TheSunDimsByTheShareOfItsDiscTheMoonCovers()
         ' the annular eclipse of 15 January 2010 from Male, Maldives: at 7:28 UT the Moon's disc
         ' (radius 0.2492 degrees) lies inside the Sun's (0.2710), so 1 - (0.2492 / 0.2710)^2 =
-        ' 15.4% of the Sun shows, 2.03 magnitudes fainter than the uncovered Sun's -26.77
+        ' 15.4% of the Sun shows, 2.03 magnitudes fainter than the uncovered Sun's -26.77; at 6:30
+        ' UT the centres are 0.2353 degrees apart and the discs overlap in a lens that leaves
+        ' 59.2% showing, 0.57 magnitudes fainter
         Dim blnValid As Boolean
         Dim udtSun As HBody
         PlaceAt(4.17, 73.51, 0, 5)
         Dim dblFix As Double = Fix(2010, 1, 15) + 7.4667 / 24
         objHBody.TrueHBody("Sun", dblFix, udtSun, blnValid)
         Assert.InRange(objHBody.Magnitude("Sun", udtSun, dblFix, blnValid), -26.77 + 2.03 - 0.05, -26.77 + 2.03 + 0.05)
+        dblFix = Fix(2010, 1, 15) + 6.5 / 24
+        objHBody.TrueHBody("Sun", dblFix, udtSun, blnValid)
+        Assert.InRange(objHBody.Magnitude("Sun", udtSun, dblFix, blnValid), -26.77 + 0.57 - 0.05, -26.77 + 0.57 + 0.05)
         Assert.True(blnValid)
     End Sub
 
