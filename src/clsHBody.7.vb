@@ -209,7 +209,7 @@ Partial Friend Class clsHBody
                     Exit Sub
                 End If
                 If (dblT2 - dblT0) > 1.8 Then
-                    RiseSet(strHBody, lngFix + shtSunH, True, dblT0, True, blnNeverRises, blnNeverSets, _
+                    RiseSet(strHBody, lngFix + shtSunH, True, dblT2, True, blnNeverRises, blnNeverSets, _
                             blnValid, 0, True, 0)
                     If Not blnValid Then
                         Exit Sub

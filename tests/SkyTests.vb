@@ -90,6 +90,24 @@ Public Class SkyTests
     End Sub
 
     <Fact>
+    Public Sub TheMoonsWatchRunsFromItsRiseToItsSet()
+        ' at 70 degrees north on 16 May 2026 the Moon's rise is taken a day earlier for an
+        ' evening apparition and its set is still two days on, so the set is taken on the rise's
+        ' day: dusk (slot 4) is a rise and dawn (slot 5) the set that follows within the day
+        Dim blnEvening, blnEasy, blnNotVisible, blnValid As Boolean
+        Dim dblQ, dblProbVis As Double
+        Dim dblT(5) As Double
+        Dim udtBefore, udtAfter As HBody
+        PlaceAt(70, 35.234, 0, 2)
+        objHBody.Visibility("Moon", Fix(2026, 5, 16), blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, False, True)
+        Assert.True(blnValid)
+        Assert.InRange(dblT(5) - dblT(4), 0, 1)
+        objHBody.TrueHBody("Moon", dblT(4) - 0.01, udtBefore, blnValid)
+        objHBody.TrueHBody("Moon", dblT(4) + 0.01, udtAfter, blnValid)
+        Assert.True(udtAfter.AltTopo > udtBefore.AltTopo)
+    End Sub
+
+    <Fact>
     Public Sub AStarThatNeverSetsSaysSo()
         ' Deneb, declination +45°, at latitude 51.5° N
         Dim blnValid As Boolean
