@@ -504,7 +504,7 @@ errHandler:
 
             '*** (below) Look for cases of wrong midnight transit...
 
-            dblMeridianTime = dblMeridianTime - (dblMeridRoughHBody - dblFlatRoughHBody) / 360
+            dblMeridianTime = dblMeridianTime - (dblMeridRoughHBody - dblFlatRoughHBody) / 360 + 1
             If dblMeridianTime < dblFirstLastDayMeridian Then
             End If
 			

@@ -108,6 +108,21 @@ Public Class SkyTests
     End Sub
 
     <Fact>
+    Public Sub TheMoonTransitsWhereItsHourAngleIsNought()
+        ' Jerusalem, 3 January 2026: the first estimate of the Moon's transit lies more than half a
+        ' day before noon, so the transit a day later is worked out too and the nearer one kept
+        Dim blnValid As Boolean
+        Dim dblTransit As Double
+        Dim udtMoon As HBody
+        Dim objLST As New clsLST
+        PlaceAt(31.776, 35.234, 0, 2)
+        objHBody.Meridian("Moon", Fix(2026, 1, 3), 0, dblTransit, blnValid, 0)
+        Assert.True(blnValid)
+        objHBody.TrueHBody("Moon", dblTransit, udtMoon, blnValid)
+        Assert.InRange(FracCirc2(objLST.FixToLST(dblTransit, False, blnValid) - udtMoon.RATopo), -1, 1)
+    End Sub
+
+    <Fact>
     Public Sub AStarThatNeverSetsSaysSo()
         ' Deneb, declination +45°, at latitude 51.5° N
         Dim blnValid As Boolean
