@@ -295,8 +295,8 @@ SunDone:
                 ' Meeus identifies accuracy flaw for small angles
                 ' Eldridge, 1977, p.325
                 If udtHBody.ElongationGeo > 0.999995 Then
-                    udtHBody.ElongationGeo = Math.Sqrt((Square(c.RAGeo - udtHBody.RATopo)) * _
-                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#) + _
+                    udtHBody.ElongationGeo = Math.Sqrt(Square((c.RAGeo - udtHBody.RAGeo) * _
+                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#)) + _
                                                 Square(udtHBody.DeclGeo - c.DeclGeo))
                 ElseIf udtHBody.ElongationGeo <= -1.0# Then
                     udtHBody.ElongationGeo = 180.0#
@@ -312,8 +312,8 @@ SunDone:
                          + (cosD(udtHBody.DeclTopo) * cosD(c.DeclTopo) * _
                                     cosD(udtHBody.RATopo - c.RATopo))
                 If udtHBody.ElongationTopo > 0.999995 Then
-                    udtHBody.ElongationTopo = Math.Sqrt((Square(c.RATopo - udtHBody.RATopo)) * _
-                                                cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#) + _
+                    udtHBody.ElongationTopo = Math.Sqrt(Square((c.RATopo - udtHBody.RATopo) * _
+                                                cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#)) + _
                                                 Square(udtHBody.DeclTopo - c.DeclTopo))
                 ElseIf udtHBody.ElongationTopo <= -1.0# Then
                     udtHBody.ElongationTopo = 180.0#
@@ -444,8 +444,8 @@ MoonDone:
                                           cosD(udtHBody.RAGeo - c.RAGeo))
                 ' Eldridge, 1977, p.325
                 If udtHBody.ElongationGeo > 0.999995 Then
-                    udtHBody.ElongationGeo = Math.Sqrt((Square(c.RAGeo - udtHBody.RATopo)) * _
-                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#) + _
+                    udtHBody.ElongationGeo = Math.Sqrt(Square((c.RAGeo - udtHBody.RAGeo) * _
+                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#)) + _
                                                 Square(udtHBody.DeclGeo - c.DeclGeo))
                 ElseIf udtHBody.ElongationGeo <= -1.0# Then
                     udtHBody.ElongationGeo = 180.0#
@@ -463,8 +463,8 @@ MoonDone:
                                            cosD(c.DeclTopo) * _
                                            cosD(udtHBody.RATopo - c.RATopo))
                 If udtHBody.ElongationTopo > 0.999995 Then
-                    udtHBody.ElongationTopo = Math.Sqrt((Square(c.RATopo - udtHBody.RATopo)) * _
-                                                        cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#) + _
+                    udtHBody.ElongationTopo = Math.Sqrt(Square((c.RATopo - udtHBody.RATopo) * _
+                                                        cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#)) + _
                                                         Square(udtHBody.DeclTopo - c.DeclTopo))
                 ElseIf udtHBody.ElongationTopo <= -1.0# Then
                     udtHBody.ElongationTopo = 180.0#
@@ -634,8 +634,8 @@ MoonDone:
                                           cosD(udtHBody.RAGeo - c.RAGeo))
                 ' Eldridge, 1977, p.325
                 If udtHBody.ElongationGeo > 0.999995 Then
-                    udtHBody.ElongationGeo = Math.Sqrt((Square(c.RAGeo - udtHBody.RATopo)) * _
-                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#) + _
+                    udtHBody.ElongationGeo = Math.Sqrt(Square((c.RAGeo - udtHBody.RAGeo) * _
+                                                cosD((udtHBody.DeclGeo + c.DeclGeo) / 2.0#)) + _
                                                 Square(udtHBody.DeclGeo - c.DeclGeo))
                 ElseIf udtHBody.ElongationGeo <= -1.0# Then
                     udtHBody.ElongationGeo = 180.0#
@@ -653,8 +653,8 @@ MoonDone:
                                            cosD(c.DeclTopo) * _
                                            cosD(udtHBody.RATopo - c.RATopo))
                 If udtHBody.ElongationTopo > 0.999995 Then
-                    udtHBody.ElongationTopo = Math.Sqrt((Square(c.RATopo - udtHBody.RATopo)) * _
-                                                cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#) + _
+                    udtHBody.ElongationTopo = Math.Sqrt(Square((c.RATopo - udtHBody.RATopo) * _
+                                                cosD((udtHBody.DeclTopo + c.DeclTopo) / 2.0#)) + _
                                                 Square(udtHBody.DeclTopo - c.DeclTopo))
                 ElseIf udtHBody.ElongationTopo <= -1.0# Then
                     udtHBody.ElongationTopo = 180.0#

@@ -52,6 +52,31 @@ Public Class PositionTests
     End Sub
 
     <Fact>
+    Public Sub TheMoonsElongationAtAnEclipseIsTheSeparationOfTheCentres()
+        ' the total eclipse of 2009 July 22, 2:48, seen from 24.2 N 144.1 E on its path: the
+        ' centres are about 0.1 degree apart from the Earth's centre and from the place, where
+        ' the short-distance formula (Meeus 17.2) must give what the full one gives
+        With udtLocation
+            .blnNameValid = False
+            .dblLatitude = 24.2
+            .dblLongitude = 144.1
+        End With
+        frmMain.InputChanged()
+        Dim udtMoon As HBody = Body("Moon", Fix(2009, 7, 22) + 2.8 / 24)
+        Dim udtSun As HBody = Body("Sun", Fix(2009, 7, 22) + 2.8 / 24)
+        Dim dblGeo As Double = Separation(udtMoon.RAGeo, udtMoon.DeclGeo, udtSun.RAGeo, udtSun.DeclGeo)
+        Dim dblTopo As Double = Separation(udtMoon.RATopo, udtMoon.DeclTopo, udtSun.RATopo, udtSun.DeclTopo)
+        Assert.InRange(udtMoon.ElongationGeo, dblGeo - 0.0005, dblGeo + 0.0005)
+        Assert.InRange(udtMoon.ElongationTopo, dblTopo - 0.0005, dblTopo + 0.0005)
+        Assert.True(dblGeo < 0.18 And dblTopo < 0.18)
+    End Sub
+
+    ' the angle between two directions by the haversine formula, in degrees
+    Private Function Separation(ByVal dblRA1 As Double, ByVal dblDecl1 As Double, ByVal dblRA2 As Double, ByVal dblDecl2 As Double) As Double
+        Separation = 2 * asinD(Math.Sqrt(Square(sinD((dblDecl1 - dblDecl2) / 2)) + cosD(dblDecl1) * cosD(dblDecl2) * Square(sinD((dblRA1 - dblRA2) / 2))))
+    End Function
+
+    <Fact>
     Public Sub AStarStandsAtItsCatalogueplaceAtJ2000AndFarAway()
         Dim udtSirius As HBody = Body("Sirius", 730120.5)
         Assert.InRange(udtSirius.RAGeo, 101.287 - 0.01, 101.287 + 0.01)
