@@ -289,7 +289,7 @@ SunDone:
                 '   Geocentric elongation from sun
                 '   Meeus, chap. 14
                 udtHBody.ElongationGeo = (sinD(udtHBody.DeclGeo) * _
-                                      sinD(c.DeclTopo)) + _
+                                      sinD(c.DeclGeo)) + _
                                       (cosD(udtHBody.DeclGeo) * cosD(c.DeclGeo) * _
                                       cosD(udtHBody.RAGeo - c.RAGeo))
                 ' Meeus identifies accuracy flaw for small angles
@@ -438,7 +438,7 @@ MoonDone:
                 '   Geocentric elongation from sun
                 '   Meeus, chap. 14
                 udtHBody.ElongationGeo = (sinD(udtHBody.DeclGeo) * _
-                                          sinD(c.DeclTopo)) + _
+                                          sinD(c.DeclGeo)) + _
                                           (cosD(udtHBody.DeclGeo) * _
                                           cosD(c.DeclGeo) * _
                                           cosD(udtHBody.RAGeo - c.RAGeo))
@@ -629,7 +629,7 @@ MoonDone:
                 '   Geocentric elongation from sun
                 '   Meeus, chap. 14
                 udtHBody.ElongationGeo = (sinD(udtHBody.DeclGeo) * _
-                                          sinD(c.DeclTopo)) + _
+                                          sinD(c.DeclGeo)) + _
                                           (cosD(udtHBody.DeclGeo) * cosD(c.DeclGeo) * _
                                           cosD(udtHBody.RAGeo - c.RAGeo))
                 ' Eldridge, 1977, p.325
