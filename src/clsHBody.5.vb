@@ -267,6 +267,7 @@ ErrHand:
                 HorizonCoordinates = HorizonCoordinates & _
                 strTexts(742 + intLanguage) & vbCrLf & _
                 frmMain.TranslateHBody(strHBody, True, True, True) & strTexts(740 + intLanguage) & " "
+                If Not objDMS.blnSign Then HorizonCoordinates = HorizonCoordinates & "-"
                 HorizonCoordinates = HorizonCoordinates & _
                 CStr(objDMS.intDegreesHours) & "°" & _
                 CStr(objDMS.intMinutes) & "'"
