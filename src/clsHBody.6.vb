@@ -137,6 +137,7 @@ Err_Renamed:
 
         If Not blnRise Then
             RiseSet(strHBody, lngDate, True, DateTime, True, blnSet, blnRise, blnValid, 0, False, dblJup)
+            If Not blnValid Then Exit Function
 
             If blnRise _
             Then HBSet = HBSet + vbCrLf + strTexts(768 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(770 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
