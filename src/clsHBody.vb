@@ -42,7 +42,7 @@ Partial Friend Class clsHBody
             If intLanguage = 0 Then
                 DistSize = frmMain.TranslateHBody(strHBody, True, True, True) & strTexts(678 + intLanguage)
             Else
-                DistSize = DistSize & frmMain.TranslateHBody(strHBody, True, True, True)
+                DistSize = strTexts(678 + intLanguage) & " " & frmMain.TranslateHBody(strHBody, True, True, True)
             End If
             DistSize = DistSize & vbCrLf & strTexts(680 + intLanguage) & " " & VB6.Format(body.DistanceGeo / PARSEC, strFormat(lngPrecision + 1)) & " " & strTexts(682 + intLanguage) & vbCrLf
 
