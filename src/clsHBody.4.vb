@@ -311,7 +311,7 @@ Err_Renamed:
                 End If
 
                 'Distance Moon-Sun
-                TrueHBody("Sun", dblDate + dblTime, udtSun, blnValid) : If Not blnValid Then Exit Function
+                TrueHBody("Sun", dblFix, udtSun, blnValid) : If Not blnValid Then Exit Function
                 ' The Moon-Sun distance comes from the law of cosines on the Earth-Moon and
                 ' Earth-Sun distances and the elongation, then is converted to AU. Values outside
                 ' 0.9 to 1.1 AU are rejected.
