@@ -365,7 +365,7 @@ Err_Renamed:
                     Case "Jupiter" 'Table 39.A
                         Magnitude = -8.93 + 5 * Log10(dblDist)
                     Case "Saturn" 'Saturn with its rings
-                        dblCent = ToJ2000(dblDate + dblTime, blnValid) : If Not blnValid Then Exit Function
+                        dblCent = ToJ2000(dblFix, blnValid) : If Not blnValid Then Exit Function
                         ' From here dblPhaseAngle no longer holds a phase angle. It holds the
                         ' ring-plane tilt, about 28.08 degrees at J2000, and is used with the node
                         ' longitude dblLongDegSS.
