@@ -130,10 +130,10 @@ Partial Friend Class clsHBody
 			Dim dblRst1 As Double
 			If dblRiseSetTime > dblEndDay Then
 				dblRst1 = dblRiseSetTime - 1
-				intDayShift = intDayShift + 1
+				intDayShift = intDayShift - 1
 			ElseIf dblRiseSetTime < dblBeginDay Then 
 				dblRst1 = dblRiseSetTime + 1
-				intDayShift = intDayShift - 1
+				intDayShift = intDayShift + 1
 			End If
 			sngIter = 0
 			Do While (sngIter < 10) And (sngIter < 2 Or Square(dblRst1 - dblPrevRst2) >= 5.787037037037037E-07 * Math.Abs(dblPrevRst2 - dblPrevRst1))
