@@ -128,10 +128,10 @@ Partial Friend Class clsHBody
 			' Near either end of the window the search is repeated one day over. The result closer
 			' to mid-day wins below.
 			Dim dblRst1 As Double
-			If dblRiseSetTime > dblEndDay Then
+			If dblRiseSetTime > dblEndDay - 0.005 Then
 				dblRst1 = dblRiseSetTime - 1
 				intDayShift = intDayShift - 1
-			ElseIf dblRiseSetTime < dblBeginDay Then 
+			ElseIf dblRiseSetTime < dblBeginDay + 0.005 Then 
 				dblRst1 = dblRiseSetTime + 1
 				intDayShift = intDayShift + 1
 			End If
