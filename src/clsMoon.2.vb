@@ -105,7 +105,7 @@ Partial Friend Class clsMoon
         If dblAltitude > 90 Or dblAltitude <= -90 Then Err.Raise(vbObjectError + 609, "cMoon.BrightLimb", "Invalid dblAltitude: " & dblAltitude)
 
         'calculate azimuth of bright limb
-        dblAzimuth = curMoon.AzTopo + dblSemiDiam * sinD(dblAngle)
+        dblAzimuth = FracCirc(curMoon.AzTopo + dblSemiDiam * sinD(dblAngle))
         ' Only azimuths strictly between 0 and 360 are accepted.
         If dblAzimuth >= 360 Or dblAzimuth <= 0 Then Err.Raise(vbObjectError + 609, "cMoon.BrightLimb", "Invalid dblAzimuth: " & dblAzimuth)
         Exit Sub

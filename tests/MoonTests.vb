@@ -41,6 +41,13 @@ Public Class MoonTests
         Assert.True(blnValid And frmGraph.Visible)
         Assert.Equal("", objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 2, False))
         Assert.True(blnValid And frmGraph.Visible)
+        ' at the equator on 16 May 2026, where the Moon passes due north in the night searched
+        udtLocation.blnNameValid = False
+        udtLocation.dblLatitude = 0
+        frmMain.InputChanged()
+        dblDate = Fix(2026, 5, 16)
+        objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 0, False)
+        Assert.True(blnValid)
         frmGraph.Hide()
     End Sub
 

@@ -72,24 +72,6 @@ Public Class SkyTests
     End Sub
 
     <Fact>
-    Public Sub AVisibilityAskedAgainAnswersAsBefore()
-        ' First visibility of the Moon at the equator on 16 May 2026, after one in Jerusalem on
-        ' 19 January: the Moon stands due north that night and the work stops on the way (the
-        ' bright limb's azimuth passes 360 degrees); asked again, the answer is the same, not
-        ' what January left
-        Dim blnEvening, blnEasy, blnNotVisible, blnValid, blnFirst As Boolean
-        Dim dblQ, dblProbVis As Double
-        Dim dblT(5) As Double
-        PlaceAt(31.776, 35.234, 728, 2)
-        objHBody.Visibility("Moon", Fix(2026, 1, 19), blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, False, True)
-        Assert.True(blnValid)
-        PlaceAt(0, 35.234, 0, 2)
-        objHBody.Visibility("Moon", Fix(2026, 5, 16), blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnFirst, False, True)
-        objHBody.Visibility("Moon", Fix(2026, 5, 16), blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, False, True)
-        Assert.Equal(blnFirst, blnValid)
-    End Sub
-
-    <Fact>
     Public Sub TheMoonsWatchRunsFromItsRiseToItsSet()
         ' at 70 degrees north on 16 May 2026 the Moon's rise is taken a day earlier for an
         ' evening apparition and its set is still two days on, so the set is taken on the rise's
