@@ -219,9 +219,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(2) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
-                    If dblDif > 180 Then dblDif -= 360
-                    If dblDif < -180 Then dblDif += 360
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
                     arrstrAzimuth(2) = strAngleHalfDeg(dblDif)
                     arrstrAngle(2) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(2) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -250,9 +248,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(3) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
-                    If dblDif > 180 Then dblDif -= 360
-                    If dblDif < -180 Then dblDif += 360
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
                     arrstrAzimuth(3) = strAngleHalfDeg(dblDif)
                     arrstrAngle(3) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(3) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -281,9 +277,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(5) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = CoordsPlanet.AzTopo - CoordsConstellation.AzTopo
-                    If dblDif > 180 Then dblDif -= 360
-                    If dblDif < -180 Then dblDif += 360
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
                     arrstrAzimuth(5) = strAngleHalfDeg(dblDif)
                     arrstrAngle(5) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(5) = FingersStartsWithNumber(Math.Abs(dblDif))
