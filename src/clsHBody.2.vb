@@ -255,7 +255,7 @@ SunDone:
                                            + 318.0# * sinD(Incl_)) / 1000000.0#
 
                 d_ = (125.04 - 1934.136 * T)
-                udtHBody.EclLong = FracCirc(udtHBody.EclLong - 0.00569 * Cos(Elong_) - _
+                udtHBody.EclLong = FracCirc(udtHBody.EclLong - 0.00569 - _
                                                                     0.00478 * sinD(d_))
                 '/* Latitude */
                 udtHBody.EclDecl = (udtHBody.EclDecl - 2235.0# * sinD(Mean) _

@@ -31,6 +31,8 @@ Public Class PositionTests
         ' 1992 April 12, 0h: longitude 133.162655, latitude -3.229126, distance 368409.7 km
         Dim udtMoon As HBody = Body("Moon", Fix(1992, 4, 12))
         Assert.InRange(udtMoon.EclLong, 133.162655 - 0.02, 133.162655 + 0.02)
+        ' as the Sun's: nutation -0.00478 sin(274.400656) and a constant -0.00569 for aberration
+        Assert.InRange(udtMoon.EclLong, 133.161731 - 0.0005, 133.161731 + 0.0005)
         Assert.InRange(udtMoon.EclDecl, -3.229126 - 0.02, -3.229126 + 0.02)
         Assert.InRange(udtMoon.DistanceGeo, 368409.7 - 20, 368409.7 + 20)
     End Sub
