@@ -48,6 +48,10 @@ Public Class MoonTests
         dblDate = Fix(2026, 5, 16)
         objMoon.FirstVisible("Moon", dblDate + dblTime, False, True, blnValid, 0, False)
         Assert.True(blnValid)
+        ' the scan of moon sets at 70 N from 15 January 2026, a day the Moon does not rise there
+        udtLocation.dblLatitude = 70
+        frmMain.InputChanged()
+        Assert.Equal(strTexts(1132), objMoon.FirstVisible("Moon", Fix(2026, 1, 15) + dblTime, False, True, blnValid, 2, False))
         frmGraph.Hide()
     End Sub
 
