@@ -456,7 +456,7 @@ Err:
             .RAGeo = udtFrom.RAGeo
             .RATopo = udtFrom.RATopo
             .RefrValid = udtFrom.RefrValid
-            .Fix_Renamed = udtFrom.Fix_Renamed
+            .Fix = udtFrom.Fix
             .WidthTopo = udtFrom.WidthTopo
         End With
     End Sub
@@ -1172,11 +1172,11 @@ Err:
         Public WidthTopo As Double           ' the topocentric width of the body
         Public ElongationGeo As Double       ' elongation from Sun
         Public ElongationTopo As Double      ' topocentric elongation from Sun
-        Public Fix_Renamed As Double             ' last Fix for which this data was calculated
+        Public Fix As Double             ' last Fix for which this data was calculated
     End Structure
 
     Public Structure HelioPlanetSave
-        Public Fix_Renamed As Double
+        Public Fix As Double
         Public L, B, R As Double
     End Structure
 

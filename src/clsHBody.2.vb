@@ -94,7 +94,7 @@ Partial Class clsHBody
                 If blnEarth = False Then GoTo SunOut
                 If blnChangedInput = True Then GoTo SunOut
                 '   Input has changed
-                If dblFix <> udtSunSave.Fix_Renamed Then GoTo SunOut
+                If dblFix <> udtSunSave.Fix Then GoTo SunOut
                 '   Fix has changed
                 If dblFix = 0.0# Then GoTo SunOut
                 '    invalid fix
@@ -142,7 +142,7 @@ SunOut:
                 udtHBody.ElongationTopo = 0.0#
                 ' Fix is stored before the copy so that the cache test at the top of the next call
                 ' can match it.
-                udtHBody.Fix_Renamed = dblFix
+                udtHBody.Fix = dblFix
 
                 CopyHBody(udtHBody, udtSunSave)
 SunDone:
@@ -154,7 +154,7 @@ SunDone:
                 '//  Use special value for the moon for speed
                 If (blnMoonRead) Then
                     If (blnChangedInput = False) Then
-                        If (dblFix = udtMoonSave.Fix_Renamed) Then
+                        If (dblFix = udtMoonSave.Fix) Then
                             If (dblFix <> 0.0#) Then
                                 CopyHBody(udtMoonSave, udtHBody)
                                 GoTo MoonDone
@@ -365,7 +365,7 @@ SunDone:
                                     asinD((1738.0# * sinD(v)) / tot)
 
 
-                udtHBody.Fix_Renamed = dblFix
+                udtHBody.Fix = dblFix
 
                 CopyHBody(udtHBody, udtMoonSave)
 MoonDone:
@@ -723,9 +723,9 @@ MoonDone:
         If (udtHBody.ElongationTopo >= 360.0# Or udtHBody.ElongationTopo < 0.0#) Then Err.Raise(vbObjectError + 1, _
             "cHBody.TrueHBody", _
             "Invalid udtHBody.ElongationTopo: " & CStr(udtHBody.ElongationTopo))
-        If Abs(udtHBody.Fix_Renamed) > 1.0592252E+07 Then Err.Raise(vbObjectError + 1, _
+        If Abs(udtHBody.Fix) > 1.0592252E+07 Then Err.Raise(vbObjectError + 1, _
             "cHBody.TrueHBody", _
-            "Invalid udtHBody.Fix: " & CStr(udtHBody.Fix_Renamed))
+            "Invalid udtHBody.Fix: " & CStr(udtHBody.Fix))
         If (udtHBody.HourAngGeo > 180.0# Or udtHBody.HourAngGeo <= -180.0#) Then Err.Raise(vbObjectError + 1, _
             "cHBody.TrueHBody", _
             "Invalid udtHBody.HourAngGeo: " & CStr(udtHBody.HourAngGeo))

@@ -69,7 +69,7 @@ CatchErr:
             objHBody = New clsHBody
             objHBody.ReadHBody(strPlanet, udtVSOP, lngMoonLR, lngMoonB, udtStar)
             blnRead = True
-        ElseIf dblFix = udtSave.Fix_Renamed And udtSave.R > 0.0# Then
+        ElseIf dblFix = udtSave.Fix And udtSave.R > 0.0# Then
             Exit Sub
         End If
 
@@ -77,7 +77,7 @@ CatchErr:
         udtSave.L = FracCirc(SumSeries(udtVSOP.L, udtVSOP.NL, dblTau) * RADCON)
         udtSave.B = SumSeries(udtVSOP.B, udtVSOP.NB, dblTau) * RADCON
         udtSave.R = SumSeries(udtVSOP.R, udtVSOP.NR, dblTau)
-        udtSave.Fix_Renamed = dblFix
+        udtSave.Fix = dblFix
     End Sub
 
     ' Sums one coordinate: the sum over the powers i of tau^i times the sum of the terms

@@ -188,8 +188,8 @@ ErrHndl:
     Friend Sub InputChanged()
         Dim intI As Short
         blnChangedInput = True
-        udtSunSave.Fix_Renamed = 0
-        udtMoonSave.Fix_Renamed = 0
+        udtSunSave.Fix = 0
+        udtMoonSave.Fix = 0
         For intI = 0 To UBound(udtVisibilitySave)
             udtVisibilitySave(intI).blnUpdated = False
         Next
