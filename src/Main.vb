@@ -1276,9 +1276,9 @@ Err:
 
     Public Structure Sighting
         ' data on the observation and location of a visibility interval
-        Public Year_Renamed As Short                ' year of sighting, to nearest integer.
-        Public Month_Renamed As Short               ' month of sighting
-        Public Day_Renamed As Short                 ' date of sighting
+        Public Year As Short                ' year of sighting, to nearest integer.
+        Public Month As Short               ' month of sighting
+        Public Day As Short                 ' date of sighting
         Public Longitude As Double          ' longitude where the sighting was made
         Public Latitude As Double           ' latitude where the sighting was made
         Public Height As Double             ' height (m) above sea level
