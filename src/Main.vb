@@ -293,7 +293,7 @@ Module Main
 
             Case 5
                 ' Use 5-point Stirling's interpolation formula. The error should be of order (dblX^4 - dblX^2/4) times
-                ' the fifth difference. This is to be used for 1.5 <= dblX <=2.5. Will intNIt run beyond these limits.
+                ' the fifth difference. This is to be used for 1.5 <= dblX <=2.5. It will run beyond these limits.
                 ' For dblX beyond 0.5 or 2.5, use 3-point parabolic interpolation.
 
                 If (dblX < 1.5 Or dblX > 2.5) And blnVerbose Then MsgBox("X not in ideal range: " & dblX)
@@ -635,8 +635,8 @@ Err:
     Public Function NormInv(ByRef dblX As Double, ByRef blnValid As Boolean) As Double
         ' this function gives the value of x such that dblX = Norm(x)
         ' to the nearest 0.01.
-        ' If intNIt is the number of iterations, this requires ln 2/ln(2^intNIt) = intNIt/k iterations.
-        ' K = intNIt/k = 8 sigma/0.01 -> intNIt = 10.
+        ' If n is the number of iterations, this requires ln 2/ln(2^n) = n/k iterations.
+        ' K = n/k = 8 sigma/0.01 -> n = 10.
 
         On Error GoTo Err
         blnValid = True
@@ -1407,7 +1407,7 @@ Err:
     Public lngMoonLR(5, 59), lngMoonB(4, 59) As Integer              ' the Moon's true longitude, latitude and distance
 
     Public intNIntegrals As Short                               ' number of integrals at which the altitude of the moon and sun are calculated
-    ' to find out whether the He10os are visible between sunset and moonset
+    ' to find out whether the bodies are visible between sunset and moonset
     Public dblRefA(15), dblRefR(15), dblRefR2(15) As Double          ' interpolation data for the refractive index.
 
     Public strFormat(8) As String                                    ' The format to be used for numbers with n decimal places, e.g. strFormat(2) = "0.00"
