@@ -835,7 +835,7 @@ Err:
     ''' </summary>
     Public Function strDirection(ByRef dblAzimuth As Double) As String
         ' this function converts the azimuth into direction, e.g. 45 -> NE
-        Return strTexts(1260 + Int(FracCirc(dblAzimuth + 22.5) / 45) * 2 + intLanguage)
+        Return strTexts(intListMainDirectionBase + Int(FracCirc(dblAzimuth + 22.5) / 45) * 2 + intLanguage)
     End Function
 
     ' ************************* function ran2 *******************************
