@@ -465,9 +465,9 @@ Err:
         ' This function is used by other routines to convert dblAngle to the strLanguage sexagesimal output format
         ' This is not currently used to write output tables. In future could replace strTime
 
-        Static DMS As DMS
+        Static udtDMS As DMS
         Dim dblRounding As Double
-        Dim DMS1 As New clsDMS
+        Dim objDMS As New clsDMS
         On Error GoTo Err
         strAngle = ""
         blnValid = True
@@ -488,13 +488,13 @@ Err:
 
         ' Adding the rounding with the sign of dblAngle rounds away from zero, so negative
         ' angles are rounded the same way as positive ones.
-        DMS1.ToDMS(dblAngle + dblRounding * Sign(dblAngle), DMS, True)
+        objDMS.ToDMS(dblAngle + dblRounding * Sign(dblAngle), udtDMS, True)
 
         Select Case intLanguage
             Case 0
                 ' English version
                 ' add the negative sign, and only then round
-                If dblAngle < -dblRounding And DMS.intDegreesHours = 0 Then
+                If dblAngle < -dblRounding And udtDMS.intDegreesHours = 0 Then
                     ' A Short of 0 cannot carry a minus sign, so angles such as -0°30' get
                     ' their minus written here. Below -dblRounding means the angle does not
                     ' round to zero.
@@ -502,10 +502,10 @@ Err:
                 Else : strAngle = ""
                 End If
                 Select Case intDP
-                    Case -2 : strAngle += DMS.intDegreesHours & "°"
-                    Case -1 : strAngle += DMS.intDegreesHours & "°" & Format(DMS.intMinutes, "00") & "'"
-                    Case 0 : strAngle += DMS.intDegreesHours & "°" & Format(DMS.intMinutes, "00") & "'" & Format(Int(DMS.dblSeconds), "00") & Chr(34)
-                    Case 1 To 8 : strAngle += DMS.intDegreesHours & "°" & DMS.intMinutes & "'" & Int(DMS.dblSeconds * 10 ^ intDP) / 10 ^ intDP & """"
+                    Case -2 : strAngle += udtDMS.intDegreesHours & "°"
+                    Case -1 : strAngle += udtDMS.intDegreesHours & "°" & Format(udtDMS.intMinutes, "00") & "'"
+                    Case 0 : strAngle += udtDMS.intDegreesHours & "°" & Format(udtDMS.intMinutes, "00") & "'" & Format(Int(udtDMS.dblSeconds), "00") & Chr(34)
+                    Case 1 To 8 : strAngle += udtDMS.intDegreesHours & "°" & udtDMS.intMinutes & "'" & Int(udtDMS.dblSeconds * 10 ^ intDP) / 10 ^ intDP & """"
                 End Select
 
 
@@ -515,12 +515,12 @@ Err:
                 ' The Hebrew order is reversed, with seconds first and degrees last, and the
                 ' minus for small negative angles is appended at the end.
                 Select Case intDP
-                    Case -2 : strAngle &= "°" & DMS.intDegreesHours
-                    Case -1 : strAngle &= "'" & Format(DMS.intMinutes, "00") & "°" & DMS.intDegreesHours
-                    Case 0 : strAngle &= Chr(34) & Format(Int(DMS.dblSeconds), "00") & "'" & Format(DMS.intMinutes, "00") & "°" & DMS.intDegreesHours
-                    Case 1 To 8 : strAngle &= Chr(34) & Int(DMS.dblSeconds * 10 ^ intDP) / 10 ^ intDP & "'" & DMS.intMinutes & "°" & DMS.intDegreesHours
+                    Case -2 : strAngle &= "°" & udtDMS.intDegreesHours
+                    Case -1 : strAngle &= "'" & Format(udtDMS.intMinutes, "00") & "°" & udtDMS.intDegreesHours
+                    Case 0 : strAngle &= Chr(34) & Format(Int(udtDMS.dblSeconds), "00") & "'" & Format(udtDMS.intMinutes, "00") & "°" & udtDMS.intDegreesHours
+                    Case 1 To 8 : strAngle &= Chr(34) & Int(udtDMS.dblSeconds * 10 ^ intDP) / 10 ^ intDP & "'" & udtDMS.intMinutes & "°" & udtDMS.intDegreesHours
                 End Select
-                If dblAngle < -dblRounding And DMS.intDegreesHours = 0 Then strAngle = strAngle & "-"
+                If dblAngle < -dblRounding And udtDMS.intDegreesHours = 0 Then strAngle = strAngle & "-"
             Case Else
                 Err.Raise(vbObjectError + 513, "Main.strAngle", "Invalid intLanguage: " & intLanguage)
         End Select
