@@ -1364,7 +1364,7 @@ Err:
     Public udtMarsSave, udtJupiterSave, udtSaturnSave As HelioPlanetSave
     Public udtMoonSave, udtSunSave As HBody
     Public blnBTwi As Boolean
-    Public dblBTwiData As TwiData
+    Public udtBTwiData As TwiData
     Public blnDMSMode As Boolean                                ' set to true if the DMS mode menu function is selected
     Public udtTime As Mytime
     Public udtDate As MyDate
