@@ -1259,7 +1259,7 @@ Err:
         ' visible = 1 - the probability that an Overall criterion is invisible.
         Public blnWomen As Boolean
         Public lngNWitnesses As Integer
-        Public lngPopulation As Double
+        Public dblPopulation As Double
     End Structure
 
     Public Structure Position

@@ -470,13 +470,13 @@ BLErrorHandler:
             ' count doubles. Population 100000 with 2 witnesses gives G = 1/3.6 = 0.278 here and
             ' 1/1.3 = 0.769 in the other branch. A zero denominator gives an infinite dblG rather
             ' than an error.
-            dblG = 1 / (0.000046 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1)
+            dblG = 1 / (0.000046 * udtObserver.dblPopulation - udtObserver.lngNWitnesses + 1)
             dblNumber = dblProbVisZ - dblA * NormInv(dblG, blnValid) / 0.86
             PWitness = Norm(dblNumber, blnValid)
         Else
             dblProbVisZ = NormInv(dblProbVis, blnValid)
             dblA = 0.51
-            dblG = 1 / (0.000023 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1)
+            dblG = 1 / (0.000023 * udtObserver.dblPopulation - udtObserver.lngNWitnesses + 1)
             dblNumber = dblProbVisZ - dblA * NormInv(dblG, blnValid) / 0.86
             PWitness = Norm(dblNumber, blnValid)
         End If

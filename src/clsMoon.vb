@@ -380,13 +380,13 @@ Partial Friend Class clsMoon
                         ' inner value is 1/(k·population − witnesses + 1): with k = 0.000046 and
                         ' 100000 people and no witnesses that is 1/5.6 = 0.18. The k for women is
                         ' twice the other one.
-                        dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000046 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
+                        dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000046 * udtObserver.dblPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
                         If Not blnValid Then
                             udtObserver.blnOverall = blnOldOverall
                             Return strMessage
                         End If
                     Else
-                        dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000023 * udtObserver.lngPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
+                        dblProbNaked = Norm(NormInv(dblProb, blnValid) - 0.51 * NormInv(1 / (0.000023 * udtObserver.dblPopulation - udtObserver.lngNWitnesses + 1), blnValid) / 0.86, blnValid)
                         If Not blnValid Then
                             udtObserver.blnOverall = blnOldOverall
                             Return strMessage

@@ -99,7 +99,7 @@ Partial Friend Class frmMain
         udtObserver.dblLevel = 0
         udtObserver.blnWomen = False
         udtObserver.lngNWitnesses = 2
-        udtObserver.lngPopulation = 100000
+        udtObserver.dblPopulation = 100000
         udtCriterion.intType = 1
 
         ' the place, with its time-zone history and weather
