@@ -688,14 +688,14 @@ Err:
         ' dblSD is the normalised standard error of estimate
         ' dblR2 = RSq (regression coefficient squared
         ' dblCOV is the normalised covariance
-        Dim DBLSS As Double = 0     ' sum of squares
+        Dim dblSXX As Double = 0     ' sum of squares
         Dim dblSDX As Double = 0    ' sum of dblX
         Dim dblSXY As Double = 0  ' sum of dblX * dblY
         Dim dblSDY As Double = 0    ' sum of dblY
         Dim dblSYY As Double = 0    ' sum of squares of dblY
         Dim i As Short
         For i = 0 To intN - 1
-            DBLSS += Square(dblX(i))
+            dblSXX += Square(dblX(i))
             dblSDX += dblX(i)
             dblSXY += dblX(i) * dblY(i)
             dblSDY += dblY(i)
@@ -703,8 +703,8 @@ Err:
         Next
         ' dblD is 0 when intN < 2 or all dblX are equal. Double division then gives Infinity
         ' or NaN rather than raising an error.
-        Dim dblD As Double = intN * DBLSS - Square(dblSDX)
-        dblA = (DBLSS * dblSDY - dblSDX * dblSXY) / dblD
+        Dim dblD As Double = intN * dblSXX - Square(dblSDX)
+        dblA = (dblSXX * dblSDY - dblSDX * dblSXY) / dblD
         dblB = (intN * dblSXY - dblSDX * dblSDY) / dblD
         dblSD = 0
         For i = 0 To intN - 1
