@@ -723,15 +723,13 @@ Err:
     Public Function strHebInt(ByRef intI As Short) As String
         ' This function writes intI (integer number of years) as a Hebrew number
         ' This function only gives the correct result for integers from zero to 9000
-        Dim sintTemp As Short
         If intI <= 0 Then
             strHebInt = Str(intI)
         Else
 
             ' calculate the millenium number
             If intI >= 1000 Then
-                sintTemp = intI \ 1000
-                strHebInt = strHebInt(sintTemp)
+                strHebInt = strHebInt(intI \ 1000)
                 ' The thousands part is followed by an apostrophe only from 10000 up.
                 If intI >= 10000 And intI Mod 1000 > 0 Then strHebInt &= "'"
             Else
