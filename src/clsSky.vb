@@ -53,7 +53,7 @@ Friend Class clsSky
     ' eye limits between observers and nights. SigmaObserver is the spread over observers and
     ' occasions; an individual observer (udtObserver.blnOverall False) has the smaller spread
     ' IndividualFactor times it, and a threshold shifted by udtObserver.dblLevel of those
-    ' spreads (positive for a better observer), in the same way as clsHBody.7 treats the
+    ' spreads (positive for a better observer), in the same way as clsHBody.Visibility treats the
     ' criterion's spread. SigmaK is the uncertainty of the extinction per air mass: the
     ' extinction of the day is never known better, so it widens the spread toward the horizon.
     Private Const SigmaObserver As Double = 0.5
