@@ -39,7 +39,7 @@ Partial Friend Class clsHBody
         Dim dblCSang As Double 'angle of the lit crescent
         Dim dblWidth As Double 'lit perimeter
 
-        On Error GoTo Err_Renamed
+        On Error GoTo Err
 
         blnValid = True
 
@@ -135,7 +135,7 @@ Partial Friend Class clsHBody
         'exit without error
         Exit Function
 
-Err_Renamed:
+Err:
 
         ' vbObjectError + 1 marks a calculation error. It is shown to the user, blnValid becomes
         ' False, and the function returns whatever value it had already set. Any other error is
@@ -195,7 +195,7 @@ Err_Renamed:
         Dim dblNewMoonInterp(2) As Double 'moon data being interpolated
         Dim shtHAX As Short 'lower phase angle in data
 
-        On Error GoTo Err_Renamed
+        On Error GoTo Err
 
         blnValid = True
 
@@ -419,7 +419,7 @@ Err_Renamed:
         'exit without error
         Exit Function
 
-Err_Renamed:
+Err:
 
         If Err.Number = vbObjectError + 1 Then
             MsgBox("Error in " & Err.Source & ", " & Err.Description)

@@ -6,7 +6,7 @@ Partial Friend Class clsHBody
     Friend Function Rise(ByRef strHBody As String, ByRef blnValid As Boolean) As String
         Dim dms As New clsDMS
         Dim mns As New clsMoon
-        On Error GoTo Err_Renamed
+        On Error GoTo Err
         blnValid = True
         Dim dblJup As Double
         ' For the Sun, Rise passes -90 as the last RiseSet argument and HBSet passes +90; other
@@ -86,7 +86,7 @@ Partial Friend Class clsHBody
         End If
         ' This exit keeps the normal path from falling into the error handler below.
         Exit Function
-Err_Renamed:
+Err:
         ' Only this error number is shown to the user and reported as blnValid = False; any other
         ' error is printed to the debug output and raised again to the caller.
         If Err.Number = -2147221503 _
@@ -98,7 +98,7 @@ Err_Renamed:
     Friend Function HBSet(ByRef strHBody As String, ByRef blnValid As Boolean) As String
         Dim dms As New clsDMS
         Dim mns As New clsMoon
-        On Error GoTo Err_Renamed
+        On Error GoTo Err
         blnValid = True
         Dim dblJup As Double
         If strHBody = "Sun" _
@@ -168,7 +168,7 @@ Err_Renamed:
             End If
         End If
         Exit Function
-Err_Renamed:
+Err:
         If Err.Number = -2147221503 _
         Then MsgBox("Error in " & Err.Source & ", " & Err.Description) : blnValid = False _
         Else Debug.Print(VB6.TabLayout(Err.Number, Err.Description)) : Err.Raise(Err.Number)

@@ -24,7 +24,7 @@ Partial Friend Class clsHBody
         Dim degrees As DMS
         Dim body As HBody
 
-        On Error GoTo err_Renamed
+        On Error GoTo Err
 
         blnValid = True
         DistSize = ""
@@ -95,7 +95,7 @@ Partial Friend Class clsHBody
 
         Exit Function
 
-err_Renamed:
+Err:
 
         ' This error number shows a message and returns invalid; any other is raised again.
         If Err.Number = -2147221503 Then
