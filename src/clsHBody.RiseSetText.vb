@@ -89,7 +89,7 @@ Partial Friend Class clsHBody
 Err:
         ' Only this error number is shown to the user and reported as blnValid = False; any other
         ' error is printed to the debug output and raised again to the caller.
-        If Err.Number = -2147221503 _
+        If Err.Number = vbObjectError + 1 _
         Then MsgBox("Error in " & Err.Source & ", " & Err.Description) : blnValid = False _
         Else Debug.Print(VB6.TabLayout(Err.Number, Err.Description)) : Err.Raise(Err.Number)
     End Function
@@ -169,7 +169,7 @@ Err:
         End If
         Exit Function
 Err:
-        If Err.Number = -2147221503 _
+        If Err.Number = vbObjectError + 1 _
         Then MsgBox("Error in " & Err.Source & ", " & Err.Description) : blnValid = False _
         Else Debug.Print(VB6.TabLayout(Err.Number, Err.Description)) : Err.Raise(Err.Number)
     End Function

@@ -98,7 +98,7 @@ Partial Friend Class clsHBody
 Err:
 
         ' This error number shows a message and returns invalid; any other is raised again.
-        If Err.Number = -2147221503 Then
+        If Err.Number = vbObjectError + 1 Then
             MsgBox("Error in " & Err.Source & ", " & Err.Description)
             blnValid = False
         Else
