@@ -15,8 +15,8 @@ Partial Class clsHBody
         Dim m_ As Double, Incl_ As Double
         Dim x As Short
 
-        Dim e As clsMoon
-        Dim o As clsPlanet
+        Dim objMoon As clsMoon
+        Dim objPlanet As clsPlanet
         Dim p As clsSun
 
         Dim StarRad As Double, T As Double, u As Double, W As Double
@@ -35,8 +35,8 @@ Partial Class clsHBody
 
 
         p = New clsSun
-        o = New clsPlanet
-        e = New clsMoon
+        objPlanet = New clsPlanet
+        objMoon = New clsMoon
         On Error GoTo CatchErr
         blnValid = True
 
@@ -118,7 +118,7 @@ SunOut:
                 '/* To get the heliocentric position of the sun,
                 ' *  the reverse of the geocentric position of the Earth
                 ' *  is correct */
-                o.HelioPlanet("Earth", dblFix, udtHBody.EclLong, udtHBody.EclDecl, udtHBody.DistanceGeo, blnValid)
+                objPlanet.HelioPlanet("Earth", dblFix, udtHBody.EclLong, udtHBody.EclDecl, udtHBody.DistanceGeo, blnValid)
                 If (Not blnValid) Then Exit Sub
                 '/* Find the longitude of the sun from the Earth */
                 udtHBody.EclLong = FracCirc(180.0# + udtHBody.EclLong - 0.00569 - 0.00478 * sinD(d_))
@@ -181,7 +181,7 @@ SunDone:
                 T = ToJ2000(u, blnValid)
                 If (Not blnValid) Then Exit Sub
 
-                Mean = e.MeanMoon(u, blnValid)
+                Mean = objMoon.MeanMoon(u, blnValid)
                 If (Not blnValid) Then Exit Sub
 
                 '/* additional arguments */
@@ -386,11 +386,11 @@ MoonDone:
                 Do While x < 3
                     '/* Calculate the heliocentric position of the planet at the
                     ' * time light left it */
-                    o.HelioPlanet(strHBody, dblFix - totp, L_, A, JL, blnValid)
+                    objPlanet.HelioPlanet(strHBody, dblFix - totp, L_, A, JL, blnValid)
                     If (Not blnValid) Then Exit Sub
 
                     '/* Calculate the heliocentric position of the Earth */
-                    o.HelioPlanet("Earth", dblFix, EarthX, EarthY, EarthZ, blnValid)
+                    objPlanet.HelioPlanet("Earth", dblFix, EarthX, EarthY, EarthZ, blnValid)
                     If (Not blnValid) Then Exit Sub
 
                     '   Get the position of the sun at the same time
