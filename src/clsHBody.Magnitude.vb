@@ -169,7 +169,6 @@ Err:
         Dim shtMoonMagDim As Short 'which index in the first dimension
         Dim strMoonData() As String 'entries of the moon magnitude file
         Dim clsRead As New clsReadResource
-        Dim clsSunCalc As New clsSun
 
         Dim udtSun As HBody 'Sun
         Dim udtMoon As HBody 'Moon

@@ -296,7 +296,6 @@ errHandler:
 		Dim dblMeridRoughLST As Double
 		Dim dblFlatRoughHBody As Double
 		Dim dblDayMeridRoughUT1 As Double
-		Dim clsDeltaT As New clsDeltaT
 		Dim dblEphemDeltaT As Double
 		
 		Dim clsLST As New clsLST

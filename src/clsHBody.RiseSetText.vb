@@ -4,8 +4,6 @@ Partial Friend Class clsHBody
     Inherits Object
     'Need strHBody; Return result, Valid
     Friend Function Rise(ByRef strHBody As String, ByRef blnValid As Boolean) As String
-        Dim dms As New clsDMS
-        Dim mns As New clsMoon
         On Error GoTo Err
         blnValid = True
         Dim dblJup As Double
@@ -96,8 +94,6 @@ Err:
 
     'Need strHBody; Return result, Valid
     Friend Function HBSet(ByRef strHBody As String, ByRef blnValid As Boolean) As String
-        Dim dms As New clsDMS
-        Dim mns As New clsMoon
         On Error GoTo Err
         blnValid = True
         Dim dblJup As Double

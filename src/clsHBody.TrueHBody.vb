@@ -17,7 +17,6 @@ Partial Class clsHBody
 
         Dim objMoon As clsMoon
         Dim objPlanet As clsPlanet
-        Dim p As clsSun
 
         Dim StarRad As Double, T As Double, u As Double, W As Double
         Dim d_ As Double
@@ -34,7 +33,6 @@ Partial Class clsHBody
         Dim tot As Double, totp As Double, v As Double, x1 As Double, y1 As Double, y2 As Double
 
 
-        p = New clsSun
         objPlanet = New clsPlanet
         objMoon = New clsMoon
         On Error GoTo CatchErr

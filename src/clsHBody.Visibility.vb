@@ -66,7 +66,6 @@ Partial Friend Class clsHBody
         '
         '----------------------------------------------------------------------------
         '
-        Dim sunSun As New clsSun
         Dim hbb(1) As HBody
         Dim dblXY As Double
         Dim dblSunAlt As Double
