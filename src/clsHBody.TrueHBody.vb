@@ -18,12 +18,12 @@ Partial Class clsHBody
         Dim objMoon As clsMoon
         Dim objPlanet As clsPlanet
 
-        Dim StarRad As Double, T As Double, u As Double, W As Double
+        Dim BodyDiam As Double, T As Double, u As Double, W As Double
         Dim d_ As Double
         Dim Einc As Double
 
         Dim arrCoeff(2) As Double
-        Dim A As Double, dxs As Double, dys As Double, DistSunEar As Double
+        Dim A As Double, dxs As Double, dys As Double, DistSunBody As Double
         Dim dzs As Double, EarthX As Double, EarthY As Double, EarthZ As Double, EEqx As Double
         Dim EEqy As Double, EEqZ As Double
         Dim JL As Double, L_ As Double, Elong_ As Double, m2_ As Double
@@ -43,19 +43,19 @@ Partial Class clsHBody
             ' Moon's distance is built around 385000.56, so all the distances are in kilometres.
             Case "Sun"
                 '//* Set radii of the bodies
-                StarRad = 1392000.0#
+                BodyDiam = 1392000.0#
             Case "Mercury"
-                StarRad = 4880.0#
+                BodyDiam = 4880.0#
             Case "Venus"
-                StarRad = 12103.6
+                BodyDiam = 12103.6
             Case "Moon"
-                StarRad = 3476.0#
+                BodyDiam = 3476.0#
             Case "Mars"
-                StarRad = 6790.0#
+                BodyDiam = 6790.0#
             Case "Jupiter"
-                StarRad = 116600.0#
+                BodyDiam = 116600.0#
             Case "Saturn"
-                StarRad = 100000.0#
+                BodyDiam = 100000.0#
             Case Else
                 '' Get parameters for the selected star
 
@@ -133,7 +133,7 @@ SunOut:
                 '//* From      p = R_full * 360/(2*pi*b) * arcsin(r/b)
                 '//*           = R_full * 360/(2*pi)  * atan2(r,b)
                 '//*           R_full * 360/(2*pi*b)  * r when r<<b
-                udtHBody.Radius = atn2D(StarRad / 2.0# / udtHBody.DistanceTopo, 1.0#)
+                udtHBody.Radius = atn2D(BodyDiam / 2.0# / udtHBody.DistanceTopo, 1.0#)
                 udtHBody.WidthTopo = 2 * udtHBody.Radius
                 udtHBody.EclElong = 0.0#
                 udtHBody.ElongationGeo = 0.0#
@@ -321,24 +321,24 @@ SunDone:
 
                 '//* The angular divergence of the luminary disk
 
-                udtHBody.Radius = asinD(StarRad / 2.0# / udtHBody.DistanceTopo)
+                udtHBody.Radius = asinD(BodyDiam / 2.0# / udtHBody.DistanceTopo)
 
                 '   Distance between sun and body
-                DistSunEar = Math.Sqrt((Square(udtHBody.DistanceTopo)) + _
+                DistSunBody = Math.Sqrt((Square(udtHBody.DistanceTopo)) + _
                                     Square(c.DistanceTopo) - _
                                     (2.0# * udtHBody.DistanceTopo * c.DistanceTopo * _
                                     cosD(udtHBody.ElongationTopo)))
 
                 '   Triangle relationship (Meeus functions)
                 If Square(udtHBody.DistanceTopo) _
-                    + Square(DistSunEar) < Square(c.DistanceTopo) Then
+                    + Square(DistSunBody) < Square(c.DistanceTopo) Then
                     y1 = 90.0#
                     x1 = (sinD(udtHBody.ElongationTopo) * _
-                          c.DistanceTopo) / DistSunEar
+                          c.DistanceTopo) / DistSunBody
                     v = y1 - asinD(x1)
                 Else
                     x1 = (sinD(udtHBody.ElongationTopo) * _
-                          c.DistanceTopo) / DistSunEar
+                          c.DistanceTopo) / DistSunBody
                     v = asinD(x1) - 90.0#
                 End If
 
@@ -471,35 +471,35 @@ MoonDone:
                 End If
 
                 '//* The angular divergence of the planetary disk
-                udtHBody.Radius = asinD(StarRad / 2.0# / udtHBody.DistanceTopo)
+                udtHBody.Radius = asinD(BodyDiam / 2.0# / udtHBody.DistanceTopo)
 
                 '   Distance between sun and body
-                DistSunEar = Math.Sqrt((Square(udtHBody.DistanceTopo)) + _
+                DistSunBody = Math.Sqrt((Square(udtHBody.DistanceTopo)) + _
                                         Square(c.DistanceTopo) - _
                                         (2.0# * c.DistanceTopo * _
                                          udtHBody.DistanceTopo * cosD(udtHBody.ElongationTopo)))
 
                 '   Triangle relationship (Meeus functions)
                 If Square(udtHBody.DistanceTopo) + _
-                    Square(DistSunEar) < _
+                    Square(DistSunBody) < _
                     Square(c.DistanceTopo) Then
                     y1 = 90.0#
                     x1 = (sinD(udtHBody.ElongationTopo) * _
-                          c.DistanceTopo) / DistSunEar
+                          c.DistanceTopo) / DistSunBody
                     v = y1 - asinD(x1)
                 Else
                     x1 = (sinD(udtHBody.ElongationTopo) * _
-                          c.DistanceTopo) / DistSunEar
+                          c.DistanceTopo) / DistSunBody
                     v = asinD(x1) - 90.0#
                 End If
-                y1 = ((StarRad * 0.433)) / udtHBody.DistanceTopo
+                y1 = ((BodyDiam * 0.433)) / udtHBody.DistanceTopo
                 y2 = asinD(y1)
-                x1 = ((StarRad * 0.433))
+                x1 = ((BodyDiam * 0.433))
                 tot = Math.Sqrt((Square(x1)) + _
                                 (Square(udtHBody.DistanceTopo)) - _
-                                    (2.0# * StarRad * 0.433 * _
+                                    (2.0# * BodyDiam * 0.433 * _
                                     udtHBody.DistanceTopo * cosD(v)))
-                udtHBody.Phase = (1.0# - (asinD(((StarRad * 0.433) * _
+                udtHBody.Phase = (1.0# - (asinD(((BodyDiam * 0.433) * _
                                     sinD(v)) / tot) / y2)) / 2.0#
                 ' For planets the width is the radius scaled by the lit fraction, not the full
                 ' diameter used for the sun and the stars.
