@@ -12,7 +12,7 @@ Partial Class clsHBody
     '/* TrueHBody procedure */
     Friend Sub TrueHBody(ByRef strHBody As String, ByRef dblFix As Double, ByRef udtHBody As HBody, ByRef blnValid As Boolean)
         Dim alpha As Double
-        Dim m_ As Double, Incl_ As Double
+        Dim m_ As Double, A2 As Double
         Dim x As Short
 
         Dim objMoon As clsMoon
@@ -26,9 +26,9 @@ Partial Class clsHBody
         Dim A As Double, dxs As Double, dys As Double, DistSunBody As Double
         Dim dzs As Double, EarthX As Double, EarthY As Double, EarthZ As Double, EEqx As Double
         Dim EEqy As Double, EEqZ As Double
-        Dim JL As Double, L_ As Double, Elong_ As Double, m2_ As Double
+        Dim JL As Double, L_ As Double, Elong_ As Double, A3 As Double
         Dim Mean As Double, M As Double, F As Double, L1 As Double, Ecc As Double, total As Double
-        Dim ZetaA As Double, Zee As Double, EpsA As Double
+        Dim ZetaA As Double, Zee As Double, ThetaA As Double
         Dim c As HBody
         Dim tot As Double, totp As Double, v As Double, x1 As Double, y1 As Double, y2 As Double
 
@@ -194,8 +194,8 @@ SunDone:
                 F = T * (2.8360748723766307E-07 - T / 863310000.0#)
                 F = FracCirc(93.272095 + T * (483202.0175233 - T * (0.0036539 + F)))
                 L1 = FracCirc(119.75 + T * 131.849)
-                Incl_ = FracCirc(53.09 + T * 479264.29)
-                m2_ = FracCirc(313.45 + T * 481266.484)
+                A2 = FracCirc(53.09 + T * 479264.29)
+                A3 = FracCirc(313.45 + T * 481266.484)
 
                 '//* eccentricity */
                 Ecc = 1.0# - T * (0.002516 + T * 7.4E-06)
@@ -250,14 +250,14 @@ SunDone:
                 'Meeus, p. 338.
                 udtHBody.EclLong = Mean + (udtHBody.EclLong + 3958.0# * sinD(L1) _
                                            + 1962.0# * sinD(Mean - F) _
-                                           + 318.0# * sinD(Incl_)) / 1000000.0#
+                                           + 318.0# * sinD(A2)) / 1000000.0#
 
                 d_ = (125.04 - 1934.136 * T)
                 udtHBody.EclLong = FracCirc(udtHBody.EclLong - 0.00569 - _
                                                                     0.00478 * sinD(d_))
                 '/* Latitude */
                 udtHBody.EclDecl = (udtHBody.EclDecl - 2235.0# * sinD(Mean) _
-                                                           + 382.0# * sinD(m2_) _
+                                                           + 382.0# * sinD(A3) _
                                                             + 175.0# * sinD(L1 - F) _
                                                             + 175.0# * sinD(L1 + F) _
                                                             + 127.0# * sinD(Mean - m_) _
@@ -564,7 +564,7 @@ MoonDone:
                 '   Precession angles (degrees)
                 ZetaA = T * (2306.2181 + T * (0.30188 + T * 0.017998)) / 3600.0#
                 Zee = T * (2306.2181 + T * (1.09468 + T * 0.018203)) / 3600.0#
-                EpsA = T * (2004.3109 - T * (0.42665 + T * 0.041833)) / 3600.0#
+                ThetaA = T * (2004.3109 - T * (0.42665 + T * 0.041833)) / 3600.0#
 
                 '   to approx. these new rectangular coordinates
                 '   back into equatorial coordinates
@@ -581,14 +581,14 @@ MoonDone:
                 '   Meeus equations 20.3 and 20.4, p 133 */
                 EEqx = cosD(udtHBody.DeclGeo) * _
                        sinD(udtHBody.RAGeo + ZetaA)
-                EEqy = cosD(EpsA) * _
+                EEqy = cosD(ThetaA) * _
                        cosD(udtHBody.DeclGeo) * _
                        cosD(udtHBody.RAGeo + ZetaA) - _
-                       sinD(EpsA) * sinD(udtHBody.DeclGeo)
-                EEqZ = (sinD(EpsA) * _
+                       sinD(ThetaA) * sinD(udtHBody.DeclGeo)
+                EEqZ = (sinD(ThetaA) * _
                        cosD(udtHBody.DeclGeo) * _
                        cosD(udtHBody.RAGeo + ZetaA)) + _
-                       cosD(EpsA) * sinD(udtHBody.DeclGeo)
+                       cosD(ThetaA) * sinD(udtHBody.DeclGeo)
                 udtHBody.DeclGeo = (asinD(EEqZ))
                 udtHBody.RAGeo = FracCirc( _
                             (atn2D(EEqx, EEqy) + Zee))
