@@ -22,18 +22,18 @@ Partial Friend Class clsHBody
         If Not blnValid Then Exit Function
 
         Dim DateTime As Double
-        Dim blnRise As Boolean
-        Dim blnSet As Boolean
-        ' DateTime receives the event time, and blnRise or blnSet tells which event it is. When
+        Dim blnNeverSets As Boolean
+        Dim blnNeverRises As Boolean
+        ' DateTime receives the event time, and blnNeverSets or blnNeverRises tells which event it is. When
         ' neither flag is set, the third wording is used and DateTime is still formatted.
-        RiseSet(strHBody, lngDate, False, DateTime, False, blnSet, blnRise, blnValid, 0, False, dblJup)
+        RiseSet(strHBody, lngDate, False, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
         If Not blnValid Then Exit Function
 
         ' Text ids step by two and intLanguage is added to each one, so intLanguage must stay 0 or
         ' 1. A larger value would read the next message's text.
-        If blnRise _
+        If blnNeverSets _
         Then Rise = strTexts(752 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(754 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-        Else If blnSet _
+        Else If blnNeverRises _
         Then Rise = strTexts(758 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(760 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
         Else Rise = strTexts(764 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(766 + intLanguage)
 
@@ -46,17 +46,17 @@ Partial Friend Class clsHBody
         If Not blnValid Then Exit Function
 
         Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
-        ' Further events are searched only while no rise has been found, so the text always ends
-        ' at the first rise, after at most three events.
-        If Not blnRise Then
+        ' Further events are searched only while blnNeverSets is False, so the text ends at the
+        ' first "no set" report, after at most three events.
+        If Not blnNeverSets Then
             ' Follow-up searches pass True as the fifth argument, continuing from the previous
             ' event.
-            RiseSet(strHBody, lngDate, False, DateTime, True, blnSet, blnRise, blnValid, 0, False, dblJup)
+            RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
             If Not blnValid Then Exit Function
 
-            If blnRise _
+            If blnNeverSets _
             Then Rise = Rise + vbCrLf + strTexts(768 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(770 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-            Else If blnSet _
+            Else If blnNeverRises _
             Then Rise = Rise + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
             Else Rise = Rise + vbCrLf + strTexts(776 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage)
 
@@ -64,15 +64,15 @@ Partial Friend Class clsHBody
             If Not blnValid Then Exit Function
 
             Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
-            If Not blnRise Then
+            If Not blnNeverSets Then
                 ' Only this third search passes True in the tenth RiseSet argument; the earlier
                 ' searches pass False.
-                RiseSet(strHBody, lngDate, False, DateTime, True, blnSet, blnRise, blnValid, 0, True, dblJup)
+                RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblJup)
                 If Not blnValid Then Exit Function
 
-                If blnRise _
+                If blnNeverSets _
                 Then Rise = Rise + vbCrLf + strTexts(780 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(782 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-                Else If blnSet _
+                Else If blnNeverRises _
                 Then Rise = Rise + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
                 Else Rise = Rise + vbCrLf + strTexts(788 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage)
 
@@ -109,16 +109,16 @@ Err:
         If Not blnValid Then Exit Function
 
         Dim DateTime As Double
-        Dim blnRise As Boolean
-        Dim blnSet As Boolean
+        Dim blnNeverSets As Boolean
+        Dim blnNeverRises As Boolean
         ' This call differs from the one in Rise only in the third argument, True here and False
         ' there, and in the sign of dblJup.
-        RiseSet(strHBody, lngDate, True, DateTime, False, blnSet, blnRise, blnValid, 0, False, dblJup)
+        RiseSet(strHBody, lngDate, True, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
         If Not blnValid Then Exit Function
 
-        If blnRise _
+        If blnNeverSets _
         Then HBSet = strTexts(752 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(754 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-        Else If blnSet _
+        Else If blnNeverRises _
         Then HBSet = strTexts(758 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(760 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
         Else HBSet = strTexts(792 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(794 + intLanguage)
 
@@ -131,13 +131,13 @@ Err:
         HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
         If Not blnValid Then Exit Function
 
-        If Not blnRise Then
-            RiseSet(strHBody, lngDate, True, DateTime, True, blnSet, blnRise, blnValid, 0, False, dblJup)
+        If Not blnNeverSets Then
+            RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
             If Not blnValid Then Exit Function
 
-            If blnRise _
+            If blnNeverSets _
             Then HBSet = HBSet + vbCrLf + strTexts(768 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(770 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-            Else If blnSet _
+            Else If blnNeverRises _
             Then HBSet = HBSet + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
             Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(778 + intLanguage)
 
@@ -147,13 +147,13 @@ Err:
             HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
             ' The third event is looked up only at a location height of zero or more. Below zero,
             ' HBSet lists at most two events.
-            If Not blnRise And udtLocation.dblHeight >= 0 Then
-                RiseSet(strHBody, lngDate, True, DateTime, True, blnSet, blnRise, blnValid, 0, True, dblJup)
+            If Not blnNeverSets And udtLocation.dblHeight >= 0 Then
+                RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblJup)
                 If Not blnValid Then Exit Function
 
-                If blnRise _
+                If blnNeverSets _
                 Then HBSet = HBSet + vbCrLf + strTexts(780 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(782 + intLanguage) + vbCrLf + strTexts(756 + intLanguage) _
-                Else If blnSet _
+                Else If blnNeverRises _
                 Then HBSet = HBSet + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
                 Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(790 + intLanguage)
 
