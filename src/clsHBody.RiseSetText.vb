@@ -6,12 +6,12 @@ Partial Friend Class clsHBody
     Friend Function Rise(ByRef strHBody As String, ByRef blnValid As Boolean) As String
         On Error GoTo Err
         blnValid = True
-        Dim dblJup As Double
+        Dim dblDayPhase As Double
         ' For the Sun, Rise passes -90 as the last RiseSet argument and HBSet passes +90; other
         ' bodies pass 0. Keep the two signs paired when changing either function.
         If strHBody = "Sun" _
-        Then dblJup = -90 _
-        Else dblJup = 0
+        Then dblDayPhase = -90 _
+        Else dblDayPhase = 0
 
         Dim lngDate As Integer
         ' The result is cleared before the first possible exit, so a failed date conversion
@@ -26,7 +26,7 @@ Partial Friend Class clsHBody
         Dim blnNeverRises As Boolean
         ' DateTime receives the event time, and blnNeverSets or blnNeverRises tells which event it is. When
         ' neither flag is set, the third wording is used and DateTime is still formatted.
-        RiseSet(strHBody, lngDate, False, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
+        RiseSet(strHBody, lngDate, False, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
         If Not blnValid Then Exit Function
 
         ' Text ids step by two and intLanguage is added to each one, so intLanguage must stay 0 or
@@ -51,7 +51,7 @@ Partial Friend Class clsHBody
         If Not blnNeverSets Then
             ' Follow-up searches pass True as the fifth argument, continuing from the previous
             ' event.
-            RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
+            RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
             If Not blnValid Then Exit Function
 
             If blnNeverSets _
@@ -67,7 +67,7 @@ Partial Friend Class clsHBody
             If Not blnNeverSets Then
                 ' Only this third search passes True in the tenth RiseSet argument; the earlier
                 ' searches pass False.
-                RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblJup)
+                RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
                 If Not blnValid Then Exit Function
 
                 If blnNeverSets _
@@ -96,10 +96,10 @@ Err:
     Friend Function HBSet(ByRef strHBody As String, ByRef blnValid As Boolean) As String
         On Error GoTo Err
         blnValid = True
-        Dim dblJup As Double
+        Dim dblDayPhase As Double
         If strHBody = "Sun" _
-        Then dblJup = 90 _
-        Else dblJup = 0
+        Then dblDayPhase = 90 _
+        Else dblDayPhase = 0
 
         Dim lngDate As Integer
         Dim strZone As String = ""
@@ -112,8 +112,8 @@ Err:
         Dim blnNeverSets As Boolean
         Dim blnNeverRises As Boolean
         ' This call differs from the one in Rise only in the third argument, True here and False
-        ' there, and in the sign of dblJup.
-        RiseSet(strHBody, lngDate, True, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
+        ' there, and in the sign of dblDayPhase.
+        RiseSet(strHBody, lngDate, True, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
         If Not blnValid Then Exit Function
 
         If blnNeverSets _
@@ -132,7 +132,7 @@ Err:
         If Not blnValid Then Exit Function
 
         If Not blnNeverSets Then
-            RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblJup)
+            RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
             If Not blnValid Then Exit Function
 
             If blnNeverSets _
@@ -148,7 +148,7 @@ Err:
             ' The third event is looked up only at a location height of zero or more. Below zero,
             ' HBSet lists at most two events.
             If Not blnNeverSets And udtLocation.dblHeight >= 0 Then
-                RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblJup)
+                RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
                 If Not blnValid Then Exit Function
 
                 If blnNeverSets _
