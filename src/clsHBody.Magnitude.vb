@@ -19,12 +19,12 @@ Partial Friend Class clsHBody
         Dim udtSun As HBody 'sun
         Dim udtSky As New clsSky
         Dim udtMoon As New clsMoon 'to evaluate the Moon's bright limb
-        Dim dblMagSun As Double 'magnitude of the body before the sky correction
+        Dim dblMagnitude As Double 'magnitude of the body before the sky correction
         Dim dblMagBody As Double 'magnitude of the light-producing body
         Dim dblFovMag As Double 'magnitude in the field of view
         Dim dblPerMag As Double 'magnitude in peripheral vision
         Dim dblBrightLimbAng As Double 'angle of the bright limb
-        Dim dblPhaseAngle As Double 'phase angle of the Moon
+        Dim dblSubtend As Double 'angle subtended by the bright limb
         Dim dblAltTopo As Double 'body's topocentric altitude w/o refraction
         Dim dblAltRefr As Double 'refracted altitude
         Dim dblAzTopo As Double 'body's topocentric azimuth
@@ -50,7 +50,7 @@ Partial Friend Class clsHBody
         TrueHBody("Sun", dblFix, udtSun, blnValid) : If Not blnValid Then Exit Function
 
         'find magnitudes
-        dblMagSun = Magnitude(frmMain.TranslateHBody(strHBody, False, False, False), udtHBody, dblFix, blnValid, dblFovMag, dblPerMag)
+        dblMagnitude = Magnitude(frmMain.TranslateHBody(strHBody, False, False, False), udtHBody, dblFix, blnValid, dblFovMag, dblPerMag)
         ' Without a valid refraction the function returns 0 while blnValid stays True, so this is
         ' not an error.
         If udtHBody.RefrValid Then 'all numbers depending on Altitude are good
@@ -59,15 +59,15 @@ Partial Friend Class clsHBody
                 ' The bright limb is used instead of the centre. The first call gives the
                 ' unrefracted altitude and the second the refracted altitude. Both calls write
                 ' dblAzTopo.
-                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblPhaseAngle, dblAltTopo, dblAzTopo, blnValid, False) : If Not blnValid Then Exit Function
-                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblPhaseAngle, dblAltRefr, dblAzTopo, blnValid, True) : If Not blnValid Then Exit Function
+                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltTopo, dblAzTopo, blnValid, False) : If Not blnValid Then Exit Function
+                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltRefr, dblAzTopo, blnValid, True) : If Not blnValid Then Exit Function
             Else 'use the topocentric altitude and azimuth of the center
                 dblAltTopo = udtHBody.AltTopo
                 dblAltRefr = udtHBody.AltRefr
                 dblAzTopo = udtHBody.AzTopo
             End If
             'correct magnitude to the sky and thinness of air
-            dblMagBody = dblMagSun + udtSky.DeltaM(dblFix, dblAltTopo, dblAzTopo, 2, blnValid) : If Not blnValid Then Exit Function
+            dblMagBody = dblMagnitude + udtSky.DeltaM(dblFix, dblAltTopo, dblAzTopo, 2, blnValid) : If Not blnValid Then Exit Function
 
             'brightness of the sky at the body
             dblPW = udtSky.BSky(dblFix, dblAltTopo, dblAzTopo, 2, blnValid, False, 0) : If Not blnValid Then Exit Function
@@ -79,16 +79,16 @@ Partial Friend Class clsHBody
             udtSky.GetX(dblFix, 2, 90 - dblAltTopo, 90 - dblAltRefr, dblHA0, dblHAR, dblHA1, blnValid) : If Not blnValid Then Exit Function
             Select Case strHBody
                 Case "Sun" 'The body is the sun.
-                    ' The sky correction dblMagBody - dblMagSun is added to both the field-of-view
+                    ' The sky correction dblMagBody - dblMagnitude is added to both the field-of-view
                     ' and peripheral magnitudes, so their offsets from the uncorrected magnitude
                     ' are kept.
                     HBProbVis = udtSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
-                     dblFovMag + dblMagBody - dblMagSun, dblPerMag + dblMagBody - dblMagSun, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
+                     dblFovMag + dblMagBody - dblMagnitude, dblPerMag + dblMagBody - dblMagnitude, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
                 Case "Moon" 'The body is the moon.
-                    If dblPhaseAngle >= 180 Then
+                    If dblSubtend >= 180 Then
                         T = 180
                     Else
-                        T = 180 - (180 - dblPhaseAngle)
+                        T = 180 - (180 - dblSubtend)
                         If T < 0 Then T = 0
                     End If
                     'Get the useful width
@@ -120,7 +120,7 @@ Partial Friend Class clsHBody
 
                     'Return the probability
                     HBProbVis = udtSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
-                     dblFovMag + dblMagBody - dblMagSun, dblPerMag + dblMagBody - dblMagSun, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
+                     dblFovMag + dblMagBody - dblMagnitude, dblPerMag + dblMagBody - dblMagnitude, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
                 Case Else
                     ' A peripheral magnitude of 100000 leaves only direct vision to count for
                     ' bodies other than the Sun and Moon.

@@ -551,7 +551,7 @@ errHandler:
         Dim dblSkyLum As Double
         Dim intexponent As Short
         Dim dblProbVis As Double
-        Dim dblBackBright As Double
+        Dim dblSubtend As Double
         Dim dblLimbAngle As Double
 
         On Error GoTo ErrTrap
@@ -563,7 +563,7 @@ errHandler:
             Exit Function
         End If
         If strHBody = "Moon" Then
-            clsMoon.BrightLimb(dblDate + dblTime, dblLimbAngle, dblBackBright, locHB.AltTopo, locHB.AzTopo, blnValid, True)
+            clsMoon.BrightLimb(dblDate + dblTime, dblLimbAngle, dblSubtend, locHB.AltTopo, locHB.AzTopo, blnValid, True)
             If Not blnValid Then
                 Exit Function
             End If
