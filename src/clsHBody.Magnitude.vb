@@ -17,8 +17,8 @@ Partial Friend Class clsHBody
 
         Dim udtHBody As HBody 'heavenly body
         Dim udtSun As HBody 'sun
-        Dim udtSky As New clsSky
-        Dim udtMoon As New clsMoon 'to evaluate the Moon's bright limb
+        Dim objSky As New clsSky
+        Dim objMoon As New clsMoon 'to evaluate the Moon's bright limb
         Dim dblMagnitude As Double 'magnitude of the body before the sky correction
         Dim dblMagBody As Double 'magnitude of the light-producing body
         Dim dblFovMag As Double 'magnitude in the field of view
@@ -59,30 +59,30 @@ Partial Friend Class clsHBody
                 ' The bright limb is used instead of the centre. The first call gives the
                 ' unrefracted altitude and the second the refracted altitude. Both calls write
                 ' dblAzTopo.
-                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltTopo, dblAzTopo, blnValid, False) : If Not blnValid Then Exit Function
-                udtMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltRefr, dblAzTopo, blnValid, True) : If Not blnValid Then Exit Function
+                objMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltTopo, dblAzTopo, blnValid, False) : If Not blnValid Then Exit Function
+                objMoon.BrightLimb(dblFix, dblBrightLimbAng, dblSubtend, dblAltRefr, dblAzTopo, blnValid, True) : If Not blnValid Then Exit Function
             Else 'use the topocentric altitude and azimuth of the center
                 dblAltTopo = udtHBody.AltTopo
                 dblAltRefr = udtHBody.AltRefr
                 dblAzTopo = udtHBody.AzTopo
             End If
             'correct magnitude to the sky and thinness of air
-            dblMagBody = dblMagnitude + udtSky.DeltaM(dblFix, dblAltTopo, dblAzTopo, 2, blnValid) : If Not blnValid Then Exit Function
+            dblMagBody = dblMagnitude + objSky.DeltaM(dblFix, dblAltTopo, dblAzTopo, 2, blnValid) : If Not blnValid Then Exit Function
 
             'brightness of the sky at the body
-            dblPW = udtSky.BSky(dblFix, dblAltTopo, dblAzTopo, 2, blnValid, False, 0) : If Not blnValid Then Exit Function
+            dblPW = objSky.BSky(dblFix, dblAltTopo, dblAzTopo, 2, blnValid, False, 0) : If Not blnValid Then Exit Function
 
             ' Get the K constants
-            udtSky.GetK(dblFix, 2, udtSun.RATopo, udtSun.HourAngTopo, dblCosI, dblZ, dblX, dblW, dblAltRefr, blnValid, True) : If Not blnValid Then Exit Function
+            objSky.GetK(dblFix, 2, udtSun.RATopo, udtSun.HourAngTopo, dblCosI, dblZ, dblX, dblW, dblAltRefr, blnValid, True) : If Not blnValid Then Exit Function
 
             ' Get the hour angles
-            udtSky.GetX(dblFix, 2, 90 - dblAltTopo, 90 - dblAltRefr, dblHA0, dblHAR, dblHA1, blnValid) : If Not blnValid Then Exit Function
+            objSky.GetX(dblFix, 2, 90 - dblAltTopo, 90 - dblAltRefr, dblHA0, dblHAR, dblHA1, blnValid) : If Not blnValid Then Exit Function
             Select Case strHBody
                 Case "Sun" 'The body is the sun.
                     ' The sky correction dblMagBody - dblMagnitude is added to both the field-of-view
                     ' and peripheral magnitudes, so their offsets from the uncorrected magnitude
                     ' are kept.
-                    HBProbVis = udtSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
+                    HBProbVis = objSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
                      dblFovMag + dblMagBody - dblMagnitude, dblPerMag + dblMagBody - dblMagnitude, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
                 Case "Moon" 'The body is the moon.
                     If dblSubtend >= 180 Then
@@ -92,7 +92,7 @@ Partial Friend Class clsHBody
                         If T < 0 Then T = 0
                     End If
                     'Get the useful width
-                    dblUsefulWidth = udtSky.UsefulWidth(dblPW)
+                    dblUsefulWidth = objSky.UsefulWidth(dblPW)
 
                     dblMagDep = Log10(dblPW)
 
@@ -119,12 +119,12 @@ Partial Friend Class clsHBody
                     dblWidth = udtHBody.Radius * (PI * T / 180 + 2 * dblWidth)
 
                     'Return the probability
-                    HBProbVis = udtSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
+                    HBProbVis = objSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
                      dblFovMag + dblMagBody - dblMagnitude, dblPerMag + dblMagBody - dblMagnitude, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
                 Case Else
                     ' A peripheral magnitude of 100000 leaves only direct vision to count for
                     ' bodies other than the Sun and Moon.
-                    HBProbVis = udtSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
+                    HBProbVis = objSky.ProbVis(dblFix, udtHBody.AltTopo, udtHBody.AzTopo, _
                      dblMagBody, 100000, dblCosI, dblHA0, blnValid) : If Not blnValid Then Exit Function
             End Select
         Else 'not visible at middle of apparition
