@@ -178,7 +178,7 @@ Err:
         Dim dblPhaseAngle As Double 'phase angle in degrees
         Dim dblSunMoon As Double 'distance Moon-Sun in AU
         Dim dblFracVisible As Double 'visible fraction of the sun
-        Dim dblAngleEarth As Double 'angle of the segment of the sun covered
+        Dim dblAngleSun As Double 'angle of the segment of the sun covered
         Dim dblAngleMoon As Double 'angle of the segment of the moon covering
         Dim dblDist As Double 'distance factor of the planet
         Dim dblCent As Double 'time since J2000
@@ -225,12 +225,12 @@ Err:
                 Else
                     If dblDark > 0 Then
                         'Find the dblAngle of each segment covered by the Moon.
-                        dblAngleEarth = 2 * acosD((Square(udtHBody.Radius) + Square(udtMoon.ElongationTopo) - _
+                        dblAngleSun = 2 * acosD((Square(udtHBody.Radius) + Square(udtMoon.ElongationTopo) - _
                          Square(udtMoon.Radius)) / 2 / udtHBody.Radius / udtMoon.ElongationTopo) / 57.2957795130823
                         dblAngleMoon = 2 * acosD((Square(udtMoon.Radius) + Square(udtMoon.ElongationTopo) - _
                          Square(udtHBody.Radius)) / 2 / udtMoon.Radius / udtMoon.ElongationTopo) / 57.2957795130823
                         dblFracVisible = 1 - _
-                         (Square(udtHBody.Radius) * (dblAngleEarth - Math.Sin(dblAngleEarth)) + _
+                         (Square(udtHBody.Radius) * (dblAngleSun - Math.Sin(dblAngleSun)) + _
                          Square(udtMoon.Radius) * (dblAngleMoon - Math.Sin(dblAngleMoon))) / _
                          (Square(udtHBody.Radius)) / 2 / PI
                         If dblFracVisible < 0.00000001 Then dblFracVisible = 0.00000001
