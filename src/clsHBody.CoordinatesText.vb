@@ -208,7 +208,7 @@ ErrHand:
         Dim objDMS As DMS
         Dim udt As HBody
         Dim clsDMS As New clsDMS
-        Dim Me_cls As clsMoon = New clsMoon
+        Dim objMoon As clsMoon = New clsMoon
         On Error GoTo ErrHand
         blnValid = True
         HorizonCoordinates = ""
@@ -288,9 +288,9 @@ ErrHand:
                 Dim dblL As Double, dblSdMoon As Double
                 Dim dblL0 As Double
                 Dim dblT As Double, dblT0 As Double, dblT1 As Double
-                ' Me_cls is a new clsMoon for each call. BrightLimb fills dblSdMoon, dblT, dblL
+                ' objMoon is a new clsMoon for each call. BrightLimb fills dblSdMoon, dblT, dblL
                 ' and dblL0, and if it clears blnValid the text stops here.
-                Call Me_cls.BrightLimb(dblDate + dblTime, dblSdMoon, dblT, dblL, dblL0, blnValid, True)
+                Call objMoon.BrightLimb(dblDate + dblTime, dblSdMoon, dblT, dblL, dblL0, blnValid, True)
                 If Not blnValid Then Exit Function
                 With clsDMS
                     Call .ToDMS(dblL0, objDMS, True)
