@@ -296,7 +296,7 @@ errHandler:
 		Dim dblMeridRoughLST As Double
 		Dim dblFlatRoughHBody As Double
 		Dim dblDayMeridRoughUT1 As Double
-		Dim dblEphemDeltaT As Double
+		Dim dblLocalNoon As Double
 		
 		Dim clsLST As New clsLST
 		Dim HBody(3) As HBody
@@ -326,11 +326,11 @@ errHandler:
 		'calculation until RA(Lst) converges, otherwise we can be a minute or even two
 		'off in the time.
 		
-		dblEphemDeltaT = 0.5 - (udtLocation.dblLongitude / 360)
-		' dblEphemDeltaT is 0.5 at longitude 0 and moves 1/360 day per degree, so longitude 90
+		dblLocalNoon = 0.5 - (udtLocation.dblLongitude / 360)
+		' dblLocalNoon is 0.5 at longitude 0 and moves 1/360 day per degree, so longitude 90
 		' gives 0.25. A dbldayphase of 180 moves the target by a further 0.5 day.
 		Dim dblFirstLastDayMeridian As Double
-		dblFirstLastDayMeridian = dblEphemDeltaT + (dbldayphase / 360)
+		dblFirstLastDayMeridian = dblLocalNoon + (dbldayphase / 360)
 		Dim dblXdaysFromChosenDay As Double
 		dblXdaysFromChosenDay = lngFix + dblFirstLastDayMeridian
 		intDayDelta = 0
@@ -516,7 +516,7 @@ errHandler:
 		End If
 
         ' The result must lie within 0.7 day of local mean noon, moved by dbldayphase.
-        If dblMeridianTime > dblEphemDeltaT + 0.7 + (dbldayphase / 360) Or dblMeridianTime < dblEphemDeltaT - 0.7 + (dbldayphase / 360) Then
+        If dblMeridianTime > dblLocalNoon + 0.7 + (dbldayphase / 360) Or dblMeridianTime < dblLocalNoon - 0.7 + (dbldayphase / 360) Then
             'Give dayphase some room, instead of an arbitrary stop at 12 hours from midnight
 
 			VB.Information.Err.Raise(vbObjectError + 1, "cHBody.Meridian", "dblMeridianTime out of range: " & dblMeridianTime & " lngFix " & lngFix)
