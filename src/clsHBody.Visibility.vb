@@ -85,7 +85,7 @@ Partial Friend Class clsHBody
         Dim shtNH As Short
         '
         Dim udtCriterion As CriterionOptions
-        Dim Moon As New clsMoon
+        Dim objMoon As New clsMoon
         Dim shtHBody As Short
         Dim shtMP As Short
         Dim shtJ As Short
@@ -270,8 +270,8 @@ Partial Friend Class clsHBody
             If (Not blnNeverRises And (Not blnPhotometric Or blnByCriterion) And strHBody = "Moon") Then
                 ' Use ICE Ch.15. Start by using criterion approach, then modify.
                 If blnByCriterion Then
-                    ' udtCriterion must be filled before Moon.Criterion reads it.
-                    Moon.SetCriterion(udtCriterion, blnValid, False)
+                    ' udtCriterion must be filled before objMoon.Criterion reads it.
+                    objMoon.SetCriterion(udtCriterion, blnValid, False)
                     If Not blnValid Then
                         Exit Sub
                     End If
@@ -281,7 +281,7 @@ Partial Friend Class clsHBody
                     If Not blnValid Then
                         Exit Sub
                     End If
-                    Moon.Criterion(lngFix, dblCdz, shtNH, shtMP, dblQ1, udtCriterion, _
+                    objMoon.Criterion(lngFix, dblCdz, shtNH, shtMP, dblQ1, udtCriterion, _
                                     dblQ2, dblQ, dblQ3, blnValid, 0, 0)
                     If Not blnValid Then
                         Exit Sub
