@@ -1,7 +1,6 @@
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Friend Class clsHBody
-    Inherits Object
     'Need strHBody; Return result, Valid
     Friend Function Rise(ByRef strHBody As String, ByRef blnValid As Boolean) As String
         On Error GoTo Err
