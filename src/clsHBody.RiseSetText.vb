@@ -20,12 +20,13 @@ Partial Friend Class clsHBody
         lngDate = frmDate.ToLngDate(dblDate + dblTime, blnValid)
         If Not blnValid Then Exit Function
 
-        Dim DateTime As Double
+        Dim dblRiseSetTime As Double
         Dim blnNeverSets As Boolean
         Dim blnNeverRises As Boolean
-        ' DateTime receives the event time, and blnNeverSets or blnNeverRises tells which event it is. When
-        ' neither flag is set, the third wording is used and DateTime is still formatted.
-        RiseSet(strHBody, lngDate, False, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
+        ' dblRiseSetTime receives the event time, and blnNeverSets or blnNeverRises tells which
+        ' event it is. When neither flag is set, the third wording is used and dblRiseSetTime is
+        ' still formatted.
+        RiseSet(strHBody, lngDate, False, dblRiseSetTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
         If Not blnValid Then Exit Function
 
         ' Text ids step by two and intLanguage is added to each one, so intLanguage must stay 0 or
@@ -41,7 +42,7 @@ Partial Friend Class clsHBody
 
         ' The first event uses lngPrecision and later events use lngPrecision - 1. CorrectTime and
         ' WriteDateTime get the same precision for each event, so change them together.
-        frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+        frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
         If Not blnValid Then Exit Function
 
         Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
@@ -50,7 +51,7 @@ Partial Friend Class clsHBody
         If Not blnNeverSets Then
             ' Follow-up searches pass True as the fifth argument, continuing from the previous
             ' event.
-            RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
+            RiseSet(strHBody, lngDate, False, dblRiseSetTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
             If Not blnValid Then Exit Function
 
             If blnNeverSets _
@@ -59,14 +60,14 @@ Partial Friend Class clsHBody
             Then Rise = Rise + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
             Else Rise = Rise + vbCrLf + strTexts(776 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage)
 
-            frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+            frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
             If Not blnValid Then Exit Function
 
             Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
             If Not blnNeverSets Then
                 ' Only this third search passes True in the tenth RiseSet argument; the earlier
                 ' searches pass False.
-                RiseSet(strHBody, lngDate, False, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
+                RiseSet(strHBody, lngDate, False, dblRiseSetTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
                 If Not blnValid Then Exit Function
 
                 If blnNeverSets _
@@ -75,7 +76,7 @@ Partial Friend Class clsHBody
                 Then Rise = Rise + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
                 Else Rise = Rise + vbCrLf + strTexts(788 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage)
 
-                frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+                frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
                 If Not blnValid Then Exit Function
 
                 Rise = Rise + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
@@ -107,12 +108,12 @@ Err:
         HBSet = ""
         If Not blnValid Then Exit Function
 
-        Dim DateTime As Double
+        Dim dblRiseSetTime As Double
         Dim blnNeverSets As Boolean
         Dim blnNeverRises As Boolean
         ' This call differs from the one in Rise only in the third argument, True here and False
         ' there, and in the sign of dblDayPhase.
-        RiseSet(strHBody, lngDate, True, DateTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
+        RiseSet(strHBody, lngDate, True, dblRiseSetTime, False, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
         If Not blnValid Then Exit Function
 
         If blnNeverSets _
@@ -124,14 +125,14 @@ Err:
         Dim dteResult As MyDate
         Dim tmeResult As Mytime
 
-        frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+        frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
         If Not blnValid Then Exit Function
 
         HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, CShort(lngPrecision), False, False)
         If Not blnValid Then Exit Function
 
         If Not blnNeverSets Then
-            RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
+            RiseSet(strHBody, lngDate, True, dblRiseSetTime, True, blnNeverRises, blnNeverSets, blnValid, 0, False, dblDayPhase)
             If Not blnValid Then Exit Function
 
             If blnNeverSets _
@@ -140,14 +141,14 @@ Err:
             Then HBSet = HBSet + vbCrLf + strTexts(772 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(774 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
             Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(778 + intLanguage)
 
-            frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+            frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
             If Not blnValid Then Exit Function
 
             HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
             ' The third event is looked up only at a location height of zero or more. Below zero,
             ' HBSet lists at most two events.
             If Not blnNeverSets And udtLocation.dblHeight >= 0 Then
-                RiseSet(strHBody, lngDate, True, DateTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
+                RiseSet(strHBody, lngDate, True, dblRiseSetTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, dblDayPhase)
                 If Not blnValid Then Exit Function
 
                 If blnNeverSets _
@@ -156,7 +157,7 @@ Err:
                 Then HBSet = HBSet + vbCrLf + strTexts(784 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(786 + intLanguage) + vbCrLf + strTexts(762 + intLanguage) _
                 Else HBSet = HBSet + vbCrLf + strTexts(796 + intLanguage) + frmMain.TranslateHBody(strHBody, True, intLanguage > 0, False) + strTexts(790 + intLanguage)
 
-                frmMain.ToDateTime(CorrectTime(DateTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
+                frmMain.ToDateTime(CorrectTime(dblRiseSetTime, lngPrecision - 1), dteResult, udtDate.enmDateType, tmeResult, udtTime.enmTimeType, blnValid)
                 If Not blnValid Then Exit Function
 
                 HBSet = HBSet + frmDate.WriteDateTime(dteResult, tmeResult, strZone, lngPrecision - 1, False, False)
