@@ -285,15 +285,15 @@ ErrHand:
             End With
             'Bright limb
             If strHBody = "Moon" Then
-                Dim dblL As Double, dblSdMoon As Double
-                Dim dblL0 As Double
-                Dim dblT As Double, dblT0 As Double, dblT1 As Double
-                ' objMoon is a new clsMoon for each call. BrightLimb fills dblSdMoon, dblT, dblL
-                ' and dblL0, and if it clears blnValid the text stops here.
-                Call objMoon.BrightLimb(dblDate + dblTime, dblSdMoon, dblT, dblL, dblL0, blnValid, True)
+                Dim dblLimbAlt As Double, dblLimbAngle As Double
+                Dim dblLimbAz As Double
+                Dim dblSubtend As Double, dblT0 As Double, dblT1 As Double
+                ' objMoon is a new clsMoon for each call. BrightLimb fills dblLimbAngle, dblSubtend,
+                ' dblLimbAlt and dblLimbAz, and if it clears blnValid the text stops here.
+                Call objMoon.BrightLimb(dblDate + dblTime, dblLimbAngle, dblSubtend, dblLimbAlt, dblLimbAz, blnValid, True)
                 If Not blnValid Then Exit Function
                 With clsDMS
-                    Call .ToDMS(dblL0, objDMS, True)
+                    Call .ToDMS(dblLimbAz, objDMS, True)
                     HorizonCoordinates = HorizonCoordinates & vbCrLf & _
                     strTexts(744 + intLanguage) & vbCrLf & _
                     strTexts(736 + intLanguage) & " " & _
@@ -302,13 +302,13 @@ ErrHand:
                     VB6.Format(objDMS.dblSeconds, strFormat(lngPrecision)) & """" & _
                     vbCrLf & _
                     "Altitude "
-                    Call .ToDMS(dblL, objDMS, True)
+                    Call .ToDMS(dblLimbAlt, objDMS, True)
                     If Not objDMS.blnSign Then HorizonCoordinates = HorizonCoordinates & "-"
                     HorizonCoordinates = HorizonCoordinates & _
                     CStr(objDMS.intDegreesHours) & "°" & _
                     CStr(objDMS.intMinutes) & "'"
-                    ' The same precision rule as the refracted altitude above, applied to dblL.
-                    If dblL >= 1.0# Then
+                    ' The same precision rule as the refracted altitude above, applied to dblLimbAlt.
+                    If dblLimbAlt >= 1.0# Then
                         HorizonCoordinates = HorizonCoordinates & _
                         VB6.Format(objDMS.dblSeconds, strFormat(lngPrecision)) & """"
                     Else
@@ -319,11 +319,11 @@ ErrHand:
                     End If
                 End With
                 ' Bright-limb times on a clock face, 30° per hour, counted back from 6 o'clock.
-                ' The limb spans dblSdMoon ± dblT/2. With dblSdMoon 90 and dblT 60 this gives 6 -
-                ' 120/30 = 2 and 6 - 60/30 = 4, printed as "2:00 to 4:00". Minutes are rounded to
-                ' the nearest whole minute and wrapped with Mod 60.
-                dblT0 = 6.0# - ((dblSdMoon + dblT / 2.0#) / 30.0#)
-                dblT1 = 6.0# - ((dblSdMoon - dblT / 2.0#) / 30.0#)
+                ' The limb spans dblLimbAngle ± dblSubtend/2. With dblLimbAngle 90 and dblSubtend 60 this
+                ' gives 6 - 120/30 = 2 and 6 - 60/30 = 4, printed as "2:00 to 4:00". Minutes are rounded
+                ' to the nearest whole minute and wrapped with Mod 60.
+                dblT0 = 6.0# - ((dblLimbAngle + dblSubtend / 2.0#) / 30.0#)
+                dblT1 = 6.0# - ((dblLimbAngle - dblSubtend / 2.0#) / 30.0#)
                 HorizonCoordinates = HorizonCoordinates & vbCrLf & _
                 strTexts(746 + intLanguage) & VB.Int(dblT0) & ":" & _
                 VB6.Format((VB.Int(dblT0 * 60.0# + 0.5#)) Mod 60.0#, "00") & " to " & _
