@@ -66,7 +66,7 @@ Partial Friend Class clsHBody
         '
         '----------------------------------------------------------------------------
         '
-        Dim hbb(1) As HBody
+        Dim udtSun(1) As HBody
         Dim dblXY As Double
         Dim dblSunAlt As Double
         Dim dblMoonAlt As Double
@@ -479,13 +479,13 @@ Partial Friend Class clsHBody
                                 Exit Sub
                             End If
                             ' get Sun's position midway between them
-                            TrueHBody("Sun", (dblT(2) + dblT(3)) / 2, hbb(1), blnValid)
+                            TrueHBody("Sun", (dblT(2) + dblT(3)) / 2, udtSun(1), blnValid)
                             If Not blnValid Then
                                 Exit Sub
                             End If
                             ' Probability comes from the Sun's altitude margin in units of 1.52
                             ' degrees, e.g. -3.5 against -5.02 passes 1 to Prob.
-                            dblProbVis = Prob((dblSunAlt - hbb(1).AltTopo) / 1.52)
+                            dblProbVis = Prob((dblSunAlt - udtSun(1).AltTopo) / 1.52)
                             ' A start that falls on the wrong side of dblT(3) means no visible
                             ' interval, so it is marked not visible.
                             If (dblT(0) < dblT(3) And Not blnEvening) Or (dblT(0) > dblT(3) And blnEvening) Then  ' t0, t3 swapped
