@@ -22,7 +22,7 @@ Partial Friend Class clsHBody
 		Dim dblPrevRst1 As Double
 		Dim dblEndDay As Double
 		Dim dblBeginDay As Double
-		Dim sngIter As Double
+		Dim dblIter As Double
 		Dim locHB As HBody
 		
 		blnValid = True
@@ -97,12 +97,12 @@ Partial Friend Class clsHBody
 		'when the object is already up or vice versa), so we
 		'try shifting the time by +/- one day.
 		
-		sngIter = 0
+		dblIter = 0
 		' Runs at least 2 and at most 10 passes. Stops when the squared latest step falls below
 		' the constant times the previous step. For example, steps of 0.001 then 0.0001 give 1E-8
 		' against about 5.8E-10, so it goes on.
-		Do While (sngIter < 10) And (sngIter < 2 Or Square(dblRiseSetTime - dblPrevRst2) >= 5.787037037037037E-07 * Math.Abs(dblPrevRst2 - dblPrevRst1))
-			sngIter = sngIter + 1
+		Do While (dblIter < 10) And (dblIter < 2 Or Square(dblRiseSetTime - dblPrevRst2) >= 5.787037037037037E-07 * Math.Abs(dblPrevRst2 - dblPrevRst1))
+			dblIter = dblIter + 1
 			dblPrevRst1 = dblPrevRst2
 			dblPrevRst2 = dblRiseSetTime
 			dblRiseSetTime = RiseSet2(strHBody, intDayShift, dblRiseSetTime, blnSet, blnApparent, blnNeverRises, blnNeverSets, blnSeaLevelHorizon, dblAltitude, blnValid)
@@ -135,9 +135,9 @@ Partial Friend Class clsHBody
 				dblRst1 = dblRiseSetTime + 1
 				intDayShift = intDayShift + 1
 			End If
-			sngIter = 0
-			Do While (sngIter < 10) And (sngIter < 2 Or Square(dblRst1 - dblPrevRst2) >= 5.787037037037037E-07 * Math.Abs(dblPrevRst2 - dblPrevRst1))
-				sngIter = sngIter + 1
+			dblIter = 0
+			Do While (dblIter < 10) And (dblIter < 2 Or Square(dblRst1 - dblPrevRst2) >= 5.787037037037037E-07 * Math.Abs(dblPrevRst2 - dblPrevRst1))
+				dblIter = dblIter + 1
 				dblPrevRst1 = dblPrevRst2
 				dblPrevRst2 = dblRst1
 				dblRst1 = RiseSet2(strHBody, intDayShift, dblRst1, blnSet, blnApparent, blnNeverRises, blnNeverSets, blnSeaLevelHorizon, dblAltitude, blnValid)
