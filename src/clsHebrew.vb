@@ -103,8 +103,8 @@ Friend Class clsHebrew
     ''' <summary>
     ''' The month's name in the current language; in a leap year Adar is written Adar I.
     ''' </summary>
-    Friend Function MonthName_Renamed(ByVal intMonth As Short, ByVal intYear As Short) As String
-        MonthName_Renamed = strTexts(836 + 2 * intMonth + intLanguage)
-        If intMonth = 12 And HebrewLeap(intYear) Then MonthName_Renamed &= strLanguage(" I", " א'")
+    Friend Function MonthName(ByVal intMonth As Short, ByVal intYear As Short) As String
+        MonthName = strTexts(836 + 2 * intMonth + intLanguage)
+        If intMonth = 12 And HebrewLeap(intYear) Then MonthName &= strLanguage(" I", " א'")
     End Function
 End Class

@@ -241,7 +241,7 @@ Partial Friend Class clsMoon
                 ' k < 0 means the stopping day was at least three days before day 1, e.g. k = -1
                 ' means three days before.
                 If k < 0 Then
-                    PrintLine(2, clsHeb.MonthName_Renamed(i, j),
+                    PrintLine(2, clsHeb.MonthName(i, j),
                        j, k & " days ", strBestText)
                 End If
             Next i

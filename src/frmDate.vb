@@ -98,9 +98,9 @@ Friend Class frmDate
         With udtMyDate
             If .enmDateType = DateType.Hebrew Then
                 If blnHebrewNumerals Then
-                    WriteDate &= strHebInt(.intDateOfMonth) & " " & objHebrew.MonthName_Renamed(.intMonth, .intYear) & " " & strHebInt(.intYear)
+                    WriteDate &= strHebInt(.intDateOfMonth) & " " & objHebrew.MonthName(.intMonth, .intYear) & " " & strHebInt(.intYear)
                 Else
-                    WriteDate &= .intDateOfMonth & " " & objHebrew.MonthName_Renamed(.intMonth, .intYear) & " " & .intYear
+                    WriteDate &= .intDateOfMonth & " " & objHebrew.MonthName(.intMonth, .intYear) & " " & .intYear
                 End If
                 If Not blnSuppressLocalGregorian Then
                     ToDate(lngFix, DateType.gregorian, udtGregorian, blnValid)
