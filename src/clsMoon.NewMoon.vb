@@ -12,30 +12,30 @@ Partial Friend Class clsMoon
     Friend Function NextNewMoon(ByRef dblDate As Double, Optional ByRef blnFindNew As Boolean = True, Optional ByRef blnTelescopic As Boolean = False) As Integer
         ' Returns a day number from frmDate.ToLngDate, not a Double date; callers that pass the
         ' result back in must convert it.
-        Dim dblAlt(5) As Double
-        Dim hb As New clsHBody
-        Dim enmFlip As Boolean
-        Dim HM As HBody
+        Dim dblT(5) As Double
+        Dim objHBody As New clsHBody
+        Dim blnEasy As Boolean
+        Dim udtMoon As HBody
         Dim intDate As Integer
         Dim blnEvening As Boolean
-        Dim blnRefraction As Boolean
-        Dim dblBestAlt As Double
-        Dim dblBestAzm As Double
+        Dim blnNotVisible As Boolean
+        Dim dblQ As Double
+        Dim dblProbVis As Double
         Dim intBestDate As Integer
         Dim shrDay As Short
-        Dim blnMinRadius As Double
+        Dim dblMinQ As Double
         Dim blnOverallSave As Boolean
-        Dim blnWest, blnAlwaysWest As Boolean
-        Dim blnWestDate As Boolean
-        Dim blnOption As Boolean
+        Dim blnPhotometric, blnTopo As Boolean
+        Dim blnValid As Boolean
+        Dim blnNeverRises As Boolean
         Dim newMoonDetected As Boolean
 
-        ' The crescent counts as seen once dblBestAlt reaches this limit: 0 by eye, or -0.68 with
+        ' The crescent counts as seen once dblQ reaches this limit: 0 by eye, or -0.68 with
         ' a telescope so a lower crescent still counts.
         If blnTelescopic Then
-            blnMinRadius = -0.68
+            dblMinQ = -0.68
         Else
-            blnMinRadius = 0
+            dblMinQ = 0
         End If
         ' Overall mode is forced for the search and restored at the end; any early return added
         ' must restore it too.
@@ -44,12 +44,12 @@ Partial Friend Class clsMoon
         ' for which we calculate
         udtObserver.blnOverall = True
 
-        blnAlwaysWest = (lngMoonCalcMode = 2)
-        blnWest = (lngMoonCalcMode = 0)
+        blnTopo = (lngMoonCalcMode = 2)
+        blnPhotometric = (lngMoonCalcMode = 0)
         ' Get date number from date
-        intDate = frmDate.ToLngDate(dblDate, blnWestDate)
-        blnEvening = hb.EveningSight("Moon", intDate, blnWestDate)
-        hb.TrueHBody("Moon", dblDate, HM, blnWestDate)
+        intDate = frmDate.ToLngDate(dblDate, blnValid)
+        blnEvening = objHBody.EveningSight("Moon", intDate, blnValid)
+        objHBody.TrueHBody("Moon", dblDate, udtMoon, blnValid)
 
         If blnEvening Then
             ' Use new visibility functions to get both altitude and
@@ -59,21 +59,21 @@ Partial Friend Class clsMoon
             udtVisibilitySave(1).blnUpdated = False
             ' The saved-visibility flag is cleared before every Visibility call in this function,
             ' since the day passed changes each time.
-            hb.Visibility("Moon", intDate - 1, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+            objHBody.Visibility("Moon", intDate - 1, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
 
             ' The crescent is not yet seen on the day passed, so step forward from that day
             ' (shrDay goes -1 then 0) until it is.
-            If dblBestAlt < blnMinRadius And blnFindNew Then
+            If dblQ < dblMinQ And blnFindNew Then
 
                 shrDay = -1
                 ' if still in first evening visibility this is not our date
                 ' check  leter days
                 ' use visibility function to get information for the date
                 ' passed and following
-                Do While dblBestAlt < blnMinRadius
+                Do While dblQ < dblMinQ
                     shrDay = shrDay + 1
                     udtVisibilitySave(1).blnUpdated = False
-                    hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                    objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                 Loop
                 intBestDate = intDate + shrDay
             Else
@@ -84,7 +84,7 @@ Partial Friend Class clsMoon
                 ' The purpose here is just to estimate the number of
                 ' time the moon's visibility function needs to be
                 ' called to get us in the right area
-                shrDay = CShort(((360 - HM.ElongationTopo) / 360) * 28)
+                shrDay = CShort(((360 - udtMoon.ElongationTopo) / 360) * 28)
 
 
                 If Not blnFindNew Then
@@ -93,15 +93,15 @@ Partial Friend Class clsMoon
                     shrDay = shrDay + 3
                 End If
                 udtVisibilitySave(1).blnUpdated = False
-                hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                 If blnFindNew Then
                     newMoonDetected = blnEvening
-                    ' Keep stepping until an evening sighting has been seen at least once and the
-                    ' altitude reaches the limit.
-                    Do While Not newMoonDetected Or dblBestAlt < blnMinRadius
+                    ' Keep stepping until an evening sighting has been seen at least once and
+                    ' dblQ reaches the limit.
+                    Do While Not newMoonDetected Or dblQ < dblMinQ
                         shrDay = shrDay + 1
                         udtVisibilitySave(1).blnUpdated = False
-                        hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                        objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                         If Not newMoonDetected And blnEvening Then
                             newMoonDetected = True
                         End If
@@ -109,12 +109,12 @@ Partial Friend Class clsMoon
                 Else
 
                     newMoonDetected = blnEvening
-                    ' Walk back past the evening sightings, then keep going until the altitude
+                    ' Walk back past the evening sightings, then keep going until dblQ
                     ' reaches the limit.
-                    Do While newMoonDetected Or dblBestAlt < blnMinRadius
+                    Do While newMoonDetected Or dblQ < dblMinQ
                         shrDay = shrDay - 1
                         udtVisibilitySave(1).blnUpdated = False
-                        hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                        objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                         If newMoonDetected And Not blnEvening Then
                             newMoonDetected = False
                         End If
@@ -124,36 +124,36 @@ Partial Friend Class clsMoon
             End If
         Else
             If blnEvening Then
-                shrDay = CShort(((360 - HM.ElongationTopo) / 360) * 28)
+                shrDay = CShort(((360 - udtMoon.ElongationTopo) / 360) * 28)
             Else
                 ' Morning case: the estimate uses the elongation itself, e.g. 90 degrees gives 7
                 ' days.
-                shrDay = CShort(((HM.ElongationTopo) / 360) * 28)
+                shrDay = CShort(((udtMoon.ElongationTopo) / 360) * 28)
             End If
             If Not blnFindNew Then
                 shrDay = shrDay + 3
             End If
             udtVisibilitySave(1).blnUpdated = False
-            hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+            objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
             ' Get the approximate date of the sunset after / before moon's birth
             ' The purpose here is just to estimate the number of
             ' time the moon's visibility function needs to be
             ' called to get us in the right area
             newMoonDetected = blnEvening
             If blnFindNew Then
-                Do While Not newMoonDetected Or dblBestAlt < blnMinRadius
+                Do While Not newMoonDetected Or dblQ < dblMinQ
                     shrDay = shrDay + 1
                     udtVisibilitySave(1).blnUpdated = False
-                    hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                    objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                     If Not newMoonDetected And blnEvening Then
                         newMoonDetected = True
                     End If
                 Loop
             Else
-                Do While newMoonDetected Or dblBestAlt < blnMinRadius
+                Do While newMoonDetected Or dblQ < dblMinQ
                     shrDay = shrDay - 1
                     udtVisibilitySave(1).blnUpdated = False
-                    hb.Visibility("Moon", intDate + shrDay, blnEvening, dblBestAlt, dblAlt, enmFlip, blnRefraction, dblBestAzm, blnWestDate, blnAlwaysWest, blnWest, blnOption, True, False)
+                    objHBody.Visibility("Moon", intDate + shrDay, blnEvening, dblQ, dblT, blnEasy, blnNotVisible, dblProbVis, blnValid, blnTopo, blnPhotometric, blnNeverRises, True, False)
                     If newMoonDetected And Not blnEvening Then
                         newMoonDetected = False
                     End If
