@@ -100,17 +100,17 @@ L0:     If Err.Number = vbObjectError + 1 Then
     Friend Function CriterionText() As String
         'Writes information about the Criterion
 
-        Dim blnSet As Boolean, blnRise As Boolean, blnVisible As Boolean
+        Dim blnNeverRises As Boolean, blnNeverSets As Boolean, blnVisible As Boolean
         Dim blnValid As Boolean, objHBodyLocal As New clsHBody
         Dim dblDiffDeg As Double, strCriterionText As String
         Dim dblBeta As Double, dblWorldInt(12) As Double, dblAltRel As Double
         Dim dblDirect As Double, dblGamma As Double, dblA(2) As Double
-        Dim dblDiameterMoon As Double, dblRiseSet As Double
-        Dim dblSemiDiaMoon As Double, dblSemiDiaSun As Double, dblPercent As Double
+        Dim dblHS As Double, dblRiseSet As Double
+        Dim dblQ As Double, dblDistanceTopo As Double, dblPercent As Double
         Dim intIndex As Short
         Dim intRef1 As Short, intRef2 As Short
         Dim intLngTime As Integer
-        Dim sunData As New Main.HBody
+        Dim udtMoon As New Main.HBody
         Dim recMyCriterion As Main.CriterionOptions
         Dim udtSun As Main.HBody
 
@@ -122,7 +122,7 @@ L0:     If Err.Number = vbObjectError + 1 Then
         SetCriterion(recMyCriterion, blnValid, False)
 
         Criterion(intLngTime, dblBeta, intRef1, intRef2, dblDirect, recMyCriterion, dblGamma, _
-                  dblSemiDiaMoon, dblDiameterMoon, blnValid, dblPercent, dblSemiDiaSun)
+                  dblQ, dblHS, blnValid, dblPercent, dblDistanceTopo)
 
         If intRef1 = 1 Then
             strCriterionText = strTexts(intLanguage + 636) & vbCrLf
@@ -191,17 +191,17 @@ L0:     If Err.Number = vbObjectError + 1 Then
         If recMyCriterion.intType = 5 Then
             strCriterionText = strCriterionText & vbCrLf _
             & strTexts(intLanguage + 668) _
-            & " " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 1)))
+            & " " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 1)))
         Else
             strCriterionText = strCriterionText & vbCrLf _
             & strTexts(intLanguage + 670) _
-            & " " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 1)))
+            & " " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 1)))
         End If
 
-        If Not blnSet And Not blnRise Then
-            If dblSemiDiaMoon >= 0 Then
+        If Not blnNeverRises And Not blnNeverSets Then
+            If dblQ >= 0 Then
                 objHBodyLocal.RiseSet("Sun", intLngTime, blnVisible, dblRiseSet, _
-                    False, blnSet, blnRise, blnValid, dblDiameterMoon)
+                    False, blnNeverRises, blnNeverSets, blnValid, dblHS)
                 If blnVisible Then
                     strCriterionText = strCriterionText _
                         & vbCrLf & strTexts(intLanguage + 672) _
@@ -220,32 +220,30 @@ L0:     If Err.Number = vbObjectError + 1 Then
             If dblDirect < 9 Then
                 strCriterionText = strCriterionText & strTexts(intLanguage + 1246)
             ElseIf dblBeta < 13.8575 Then
-                ' dblSemiDiaMoon is reused to hold q. Its earlier value has already been written
+                ' dblQ is reused for this test's q. Its earlier value has already been written
                 ' into the text above. With dblGamma = 20 and dblBeta = 10, q = (20 - 5.475 -
                 ' 9.955) / 6.975 ≈ 0.655.
-                dblSemiDiaMoon = (dblGamma - 0.5475 * dblBeta - 9.955) / 6.975
+                dblQ = (dblGamma - 0.5475 * dblBeta - 9.955) / 6.975
                 strCriterionText = strCriterionText _
-                    & "q: " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 1)))
+                    & "q: " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 1)))
             Else
-                dblSemiDiaMoon = (dblGamma - 9 - 0.4525 * dblDirect) / 6.975
+                dblQ = (dblGamma - 9 - 0.4525 * dblDirect) / 6.975
                 strCriterionText = strCriterionText _
-                    & "q: " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 1)))
+                    & "q: " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 1)))
             End If
         ElseIf recMyCriterion.intType = 4 Then
             strCriterionText = strCriterionText & vbCrLf _
                 & strTexts(intLanguage + 1248) & vbCrLf
             'Rise or set time of the Sun:
             objHBodyLocal.RiseSet("Sun", intLngTime, blnVisible, _
-                dblRiseSet, False, blnSet, blnRise, blnValid, 0)
+                dblRiseSet, False, blnNeverRises, blnNeverSets, blnValid, 0)
             'Get the Sun's coordinates at that time:
             objHBodyLocal.TrueHBody("Sun", dblRiseSet, udtSun, blnValid)
             'Moon's True coords for that time:
-            objHBodyLocal.TrueHBody("Moon", dblRiseSet, sunData, blnValid)
+            objHBodyLocal.TrueHBody("Moon", dblRiseSet, udtMoon, blnValid)
 
-            ' sunData holds the Moon's coordinates here and udtSun the Sun's, both taken at the
-            ' Sun's rise or set time.
-            dblAltRel = sunData.AltGeo - udtSun.AltGeo          'Altitude of Moon with respect to Sun
-            dblDiffDeg = FracCirc2(udtSun.AzGeo - sunData.AzGeo)  'Difference in degrees between the Sun's azimuth & Moon's
+            dblAltRel = udtMoon.AltGeo - udtSun.AltGeo          'Altitude of Moon with respect to Sun
+            dblDiffDeg = FracCirc2(udtSun.AzGeo - udtMoon.AzGeo)  'Difference in degrees between the Sun's azimuth & Moon's
             ' The sign of the azimuth difference follows blnVisible before the table lookup.
             If Not blnVisible Then dblDiffDeg = -dblDiffDeg
 
@@ -283,26 +281,26 @@ L0:     If Err.Number = vbObjectError + 1 Then
                     dblA(1) = dblWorldInt(intIndex + 1)
                     dblA(2) = dblWorldInt(intIndex + 2)
                 End If
-                dblSemiDiaMoon = Interp(dblA, Math.Abs(dblDiffDeg) / 5 - intIndex, 3, False)
+                dblQ = Interp(dblA, Math.Abs(dblDiffDeg) / 5 - intIndex, 3, False)
             Else
                 ' From 60° on, the last table value 4.1 is used without interpolation.
-                dblSemiDiaMoon = 4.1
+                dblQ = 4.1
             End If
             ' q is the altitude above the table value, divided by 4.97. For example, dblAltRel =
             ' 15 against 10 gives q ≈ 1.006.
-            dblSemiDiaMoon = (dblAltRel - dblSemiDiaMoon) / 4.97
+            dblQ = (dblAltRel - dblQ) / 4.97
             strCriterionText = strCriterionText _
-            & "q: " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 1)))
+            & "q: " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 1)))
         ElseIf recMyCriterion.intType = 5 Then
             strCriterionText = strCriterionText & vbCrLf _
                 & strTexts(intLanguage + 1250) & vbCrLf
             ' This is a cubic in dblDirect written in nested form: (dblBeta - 11.8371 + 6.3226d -
             ' 0.7319d² + 0.1018d³) / 10. With dblDirect = 0 it reduces to (dblBeta - 11.8371) /
             ' 10.
-            dblSemiDiaMoon = (dblBeta - 11.8371 + dblDirect * (6.3226 _
+            dblQ = (dblBeta - 11.8371 + dblDirect * (6.3226 _
                    - dblDirect * (0.7319 - dblDirect * 0.1018))) / 10
             strCriterionText = strCriterionText _
-            & "q: " & VB6.Format(dblSemiDiaMoon, strFormat(CShort(lngPrecision + 2)))
+            & "q: " & VB6.Format(dblQ, strFormat(CShort(lngPrecision + 2)))
         ElseIf recMyCriterion.intType = 7 Then
             strCriterionText = strCriterionText & vbCrLf _
                 & strTexts(intLanguage + 1252)
@@ -310,7 +308,7 @@ L0:     If Err.Number = vbObjectError + 1 Then
                 & strTexts(intLanguage + 1254) & VB6.Format(dblPercent, strFormat(CShort(lngPrecision + 2))) _
                 & "%"
             strCriterionText = strCriterionText & vbCrLf _
-                & strTexts(intLanguage + 1256) & VB6.Format(dblSemiDiaSun, strFormat(CShort(lngPrecision))) _
+                & strTexts(intLanguage + 1256) & VB6.Format(dblDistanceTopo, strFormat(CShort(lngPrecision))) _
                 & strTexts(intLanguage + 1258)
 
         End If
