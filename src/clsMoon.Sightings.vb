@@ -6,13 +6,13 @@ Partial Friend Class clsMoon
         Dim dblEphemeris1 As Double
         Dim dblEphemeris2 As Double
         Dim dblARCV As Double
-        Dim dblPhaseAngle, dblTopoARCV, TopoArcL As Double
-        Dim dblSemiDiameter, dblPhase, dblSunAltitude As Double
-        Dim dblMoonAzimuth As Double
-        Dim intSunAzimuth, intMoonAltitude As Short
+        Dim dblV, dblAge, dblLag As Double
+        Dim dblQ, dblDAZ, dblDarkness As Double
+        Dim dblBrightness As Double
+        Dim intMoonUp, intSunUp As Short
         Dim dblMoonset, dblSunset As Double
-        Dim dblMoonsetMin As Double
-        Dim dblPhaseAngle2 As Double
+        Dim dblARCL As Double
+        Dim dblHS As Double
         Dim dblProbVision, dblProbVision2 As Double
         Dim blnHit, blnHit2 As Boolean
         Dim blnHit3, blnEasy, blnHard1 As Boolean
@@ -381,7 +381,7 @@ Partial Friend Class clsMoon
 
                         ' The day number is shifted by half a day less longitude/360. At longitude
                         ' 90 the shift is 0.5 - 0.25 = 0.25 day.
-                        Call getArcsEtc(dblDate + 0.5 - udtLocation.dblLongitude / 360, dblTopoARCV, TopoArcL, dblMoonsetMin, dblARCV, dblPhase)
+                        Call getArcsEtc(dblDate + 0.5 - udtLocation.dblLongitude / 360, dblAge, dblLag, dblARCL, dblARCV, dblDAZ)
 
                         'print observers data
                         datestr = strcMoonExtract(idx) & "," & VB6.Format(udtLocation.dblLatitude, "##0.00") & "," & VB6.Format(udtLocation.dblLongitude, "##0.00") & "," & CStr(udtLocation.dblHeight) & "," & strcMoonExtract(idx + 7) & "," & strcMoonExtract(idx + 8) & "," & strcMoonExtract(idx + 10)
@@ -412,13 +412,13 @@ Partial Friend Class clsMoon
                         Else
                             datestr = datestr & strcMoonExtract(idx + 16) & ","
                         End If
-                        Call objMoon.Criterion(Int(dblDate + 0.5 - udtLocation.dblLongitude / 360), dblSunAltitude, intSunAzimuth, intMoonAltitude, dblMoonAzimuth, udtCriterion, dblPhaseAngle, dblSemiDiameter, dblPhaseAngle2, blnLeapYear, 0, 0)
+                        Call objMoon.Criterion(Int(dblDate + 0.5 - udtLocation.dblLongitude / 360), dblDarkness, intMoonUp, intSunUp, dblBrightness, udtCriterion, dblV, dblQ, dblHS, blnLeapYear, 0, 0)
                         If udtAnalyze.blnEvening Then
-                            ' Arc values are scaled by 24 and 1440 before printing, and morning
-                            ' rows negate them and the phase.
-                            datestr = datestr & strcMoonExtract(idx + 20) & "," & strcMoonExtract(idx + 21) & "," & strcMoonExtract(idx + 22) & "," & VB6.Format(dblTopoARCV * 24, "##0.0") & "," & VB6.Format(TopoArcL * 1440, "##0") & "," & VB6.Format(dblMoonsetMin, "#0.0") & "," & VB6.Format(dblARCV, "#0.0") & "," & VB6.Format(dblPhase, "#0.0") & "," & VB6.Format(dblSemiDiameter, "#0.00")
+                            ' Age and lag are scaled by 24 and 1440 before printing, and morning
+                            ' rows negate them and DAZ.
+                            datestr = datestr & strcMoonExtract(idx + 20) & "," & strcMoonExtract(idx + 21) & "," & strcMoonExtract(idx + 22) & "," & VB6.Format(dblAge * 24, "##0.0") & "," & VB6.Format(dblLag * 1440, "##0") & "," & VB6.Format(dblARCL, "#0.0") & "," & VB6.Format(dblARCV, "#0.0") & "," & VB6.Format(dblDAZ, "#0.0") & "," & VB6.Format(dblQ, "#0.00")
                         Else
-                            datestr = datestr & strcMoonExtract(idx + 20) & "," & strcMoonExtract(idx + 21) & "," & strcMoonExtract(idx + 22) & "," & VB6.Format(-dblTopoARCV * 24, "##0.0") & "," & VB6.Format(-TopoArcL * 1440, "##0") & "," & VB6.Format(dblMoonsetMin, "#0.0") & "," & VB6.Format(dblARCV, "#0.0") & "," & VB6.Format(-dblPhase, "#0.0") & "," & VB6.Format(dblSemiDiameter, "#0.00")
+                            datestr = datestr & strcMoonExtract(idx + 20) & "," & strcMoonExtract(idx + 21) & "," & strcMoonExtract(idx + 22) & "," & VB6.Format(-dblAge * 24, "##0.0") & "," & VB6.Format(-dblLag * 1440, "##0") & "," & VB6.Format(dblARCL, "#0.0") & "," & VB6.Format(dblARCV, "#0.0") & "," & VB6.Format(-dblDAZ, "#0.0") & "," & VB6.Format(dblQ, "#0.00")
                         End If
                         PrintLine(2, datestr)
                     Case 1  'Country
@@ -454,7 +454,7 @@ Partial Friend Class clsMoon
                         ' evening or morning.
                         If blnLeapYear And Not (blnHit Or blnHit2) Then
                             udtVisibilitySave(1).blnUpdated = False
-                            Call objHBody.Visibility("Moon", dblDate + 0.5 - udtLocation.dblLongitude / 360, (udtAnalyze.blnEvening), dblSemiDiameter, udtResultSave, blnFirst, blnHit6, dblProbVision, blnLeapYear, True, True, False, False, False)
+                            Call objHBody.Visibility("Moon", dblDate + 0.5 - udtLocation.dblLongitude / 360, (udtAnalyze.blnEvening), dblQ, udtResultSave, blnFirst, blnHit6, dblProbVision, blnLeapYear, True, True, False, False, False)
                             Call objHBody.TrueHBody("Moon", udtResultSave(2), udtHBody, blnLeapYear)
                         End If
                         If blnLeapYear Then
@@ -485,7 +485,7 @@ Partial Friend Class clsMoon
                         If blnLeapYear Then
                             If blnHit Then Call frmTime.EvaluateTime(blnLeapYear)
                             Call frmLocation.EvaluateLoc(udtLocation)
-                            Call objMoon.Criterion(Int(dblDate + dblTime + udtLocation.dblLongitude / 360), dblSunAltitude, intSunAzimuth, intMoonAltitude, dblMoonAzimuth, udtCriterion, dblPhaseAngle, dblSemiDiameter, dblPhaseAngle2, blnLeapYear, 0, 0)
+                            Call objMoon.Criterion(Int(dblDate + dblTime + udtLocation.dblLongitude / 360), dblDarkness, intMoonUp, intSunUp, dblBrightness, udtCriterion, dblV, dblQ, dblHS, blnLeapYear, 0, 0)
                         End If
                         If blnLeapYear And blnHit Then
                             If udtAnalyze.intApparition = 9 Then
@@ -524,20 +524,20 @@ Partial Friend Class clsMoon
                                     ' This is the fraction of the sunset-to-moonset interval
                                     ' reached at the midpoint of the two sightings. For example,
                                     ' sunset 0.75, moonset 0.80 and midpoint 0.77 give 0.4.
-                                    datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", " & CStr(udtHBody2.AltTopo) & ", " & CStr(((dblEphemeris1 + dblEphemeris2) / 2 - dblSunset) / (dblMoonset - dblSunset)) & ", " & "Y"
+                                    datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", " & CStr(udtHBody2.AltTopo) & ", " & CStr(((dblEphemeris1 + dblEphemeris2) / 2 - dblSunset) / (dblMoonset - dblSunset)) & ", " & "Y"
                                 Else
-                                    datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", " & CStr(udtHBody2.AltTopo) & ", " & CStr(udtHBody.AltTopo) & ", " & "Y"
+                                    datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", " & CStr(udtHBody2.AltTopo) & ", " & CStr(udtHBody.AltTopo) & ", " & "Y"
                                 End If
                             ElseIf blnHit Then
-                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", " & CStr(udtHBody2.AltTopo) & ", , " & "Y"
+                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", " & CStr(udtHBody2.AltTopo) & ", , " & "Y"
                             ElseIf blnHit2 Then
-                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", , " & CStr(udtHBody.AltTopo) & ", " & "Y"
+                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", , " & CStr(udtHBody.AltTopo) & ", " & "Y"
                             ElseIf blnHit3 Then
-                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", , , " & "Y"
+                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", , , " & "Y"
                             ElseIf blnHard1 Then
-                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", , , " & "O"
+                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", , , " & "O"
                             Else
-                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblMoonAzimuth) & ", " & CStr(dblSunAltitude) & ", " & CStr(dblPhaseAngle) & ", " & CStr(dblSemiDiameter) & ", , , " & "N"
+                                datestr = strcMoonExtract(idx) & ", " & strcMoonExtract(idx + 7) & ", " & CStr(dblBrightness) & ", " & CStr(dblDarkness) & ", " & CStr(dblV) & ", " & CStr(dblQ) & ", , , " & "N"
                             End If
                             datestr = datestr & ", " & CStr(udtLocation.dblHeight) & ", " & strcMoonExtract(idx + 20) & ", " & strcMoonExtract(idx + 21) & ", " & strcMoonExtract(idx + 22)
                             PrintLine(2, datestr)
