@@ -12,8 +12,8 @@ Partial Friend Class clsMoon
         ' intMode 0 builds the first visibility message, 1 draws the probability curve, 2 scans moon sets.
 
         Dim blnBelowHorizon As Boolean
-        Dim blnEverAdded As Boolean
-        Dim blnSet As Boolean
+        Dim blnNeverRises As Boolean
+        Dim blnNeverSets As Boolean
         Dim blnRise As Boolean
         ' blnByCriteria is filled by Visibility, while blnByCriterion is the caller's parameter
         ' passed into it. The two names differ by two letters and steer different branches.
@@ -37,7 +37,7 @@ Partial Friend Class clsMoon
         Dim arrdblTime(5) As Double
         Dim Sky As New clsSky
         Dim PlanetAltAz As New clsPlanet
-        Dim ConstellationRS As New clsHBody
+        Dim objHBody As New clsHBody
         Dim arrTime(4) As String
         ' In these arrays slot 1 holds the body against the sun, slot 2 Mercury, slot 3 Venus and
         ' slot 5 Jupiter.
@@ -78,10 +78,10 @@ Partial Friend Class clsMoon
                 strComment = ""
 
                 ' First visibility.
-                ConstellationRS.Visibility(frmMain.TranslateHBody(strBody, False, False, False), frmDate.ToLngDate(dblFix, blnValid), blnRise, dblKappaByCriterion, arrdblTime, blnBelowHorizon, blnByCriteria, dblProb, blnValid, blnTopo, blnPhotometric, blnEverAdded, blnByCriterion, False)
-                ' When Visibility reports blnEverAdded, the first-visibility time falls back to
+                objHBody.Visibility(frmMain.TranslateHBody(strBody, False, False, False), frmDate.ToLngDate(dblFix, blnValid), blnRise, dblKappaByCriterion, arrdblTime, blnBelowHorizon, blnByCriteria, dblProb, blnValid, blnTopo, blnPhotometric, blnNeverRises, blnByCriterion, False)
+                ' When Visibility reports blnNeverRises, the first-visibility time falls back to
                 ' the requested fix.
-                If blnEverAdded Then
+                If blnNeverRises Then
                     arrdblTime(0) = dblFix
                 End If
                 ' strMessage is still empty here, so an invalid result returns an empty report.
@@ -120,13 +120,13 @@ Partial Friend Class clsMoon
                     strMessage = strBody
                 End If
                 ' Always asks for the rise (third argument True), whatever blnRise is. Both
-                ' dblMoonRS and blnEverAdded are overwritten, so the early return below tests this
+                ' dblMoonRS and blnNeverRises are overwritten, so the early return below tests this
                 ' call's flag, not the one from Visibility.
-                ConstellationRS.RiseSet(frmMain.TranslateHBody(strBody, False, False, False), CInt(Int(arrdblTime(0))), True, dblMoonRS, True, blnEverAdded, blnSet, blnValid, 0, False, 0)
+                objHBody.RiseSet(frmMain.TranslateHBody(strBody, False, False, False), CInt(Int(arrdblTime(0))), True, dblMoonRS, True, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
                 arrTime(1) = strTime(arrdblTime(0), strComment, False, True, True, False)
                 intNRiseSets = 1
 
-                If blnEverAdded Then
+                If blnNeverRises Then
                     If frmMain.TranslateHBody(strBody, False, False, False) = "Sun" Then
                         Return strMessage & strTexts(988 + intLanguage) & strRS & "."
                     End If
@@ -154,10 +154,10 @@ Partial Friend Class clsMoon
                 End If
 
                 ' Rise or set of the body on the day of first visibility.
-                ConstellationRS.RiseSet(frmMain.TranslateHBody(strBody, False, False, False), CInt(Int(arrdblTime(0))), blnRise, dblMoonRS, True, blnEverAdded, blnSet, blnValid, 0, False, 0)
+                objHBody.RiseSet(frmMain.TranslateHBody(strBody, False, False, False), CInt(Int(arrdblTime(0))), blnRise, dblMoonRS, True, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
 
                 ' Altitude and difference of azimuth from sun.
-                ConstellationRS.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), arrdblTime(0), CoordsConstellation, blnValid)
+                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), arrdblTime(0), CoordsConstellation, blnValid)
                 If Not blnValid Then Return strMessage
                 arrstrAltitude(1) = strAngleHalfDeg(CoordsConstellation.AltRefr)
                 ' Below 0° and below 0.25° get fixed wording instead of a finger count. The flag
@@ -177,8 +177,8 @@ Partial Friend Class clsMoon
 
                 ' The sun is taken at its own rise or set on the same day, while the body is taken
                 ' at its first-visibility time.
-                ConstellationRS.RiseSet("Sun", CInt(Int(arrdblTime(0))), blnRise, dblSunRS, True, blnEverAdded, blnSet, blnValid, 0, False, 0)
-                ConstellationRS.TrueHBody("Sun", dblSunRS, arrCoordsSun(0), blnValid)
+                objHBody.RiseSet("Sun", CInt(Int(arrdblTime(0))), blnRise, dblSunRS, True, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
+                objHBody.TrueHBody("Sun", dblSunRS, arrCoordsSun(0), blnValid)
                 If Not blnValid Then Return strMessage
                 ' Wraps the sun-minus-body azimuth into -180..180. For example, 350 - 10 = 340
                 ' becomes -20.
@@ -203,7 +203,7 @@ Partial Friend Class clsMoon
 
                 ' Planets, same drill. Only if moon.
                 If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnMercury Then
-                    ConstellationRS.TrueHBody("Mercury", arrdblTime(0), CoordsPlanet, blnValid)
+                    objHBody.TrueHBody("Mercury", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
                     ' Planet altitude minus body altitude. A positive value picks text 1002 and a
                     ' negative one 1000, and within 0.25° no pointer is written.
@@ -234,7 +234,7 @@ Partial Friend Class clsMoon
 
                 ' Venus.
                 If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnVenus Then
-                    ConstellationRS.TrueHBody("Venus", arrdblTime(0), CoordsPlanet, blnValid)
+                    objHBody.TrueHBody("Venus", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
                     dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr
                     arrstrAltitude(3) = strAngleHalfDeg(dblDif)
@@ -263,7 +263,7 @@ Partial Friend Class clsMoon
 
                 ' Jupiter.
                 If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnJupiter Then
-                    ConstellationRS.TrueHBody("Jupiter", arrdblTime(0), CoordsPlanet, blnValid)
+                    objHBody.TrueHBody("Jupiter", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
                     dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr
                     arrstrAltitude(5) = strAngleHalfDeg(dblDif)
@@ -309,7 +309,7 @@ Partial Friend Class clsMoon
                     strProb = strTexts(1006 + intLanguage)
                     ' The two extra phrases add up, first above -0.68 and then also above -0.3.
                     ' The Else branch replaces strProb with "=" rather than appending to it.
-                    If dblKappaByCriterion > -0.68 And Not blnEverAdded Then
+                    If dblKappaByCriterion > -0.68 And Not blnNeverRises Then
                         strProb &= strTexts(1008 + intLanguage)
                         If dblKappaByCriterion > -0.3 Then
                             strProb &= strTexts(1010 + intLanguage)
@@ -340,10 +340,10 @@ Partial Friend Class clsMoon
                 ' Must stay after the lag. It overwrites dblSunRS with the fifth argument False
                 ' rather than True, and this value feeds the body position below and the closing
                 ' sun time.
-                ConstellationRS.RiseSet("Sun", CInt(Int(arrdblTime(0))), blnRise, dblSunRS, False, blnEverAdded, blnSet, blnValid, 0, False, 0)
+                objHBody.RiseSet("Sun", CInt(Int(arrdblTime(0))), blnRise, dblSunRS, False, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
 
                 ' Body position at the sun's rise or set.
-                ConstellationRS.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), dblSunRS, CoordsConstellation, blnValid)
+                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), dblSunRS, CoordsConstellation, blnValid)
 
                 Select Case intLanguage
                     Case 0
@@ -713,9 +713,9 @@ Partial Friend Class clsMoon
             Case 2
                 lngFixNow = frmDate.ToLngDate(dblFix, blnValid)
                 If Not blnValid Then Return strMessage
-                ConstellationRS.RiseSet("Moon", lngFixNow, False, dblMoonSet, True, blnEverAdded, blnSet, blnValid, -1, False, 0)
+                objHBody.RiseSet("Moon", lngFixNow, False, dblMoonSet, True, blnNeverRises, blnNeverSets, blnValid, -1, False, 0)
                 If Not blnValid Then Return strMessage
-                ConstellationRS.RiseSet("Moon", lngFixNow, True, dblMoonRise, True, blnEverAdded, blnSet, blnValid, -1, False, 0)
+                objHBody.RiseSet("Moon", lngFixNow, True, dblMoonRise, True, blnNeverRises, blnNeverSets, blnValid, -1, False, 0)
                 If Not blnValid Then Return strMessage
                 intRow = 0
                 ' Steps one day at a time until the moon set reaches the limit. Dividing the
@@ -723,12 +723,12 @@ Partial Friend Class clsMoon
                 ' Only reaching the limit or an invalid result ends the loop.
                 Do While dblMoonSet < lngFixNow - udtLocation.dblLongitude / 360 - 0.01752505
                     intRow += 1
-                    ConstellationRS.RiseSet("Moon", lngFixNow + intRow, False, dblMoonSet, True, blnEverAdded, blnSet, blnValid, -1, False, 0)
+                    objHBody.RiseSet("Moon", lngFixNow + intRow, False, dblMoonSet, True, blnNeverRises, blnNeverSets, blnValid, -1, False, 0)
                     If Not blnValid Then Return strMessage
                 Loop
-                ' blnEverAdded comes from the last moon-set call in the loop. When it is set, the
+                ' blnNeverRises comes from the last moon-set call in the loop. When it is set, the
                 ' report is a fixed text and the graph is hidden.
-                If blnEverAdded Then
+                If blnNeverRises Then
                     strMessage = strTexts(1132 + intLanguage)
                     frmGraph.Hide()
                 Else
