@@ -7,18 +7,18 @@ Partial Friend Class clsMoon
 
         Dim curBody As New clsHBody 'current body
         Dim rsTime As Double 'time of rise or set or culmination
-        Dim RVisible As Boolean 'body visible at rise?
-        Dim cVisible As Boolean 'body visible at culmination?
-        Dim SVisible As Boolean 'body visible at setting?
+        Dim blnNeverRises As Boolean 'body never rises?
+        Dim blnNeverSets As Boolean 'body never sets?
+        Dim blnValid As Boolean 'true if data valid
         Dim lngR As Short 'counter variable
         Dim intRound As Short
         Dim rizTime As Double 'time of second rise/set calculation
 
         With curBody
             'Find time of first rise before date
-            .RiseSet(strHBody, lngFix, False, rsTime, True, RVisible, cVisible, SVisible, 0, True, 0)
+            .RiseSet(strHBody, lngFix, False, rsTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, 0)
             'Find time of setting to get 'tomorrow' parameters
-            .RiseSet(strHBody, lngFix, True, rizTime, True, RVisible, cVisible, SVisible, 0, True, 0)
+            .RiseSet(strHBody, lngFix, True, rizTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, 0)
         End With
         'advance day by day until time of rise is reached
         lngR = 0
@@ -26,11 +26,11 @@ Partial Friend Class clsMoon
         ' Longitude 90 shifts it a quarter day. The loop steps one whole day at a time.
         Do While rsTime < lngFix - udtLocation.dblLongitude / 360 - 0.01752505
             lngR = lngR + 1
-            curBody.RiseSet(strHBody, lngFix + lngR, False, rsTime, True, RVisible, cVisible, SVisible, 0, True, 0)
+            curBody.RiseSet(strHBody, lngFix + lngR, False, rsTime, True, blnNeverRises, blnNeverSets, blnValid, 0, True, 0)
         Loop
-        ' Visible at rise hides the graph. Otherwise the graph is shown, or, if already shown,
+        ' A body that never rises hides the graph. Otherwise the graph is shown, or, if already shown,
         ' redrawn by running its resize handler.
-        If RVisible Then
+        If blnNeverRises Then
             intRound = 0
             frmGraph.Hide()
         ElseIf Not frmGraph.Visible Then
