@@ -148,8 +148,8 @@ BLErrorHandler:
         'BackToBack: Search for two successive new moons separated by less than 30 days
         'with a full moon in between
         Dim curGregorian As New clsGregorian
-        Dim udtDateType As MyDate
-        Dim DateType As Boolean
+        Dim udtMyDate As MyDate
+        Dim blnValid As Boolean
         Dim lngR As Short 'loop counter
         Dim lngMoon1 As Integer 'first new moon
         Dim lngMoon2 As Integer 'subsequent new moon
@@ -175,7 +175,7 @@ BLErrorHandler:
             lngR = lngR + 1
             ' Shows the year of the previous pair's first new moon, because it is set before this
             ' step's search.
-            frmMain.lblOutput3.Text = strTexts(1150 + intLanguage) & curGregorian.fixed_gregorianYear(lngMoon1, DateType)
+            frmMain.lblOutput3.Text = strTexts(1150 + intLanguage) & curGregorian.fixed_gregorianYear(lngMoon1, blnValid)
             frmMain.lblOutput3.Refresh()
 
             lngMoon1 = NextNewMoon(CDbl(lngStart), False, False)
@@ -187,20 +187,20 @@ BLErrorHandler:
                 lngR = 0
             End If
         Loop
-        frmDate.ToDate(lngMoon1, udtDate.enmDateType, udtDateType, DateType)
-        BackToBackText = frmDate.WriteDate(udtDateType, DateType, False, False, True, False)
+        frmDate.ToDate(lngMoon1, udtDate.enmDateType, udtMyDate, blnValid)
+        BackToBackText = frmDate.WriteDate(udtMyDate, blnValid, False, False, True, False)
 
     End Function
 
     Friend Function NextNewMoonText(Optional ByRef blnFindNew As Boolean = True) As String
         'NextNewMoonText: Return date of next new moon
         Dim lngMoon As Integer 'date of new moon
-        Dim DateType As Boolean
-        Dim udtDateType As MyDate 'new moon date
+        Dim blnValid As Boolean
+        Dim udtMyDate As MyDate 'new moon date
 
         lngMoon = NextNewMoon(dblDate + dblTime, blnFindNew, False)
-        frmDate.ToDate(lngMoon, udtDate.enmDateType, udtDateType, DateType)
-        NextNewMoonText = frmDate.WriteDate(udtDateType, DateType, False, False, True, False)
+        frmDate.ToDate(lngMoon, udtDate.enmDateType, udtMyDate, blnValid)
+        NextNewMoonText = frmDate.WriteDate(udtMyDate, blnValid, False, False, True, False)
 
     End Function
 
