@@ -177,21 +177,21 @@ Partial Friend Class clsMoon
         Dim enmFlip, flag2, blnRefract As Boolean
         Dim HM(1) As HBody
         Dim i, j, k, n As Short
-        Dim clsMoon As clsHBody
-        Dim clsHeb As clsHebrew
+        Dim objHBody As clsHBody
+        Dim objHebrew As clsHebrew
 
         Dim txt, txt2 As String
         Dim strBestText As String
-        Dim blnWest As Boolean
+        Dim blnValid As Boolean
         Dim udtTemp As MyDate
         Dim enuCriterion As CriterionOptions
         Dim dblAMP As Double
         Dim dblTimeDiff As Double
         Dim shr1, shr2 As Short
-        Dim dblTime, dblObserver, dblARCV, dblConj, dblCRAMP As Double
+        Dim dblTime, dblObserver, dblQ, dblConj, dblCRAMP As Double
 
-        clsHeb = New clsHebrew
-        clsMoon = New clsHBody
+        objHebrew = New clsHebrew
+        objHBody = New clsHBody
         ' This writes over any existing Output.txt.
         FileOpen(2, "Output.txt", OpenMode.Output,
                        OpenAccess.Write)
@@ -199,30 +199,30 @@ Partial Friend Class clsMoon
         strBestText = ""
         For j = 1 To 6000
             udtTemp.intYear = j
-            For i = 1 To clsHeb.MonthsInHebrewYear(udtTemp.intYear)
+            For i = 1 To objHebrew.MonthsInHebrewYear(udtTemp.intYear)
                 udtTemp.intYear = j
                 udtTemp.intMonth = i
                 udtTemp.intDateOfMonth = 4
                 k = 5
                 flag2 = True
-                SetCriterion(enuCriterion, blnWest, False)
+                SetCriterion(enuCriterion, blnValid, False)
                 Do While flag2
                     k = k - 1
                     ' Moves udtTemp back one day. Day 3 is tested with k = 4, and each earlier day
                     ' lowers k by one.
-                    clsHeb.fixed_hebrew(clsHeb.hebrew_fixed(udtTemp, blnWest) - 1,
-                     udtTemp, blnWest)
+                    objHebrew.fixed_hebrew(objHebrew.hebrew_fixed(udtTemp, blnValid) - 1,
+                     udtTemp, blnValid)
                     ' The criterion is taken at the middle of the fixed day.
-                    dblTime = clsHeb.hebrew_fixed(udtTemp, blnWest) + 0.5
+                    dblTime = objHebrew.hebrew_fixed(udtTemp, blnValid) + 0.5
                     Me.Criterion(CInt(Int(dblTime)), dblObserver, shr1,
-                     shr2, dblTimeDiff, enuCriterion, dblAMP, dblARCV, dblConj, blnWest, 0, 0)
-                    ' The walk stops on the first day with no evening sighting or a negative ARCV.
-                    If Not clsMoon.EveningSight(("Moon"),
-                    CInt(Int(dblTime)), blnWest) Or dblARCV < 0 Then
+                     shr2, dblTimeDiff, enuCriterion, dblAMP, dblQ, dblConj, blnValid, 0, 0)
+                    ' The walk stops on the first day with no evening sighting or a negative q.
+                    If Not objHBody.EveningSight(("Moon"),
+                    CInt(Int(dblTime)), blnValid) Or dblQ < 0 Then
                         flag2 = False
-                    ElseIf dblARCV < 1 Then
+                    ElseIf dblQ < 1 Then
                         ' Between 0 and 1 the probability is q itself: 0.5 is shown as "P =50%".
-                        dblCRAMP = dblARCV
+                        dblCRAMP = dblQ
                         If dblCRAMP >= 0.01 And dblCRAMP <= 0.99 Then
                             strBestText = "P =" &
                               VB6.Format(100 * dblCRAMP, "##0") & "%"
@@ -241,7 +241,7 @@ Partial Friend Class clsMoon
                 ' k < 0 means the stopping day was at least three days before day 1, e.g. k = -1
                 ' means three days before.
                 If k < 0 Then
-                    PrintLine(2, clsHeb.MonthName(i, j),
+                    PrintLine(2, objHebrew.MonthName(i, j),
                        j, k & " days ", strBestText)
                 End If
             Next i
