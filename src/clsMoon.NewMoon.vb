@@ -253,15 +253,15 @@ Partial Friend Class clsMoon
     ''' to the new moon it found.
     ''' </summary>
     Public Sub NewMoonTable()
-        Dim blnRefract As Boolean
+        Dim blnNotVisible As Boolean
         Dim blnEnableTest As Boolean
-        Dim blnWest As Boolean
-        Dim blnFlip, blnOption As Boolean
-        Dim HM As New clsHBody
-        Dim HSun As HBody
-        Dim gdms As clsJDE
-        Dim dms As clsDMS
-        Dim dblRefract(5) As Double
+        Dim blnValid As Boolean
+        Dim blnEasy, blnNeverRises As Boolean
+        Dim objHBody As New clsHBody
+        Dim udtMoon As HBody
+        Dim objJDE As clsJDE
+        Dim objDMS As clsDMS
+        Dim dblT(5) As Double
         Dim intSimple As Integer
         Dim dblTrueJDE, dblMeanJDE As Double
         Dim dblJ0, dblToday As Double
@@ -270,10 +270,10 @@ Partial Friend Class clsMoon
         Dim intTrueJDE As Integer
         Dim strTab As String
         Dim intMonth, intYear As Integer
-        Dim dblBestAlt, dblBestAzm As Double
+        Dim dblQ, dblProbVis As Double
 
-        gdms = New clsJDE
-        dms = New clsDMS
+        objJDE = New clsJDE
+        objDMS = New clsDMS
         blnEnableTest = False
 
 
@@ -291,32 +291,32 @@ Partial Friend Class clsMoon
         strTab = ""
         For intMonth = 1 To 25000
 
-            dblDate = frmDate.EvaluateDate(udtDate, blnWest) + 1
+            dblDate = frmDate.EvaluateDate(udtDate, blnValid) + 1
             dblToday = dblDate
-            dblJ0 = HM.ToJ2000(dblDate + dblTime, blnWest)
-            HM.TrueHBody("Moon", dblDate + dblTime, HSun, blnWest)
+            dblJ0 = objHBody.ToJ2000(dblDate + dblTime, blnValid)
+            objHBody.TrueHBody("Moon", dblDate + dblTime, udtMoon, blnValid)
 
-            If HSun.EclElong > -40 Then
+            If udtMoon.EclElong > -40 Then
                 ' 0.082029411 is 29.530588861 / 360, days per degree of elongation; 180 degrees
                 ' left gives about 14.77 days.
-                dblNew = FindPhase(dblDate + dblTime + (360 - HSun.EclElong) * 0.082029411, 0,
-                 False, blnWest)
+                dblNew = FindPhase(dblDate + dblTime + (360 - udtMoon.EclElong) * 0.082029411, 0,
+                 False, blnValid)
             Else
-                dblNew = FindPhase(dblDate + dblTime, 0, False, blnWest)
+                dblNew = FindPhase(dblDate + dblTime, 0, False, blnValid)
             End If
 
             ' Whole mean lunations since JDE 2451545, counted with a 29.530588861-day month.
-            intSimple = Int(1 + (gdms.fixed_jde(dblDate + dblTime, blnWest) - 2451545) / 29.530588861)
-            dblTrueJDE = gdms.jde_fixed(2451550.09766 + 29.530588861 * intSimple + dblJ0 * dblJ0 *
+            intSimple = Int(1 + (objJDE.fixed_jde(dblDate + dblTime, blnValid) - 2451545) / 29.530588861)
+            dblTrueJDE = objJDE.jde_fixed(2451550.09766 + 29.530588861 * intSimple + dblJ0 * dblJ0 *
                 (0.0001474490321078704 - dblJ0 * (1.5E-07 - dblJ0 * 7.3E-10)),
-                blnWest)
+                blnValid)
             ' Moves the lunation index when the mean estimate lies half a month or more from the
             ' FindPhase result.
             intN = Int((dblTrueJDE - dblNew) / 29.530588861 + 0.5)
             If intN <> 0 Then
-                dblTrueJDE = gdms.jde_fixed(2451550.09766 + 29.530588861 * (intSimple - intN) +
+                dblTrueJDE = objJDE.jde_fixed(2451550.09766 + 29.530588861 * (intSimple - intN) +
                     dblJ0 * dblJ0 * (0.0001474490321078704 -
-                    dblJ0 * (1.5E-07 - dblJ0 * 7.3E-10)), blnWest)
+                    dblJ0 * (1.5E-07 - dblJ0 * 7.3E-10)), blnValid)
             End If
             ' 29.5305941358025 days is the Hebrew calendar's mean month. intTrueJDE counts these
             ' months, and dblMeanJDE is the first mean conjunction after dblTrueJDE.
@@ -332,9 +332,9 @@ Partial Friend Class clsMoon
             ' Days since the previous result, e.g. 1030 after 1000 gives 30.
             dblToday = dblDate - dblToday + 1
             ' udtDate becomes the date found, which drives the next pass.
-            frmDate.ToDate(CInt(dblDate), udtDate.enmDateType, udtDate, blnWest)
-            HM.Visibility("Moon", Int(dblDate), blnEnableTest, dblBestAlt, dblRefract, blnFlip,
-                              blnRefract, dblBestAzm, blnWest, False, False, blnOption, True, False)
+            frmDate.ToDate(CInt(dblDate), udtDate.enmDateType, udtDate, blnValid)
+            objHBody.Visibility("Moon", Int(dblDate), blnEnableTest, dblQ, dblT, blnEasy,
+                              blnNotVisible, dblProbVis, blnValid, False, False, blnNeverRises, True, False)
 
             If udtDate.intMonth = 1 And udtDate.intYear Mod 100 = 0 Then
                 strTab = strTab & strTexts(1172 + intLanguage) & " " & udtDate.intYear & vbCrLf
@@ -345,8 +345,8 @@ Partial Friend Class clsMoon
                     (Not blnEnableTest And (dblMeanJDE < Int(dblDate) + 0.40212777778 Or
                     dblTrueJDE < Int(dblDate) + 0.40212777778)) Then
 
-                strTab = strTab & frmDate.WriteDate(udtDate, blnWest, False, False, True, False) & ", " & strTexts(1174 + intLanguage) &
-                    VB6.Format(dblBestAzm * 100, "##.00") & "%, " & dblToday & vbCrLf
+                strTab = strTab & frmDate.WriteDate(udtDate, blnValid, False, False, True, False) & ", " & strTexts(1174 + intLanguage) &
+                    VB6.Format(dblProbVis * 100, "##.00") & "%, " & dblToday & vbCrLf
                 ' The fractional day times 24 gives the hour, e.g. 0.5 gives 12.
                 strTab = strTab & strTexts(1176 + intLanguage) &
                      (dblMeanJDE + 0.09787222222 - Int(dblMeanJDE +
