@@ -281,8 +281,8 @@ BLErrorHandler:
         Dim dblJD As Double 'day of opposition
         Dim lngOpposition As Integer 'opposition counter
         Dim dblOpposition As Double 'day fraction of near opposition
-        Dim dblNewMoon As Double 'day fraction of full moon
-        Dim dblNewMoonTopo As Double 'day fraction of apparent full moon
+        Dim dblFullMoon As Double 'day fraction of full moon
+        Dim dblFullMoonTopo As Double 'day fraction of apparent full moon
         Dim dblShift As Double 'small proportion of year
         Dim ConjunctionTime As String
         Dim udtHbody As HBody 'True moon data
@@ -292,20 +292,20 @@ BLErrorHandler:
         curHBody.TrueHBody("Moon", dblDate + dblTime, udtHbody, blnValid)
         If udtHbody.EclElong < 0 Then
             'moon past opposition: start search from estimated date of next full moon
-            dblNewMoon = FindPhase((dblDate + dblTime) + (180 - udtHbody.EclElong) * 0.082029411, 180, False, blnValid)
+            dblFullMoon = FindPhase((dblDate + dblTime) + (180 - udtHbody.EclElong) * 0.082029411, 180, False, blnValid)
         Else
             'otherwise start search from current date
-            dblNewMoon = FindPhase(dblDate + dblTime, 180, False, blnValid)
+            dblFullMoon = FindPhase(dblDate + dblTime, 180, False, blnValid)
         End If
 
 
         'find apparent full moon just after this date
-        dblNewMoonTopo = FindPhase(dblNewMoon, 180, True, blnValid)
+        dblFullMoonTopo = FindPhase(dblFullMoon, 180, True, blnValid)
 
         ConjunctionTime = ""
 
-        FullText = strTexts(1164 + intLanguage) & strTime(dblNewMoon, ConjunctionTime, False, False, False, False)
-        FullText = FullText & vbNewLine & strTexts(1166 + intLanguage) & strTime(dblNewMoonTopo, ConjunctionTime, False, False, False, False)
+        FullText = strTexts(1164 + intLanguage) & strTime(dblFullMoon, ConjunctionTime, False, False, False, False)
+        FullText = FullText & vbNewLine & strTexts(1166 + intLanguage) & strTime(dblFullMoonTopo, ConjunctionTime, False, False, False, False)
 
         'simple estimate of JDE
         'find JD of j2000
@@ -319,7 +319,7 @@ BLErrorHandler:
         dblOpposition = curJDE.jde_fixed(dblJD, blnValid)
 
         'adjust so that mean and apparent anom within half month of each other
-        lngMonthFloat = CInt(Int((dblOpposition - dblNewMoon) / 29.530588861 + 0.5))
+        lngMonthFloat = CInt(Int((dblOpposition - dblFullMoon) / 29.530588861 + 0.5))
         If lngMonthFloat <> 0 Then
             dblJD = 2451550.09766 + (29.530588861 * (lngOpposition + 0.5 - lngMonthFloat)) + (dblShift * dblShift * (0.0001474490321078704 - dblShift * (0.00000015 - dblShift * 0.00000000073)))
             dblOpposition = curJDE.jde_fixed(dblJD, blnValid)
@@ -332,7 +332,7 @@ BLErrorHandler:
         Dim dblFull As Double
         dblFull = (0.5 + lngOpposition) * 29.5305941358025# - 1373427.13166852#
         'adjust so that mean and apparent phase within half month of each other
-        lngMonthFloat = CInt(Int((dblFull - dblNewMoon) / 29.530588861 + 0.5))
+        lngMonthFloat = CInt(Int((dblFull - dblFullMoon) / 29.530588861 + 0.5))
         If lngMonthFloat <> 0 Then dblFull = (0.5 + lngOpposition - lngMonthFloat) * 29.5305941358025# - 1373427.13166852#
 
         FullText = FullText & vbNewLine & strTexts(1170 + intLanguage) & strTime(dblFull, ConjunctionTime, False, False, False, False)
