@@ -25,7 +25,7 @@ Partial Friend Class clsMoon
         Dim dblSunRS As Double
         Dim dblKappaByCriterion As Double
         Dim lngFixNow As Integer
-        Dim CoordsConstellation As Main.HBody
+        Dim udtHBody As Main.HBody
         Dim CoordsPlanet As Main.HBody
         Dim blnMoonFirstHaveDisplayed As Boolean
         Dim blnOldOverall As Boolean
@@ -157,20 +157,20 @@ Partial Friend Class clsMoon
                 objHBody.RiseSet(frmMain.TranslateHBody(strBody, False, False, False), CInt(Int(arrdblTime(0))), blnRise, dblMoonRS, True, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
 
                 ' Altitude and difference of azimuth from sun.
-                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), arrdblTime(0), CoordsConstellation, blnValid)
+                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), arrdblTime(0), udtHBody, blnValid)
                 If Not blnValid Then Return strMessage
-                arrstrAltitude(1) = strAngleHalfDeg(CoordsConstellation.AltRefr)
+                arrstrAltitude(1) = strAngleHalfDeg(udtHBody.AltRefr)
                 ' Below 0° and below 0.25° get fixed wording instead of a finger count. The flag
                 ' records that the text does not begin with a number.
-                If CoordsConstellation.AltRefr < 0 Then
+                If udtHBody.AltRefr < 0 Then
                     arrstrAngleInFingers(1) = strTexts(990 + intLanguage)
                     arrblnFingersStartsWithNumber(1) = False
-                ElseIf CoordsConstellation.AltRefr < 0.25 Then
+                ElseIf udtHBody.AltRefr < 0.25 Then
                     arrstrAngleInFingers(1) = strTexts(992 + intLanguage)
                     arrblnFingersStartsWithNumber(1) = False
                 Else
-                    arrstrAngleInFingers(1) = Fingers(CoordsConstellation.AltRefr, blnValid)
-                    arrblnFingersStartsWithNumber(1) = FingersStartsWithNumber(CoordsConstellation.AltRefr)
+                    arrstrAngleInFingers(1) = Fingers(udtHBody.AltRefr, blnValid)
+                    arrblnFingersStartsWithNumber(1) = FingersStartsWithNumber(udtHBody.AltRefr)
                 End If
                 ' Fingers can clear blnValid, so the check waits until after whichever branch ran.
                 If Not blnValid Then Return strMessage
@@ -182,7 +182,7 @@ Partial Friend Class clsMoon
                 If Not blnValid Then Return strMessage
                 ' Wraps the sun-minus-body azimuth into -180..180. For example, 350 - 10 = 340
                 ' becomes -20.
-                dblDif = arrCoordsSun(0).AzTopo - CoordsConstellation.AzTopo
+                dblDif = arrCoordsSun(0).AzTopo - udtHBody.AzTopo
                 If dblDif > 180 Then
                     dblDif -= 360
                 ElseIf dblDif < -180 Then
@@ -207,7 +207,7 @@ Partial Friend Class clsMoon
                     If Not blnValid Then Return strMessage
                     ' Planet altitude minus body altitude. A positive value picks text 1002 and a
                     ' negative one 1000, and within 0.25° no pointer is written.
-                    dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr
+                    dblDif = CoordsPlanet.AltRefr - udtHBody.AltRefr
                     arrstrAltitude(2) = strAngleHalfDeg(dblDif)
                     arrstrAngleInFingers(2) = Fingers(Math.Abs(dblDif), blnValid)
                     If Math.Abs(dblDif) < 0.25 Then
@@ -219,7 +219,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(2) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - udtHBody.AzTopo)
                     arrstrAzimuth(2) = strAngleHalfDeg(dblDif)
                     arrstrAngle(2) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(2) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -236,7 +236,7 @@ Partial Friend Class clsMoon
                 If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnVenus Then
                     objHBody.TrueHBody("Venus", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
-                    dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr
+                    dblDif = CoordsPlanet.AltRefr - udtHBody.AltRefr
                     arrstrAltitude(3) = strAngleHalfDeg(dblDif)
                     arrstrAngleInFingers(3) = Fingers(Math.Abs(dblDif), blnValid)
                     If Math.Abs(dblDif) < 0.25 Then
@@ -248,7 +248,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(3) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - udtHBody.AzTopo)
                     arrstrAzimuth(3) = strAngleHalfDeg(dblDif)
                     arrstrAngle(3) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(3) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -265,7 +265,7 @@ Partial Friend Class clsMoon
                 If frmMain.TranslateHBody(strBody, False, False, False) = "Moon" And udtGraph.blnJupiter Then
                     objHBody.TrueHBody("Jupiter", arrdblTime(0), CoordsPlanet, blnValid)
                     If Not blnValid Then Return strMessage
-                    dblDif = CoordsPlanet.AltRefr - CoordsConstellation.AltRefr
+                    dblDif = CoordsPlanet.AltRefr - udtHBody.AltRefr
                     arrstrAltitude(5) = strAngleHalfDeg(dblDif)
                     arrstrAngleInFingers(5) = Fingers(Math.Abs(dblDif), blnValid)
                     If Math.Abs(dblDif) < 0.25 Then
@@ -277,7 +277,7 @@ Partial Friend Class clsMoon
                             arrstrPlanetPointers(5) = strTexts(1002 + intLanguage)
                         End If
                     End If
-                    dblDif = FracCirc2(CoordsPlanet.AzTopo - CoordsConstellation.AzTopo)
+                    dblDif = FracCirc2(CoordsPlanet.AzTopo - udtHBody.AzTopo)
                     arrstrAzimuth(5) = strAngleHalfDeg(dblDif)
                     arrstrAngle(5) = Fingers(Math.Abs(dblDif), blnValid)
                     arrblnAzFingersStartsWithNumber(5) = FingersStartsWithNumber(Math.Abs(dblDif))
@@ -343,7 +343,7 @@ Partial Friend Class clsMoon
                 objHBody.RiseSet("Sun", CInt(Int(arrdblTime(0))), blnRise, dblSunRS, False, blnNeverRises, blnNeverSets, blnValid, 0, False, 0)
 
                 ' Body position at the sun's rise or set.
-                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), dblSunRS, CoordsConstellation, blnValid)
+                objHBody.TrueHBody(frmMain.TranslateHBody(strBody, False, False, False), dblSunRS, udtHBody, blnValid)
 
                 Select Case intLanguage
                     Case 0
@@ -351,9 +351,9 @@ Partial Friend Class clsMoon
                         ' diameter. 50·(1 − cos elongation) gives the lit fraction in percent: an
                         ' elongation of 10° yields 0.76. Language 0 places "%" after the bracket
                         ' and language 1 after the first number.
-                        strDeg = strTexts(1024 + intLanguage) & VB6.Format(50 * CoordsConstellation.WidthTopo / CoordsConstellation.Radius, "#0.00") & " (" & VB6.Format(50 * (1 - cosD(CoordsConstellation.ElongationGeo)), "#0.00") & ")% " & strTexts(1026 + intLanguage) & " " & VB6.Format(dblLag, "##0") & strTexts(1028 + intLanguage)
+                        strDeg = strTexts(1024 + intLanguage) & VB6.Format(50 * udtHBody.WidthTopo / udtHBody.Radius, "#0.00") & " (" & VB6.Format(50 * (1 - cosD(udtHBody.ElongationGeo)), "#0.00") & ")% " & strTexts(1026 + intLanguage) & " " & VB6.Format(dblLag, "##0") & strTexts(1028 + intLanguage)
                     Case 1
-                        strDeg = strTexts(1024 + intLanguage) & VB6.Format(50 * CoordsConstellation.WidthTopo / CoordsConstellation.Radius, "#0.00") & "% (" & VB6.Format(50 * (1 - cosD(CoordsConstellation.ElongationGeo)), "#0.00") & ") " & strTexts(1026 + intLanguage) & " " & VB6.Format(dblLag, "##0") & strTexts(1028 + intLanguage)
+                        strDeg = strTexts(1024 + intLanguage) & VB6.Format(50 * udtHBody.WidthTopo / udtHBody.Radius, "#0.00") & "% (" & VB6.Format(50 * (1 - cosD(udtHBody.ElongationGeo)), "#0.00") & ") " & strTexts(1026 + intLanguage) & " " & VB6.Format(dblLag, "##0") & strTexts(1028 + intLanguage)
                     Case Else
                         strDeg = ""
                         ' Passes to ErrorHandler, which reports the error and returns with
@@ -478,13 +478,13 @@ Partial Friend Class clsMoon
                             strMessage = strMessage & arrstrAngle(1) & " (" & arrstrAzimuth(1) & ") "
                         End If
                         If blnRise Then
-                            If CoordsConstellation.AltRefr < 0.25 Then
+                            If udtHBody.AltRefr < 0.25 Then
                                 strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1078 + intLanguage) & arrstrAngleInFingers(1) & vbNewLine & vbNewLine
                             Else
                                 strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1080 + intLanguage) & arrstrAngleInFingers(1) & " (" & arrstrAltitude(1) & strTexts(1082 + intLanguage) & vbNewLine & vbNewLine
                             End If
                         Else
-                            If CoordsConstellation.AltRefr < 0.25 Then
+                            If udtHBody.AltRefr < 0.25 Then
                                 strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1084 + intLanguage) & arrstrAngleInFingers(1) & vbNewLine & vbNewLine
                             Else
                                 strMessage = strMessage & arrstrAngleTerms(1) & strTexts(1086 + intLanguage) & arrstrAngleInFingers(1) & " (" & arrstrAltitude(1) & strTexts(1082 + intLanguage) & vbNewLine & vbNewLine
@@ -569,9 +569,9 @@ Partial Friend Class clsMoon
                             End Select
                         End If
                         strMessage &= strTexts(1114 + intLanguage)
-                        strMessage &= strDirection(CoordsConstellation.AzTopo)
+                        strMessage &= strDirection(udtHBody.AzTopo)
                         strMessage = strMessage & strTexts(1116 + intLanguage) & arrTime(1) & strTexts(1092 + intLanguage) & arrTime(2) & strTexts(1118 + intLanguage) & strRS & ", "
-                        strMessage = strMessage & strTexts(1122 + intLanguage) & strAngleHalfDeg(CoordsConstellation.AzTopo) & ", "
+                        strMessage = strMessage & strTexts(1122 + intLanguage) & strAngleHalfDeg(udtHBody.AzTopo) & ", "
                         If blnRise Then
                             If arrstrAngle(1) <> "0" Then
                                 strMessage = strMessage & arrstrAngle(1) & " "
