@@ -331,7 +331,7 @@ Partial Friend Class frmLocation
 	
 	Public Sub ChangePosition()
 		Dim udtDMS As DMS
-		Dim objDMStoDeg As New clsDMS
+		Dim objDMS As New clsDMS
 		Dim c1, c2, c3 As Integer
 		' Keeps the name-mode handlers quiet while the coordinates are written.
 		blnAllowChange = False
@@ -342,7 +342,7 @@ Partial Friend Class frmLocation
 		' index outside the maps. Each combo position goes through its index map to reach the
 		' database entry, because the lists are shown sorted.
 		txtLat.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLatitude))
-		objDMStoDeg.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLatitude, udtDMS, True)
+		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLatitude, udtDMS, True)
 		' blnSign True means north here and east below, matching how Load sets the radios.
 		optNorth.Checked = udtDMS.blnSign
 		optSouth.Checked = Not udtDMS.blnSign
@@ -351,7 +351,7 @@ Partial Friend Class frmLocation
 		txtLatSec.Text = CStr(udtDMS.dblSeconds)
 		
 		txtLong.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLongitude))
-		objDMStoDeg.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLongitude, udtDMS, True)
+		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLongitude, udtDMS, True)
 		optEast.Checked = udtDMS.blnSign
 		optWest.Checked = Not udtDMS.blnSign
 		txtLongDeg.Text = CStr(udtDMS.intDegreesHours)

@@ -18,7 +18,7 @@ Partial Friend Class frmLocation
         Dim blnHasErrors As Boolean
         Dim blnError As Boolean
 
-        Dim objLocation As New clsDMS
+        Dim objDMS As New clsDMS
 
         ' Checking for errors
         blnHasErrors = False
@@ -162,8 +162,8 @@ Partial Friend Class frmLocation
                         Next
                     End If
 
-                    udtLocation.dblLatitude = objLocation.FromDMS(udtLocation.udtLatitude, blnError)
-                    udtLocation.dblLongitude = objLocation.FromDMS(udtLocation.udtLongitude, blnError)
+                    udtLocation.dblLatitude = objDMS.FromDMS(udtLocation.udtLatitude, blnError)
+                    udtLocation.dblLongitude = objDMS.FromDMS(udtLocation.udtLongitude, blnError)
 
                     udtLocation.intTZH = CShort(txtTZH.Text)
                     udtLocation.intTZM = CShort(txtTZM.Text)
@@ -239,14 +239,14 @@ Partial Friend Class frmLocation
                     If optSouth.Checked Then udtLocation.dblLatitude = -udtLocation.dblLatitude
                     ' The DMS fields are rebuilt from the decimal value so both forms describe the
                     ' same place.
-                    objLocation.ToDMS(udtLocation.dblLatitude, udtLocation.udtLatitude, True)
+                    objDMS.ToDMS(udtLocation.dblLatitude, udtLocation.udtLatitude, True)
 
                     udtLocation.dblLongitude = CDbl(txtLong.Text)
                     If optWest.Checked Then udtLocation.dblLongitude = -udtLocation.dblLongitude
                     ' -180 and 180 are the same meridian; keeping +180 matches the DMS branch,
                     ' which accepts 180 only as east.
                     If udtLocation.dblLongitude = -180 Then udtLocation.dblLongitude = 180
-                    objLocation.ToDMS(udtLocation.dblLongitude, udtLocation.udtLongitude, True)
+                    objDMS.ToDMS(udtLocation.dblLongitude, udtLocation.udtLongitude, True)
 
                     udtLocation.dblTZ = CDbl(txtTZ.Text)
                     If optBehind.Checked Then udtLocation.dblTZ = -udtLocation.dblTZ

@@ -143,7 +143,7 @@ Partial Friend Class frmLocation
 	
 	Friend Sub SetTZHistory(ByRef dblFix As Double, ByRef blnValid As Boolean, ByRef udtThisLocation As Location)
 		
-		Dim clsLocal As New clsLocalTime
+		Dim objLocal As New clsLocalTime
 		
 		Dim intIndex As Short
 		' This local shadows the form field of the same name, so the field is not updated.
@@ -186,7 +186,7 @@ Partial Friend Class frmLocation
 				End With 
 			Next intIndex
 		End With 
-		txtTZ.Text = CStr(clsLocal.GetTZ(dblFix, blnValid))
+		txtTZ.Text = CStr(objLocal.GetTZ(dblFix, blnValid))
 		
 		' The sign must be read before Abs below replaces the text. With Option Strict Off, the
 		' string is compared as a number.

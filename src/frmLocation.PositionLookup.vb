@@ -17,7 +17,7 @@ Partial Friend Class frmLocation
 		Dim intLang As Integer
 		Dim intTZ As Short
 		Dim udtTZ() As TimeZone
-		Dim udtDMS As New clsDMS
+		Dim objDMS As New clsDMS
 		On Error GoTo ErrHndl
 		blnValid = True
 		' Both country and city must be numeric for coordinate mode. A numeric country with a text
@@ -48,8 +48,8 @@ Partial Friend Class frmLocation
 			If strCountry <= -180 Or strCountry > 180 Then
 				Err.Raise(vbObjectError + 1, "frmLocation.GetPositionFromName", "Longitude out of range: " & strCountry)
 			End If
-			udtDMS.ToDMS(udtThisLocation.dblLatitude, udtThisLocation.udtLatitude, True)
-			udtDMS.ToDMS(udtThisLocation.dblLongitude, udtThisLocation.udtLongitude, True)
+			objDMS.ToDMS(udtThisLocation.dblLatitude, udtThisLocation.udtLatitude, True)
+			objDMS.ToDMS(udtThisLocation.dblLongitude, udtThisLocation.udtLongitude, True)
 			blnValid = True
 		Else
 			intJ = 0
@@ -96,8 +96,8 @@ Partial Friend Class frmLocation
 				udtThisLocation.dblHeight = udtLocationData.udtCountryState(intJ).udtCity(intI).udtNeighborhood(intK).udtPosition.dblHeight
 				udtThisLocation.dblLatitude = udtLocationData.udtCountryState(intJ).udtCity(intI).udtNeighborhood(intK).udtPosition.dblLatitude
 				udtThisLocation.dblLongitude = udtLocationData.udtCountryState(intJ).udtCity(intI).udtNeighborhood(intK).udtPosition.dblLongitude
-				udtDMS.ToDMS(udtThisLocation.dblLatitude, udtThisLocation.udtLatitude, True)
-				udtDMS.ToDMS(udtThisLocation.dblLongitude, udtThisLocation.udtLongitude, True)
+				objDMS.ToDMS(udtThisLocation.dblLatitude, udtThisLocation.udtLatitude, True)
+				objDMS.ToDMS(udtThisLocation.dblLongitude, udtThisLocation.udtLongitude, True)
 				' Indexes 0 and 1 hold the names in both languages. Any earlier names are
 				' discarded.
 				ReDim udtThisLocation.strNeighborhood(1)
