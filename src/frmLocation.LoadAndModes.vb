@@ -7,7 +7,6 @@ Partial Friend Class frmLocation
 	Private Sub frmLocation_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		Dim blnModified As Boolean
 		Dim intCountries, intNeighborhoods As Short
-		Dim objDMStoDeg As New clsDMS
 		
 		Dim i As Short
 		Dim strCountries(0) As String

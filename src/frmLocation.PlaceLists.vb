@@ -107,8 +107,6 @@ Partial Friend Class frmLocation
 	
 	Private Sub ChangeNeighborhood(ByRef strNeighborhood As String, ByRef intCountry As Object, ByRef intCity As Object, ByRef intNeighborhood As Object)
 		
-		Dim clsUseful As New clsDMS
-		
 		' An empty name therefore selects entry 0.
 		intNeighborhood = 0
 		If strNeighborhood <> "" Then
@@ -221,7 +219,6 @@ Partial Friend Class frmLocation
 	End Sub
 	
 	Private Sub cboNeighborhood_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboNeighborhood.SelectedIndexChanged
-		Dim clsUseful As New clsDMS
 		If blnAllowChange Then
 			Call ChangePosition()
 		End If
