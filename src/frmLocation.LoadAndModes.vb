@@ -413,7 +413,7 @@ Partial Friend Class frmLocation
 			outstring = outstring & strTexts(376 + intLanguage)
 		End If
 		
-		If udtThisLocation.dblHeight < -1000 Or udtThisLocation.dblHeight > 100000 Then
+		If udtThisLocation.dblHeight < HeightMin Or udtThisLocation.dblHeight > HeightMax Then
 			Err.Raise(vbObjectError, "frmLocation.WriteLocation", "udtLocation.dblHeight out of range: " & udtThisLocation.dblHeight)
 		End If
 		outstring = outstring & vbNewLine & strTexts(378 + intLanguage) & " " & udtThisLocation.dblHeight & strTexts(380 + intLanguage) & ", "

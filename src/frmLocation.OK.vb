@@ -37,10 +37,10 @@ Partial Friend Class frmLocation
             If Not IsNumeric(txtHeight.Text) Then
                 strItem &= vbNewLine & strTexts(310 + intLanguage)
                 blnHasErrors = True
-            ElseIf CDbl(txtHeight.Text) < -1000 Or CDbl(txtHeight.Text) > 100000 Then
+            ElseIf CDbl(txtHeight.Text) < HeightMin Or CDbl(txtHeight.Text) > HeightMax Then
                 ' The limits here must match the two numbers in the check above, because the
                 ' message prints the same values.
-                strItem &= vbNewLine & strTexts(312 + intLanguage) & " " & CStr(-1000) & " " & strTexts(314 + intLanguage) & " " & CStr(100000) & "."
+                strItem &= vbNewLine & strTexts(312 + intLanguage) & " " & HeightMin & " " & strTexts(314 + intLanguage) & " " & HeightMax & "."
                 blnHasErrors = True
             End If
 

@@ -30,7 +30,7 @@ Partial Friend Class frmLocation
 			If IsNumeric(strNeighborhood) Then
 				' Option Strict Off lets the string be compared as a number. Height must lie
 				' between -1000 and 100000.
-				If strNeighborhood < -1000 Or strNeighborhood > 100000 Then
+				If strNeighborhood < HeightMin Or strNeighborhood > HeightMax Then
 					Err.Raise(vbObjectError + 1, "frmLocation.GetPositionFromName", "Height above sea level out of range: " & strNeighborhood)
 				End If
 				udtThisLocation.dblHeight = strNeighborhood
@@ -140,7 +140,7 @@ Partial Friend Class frmLocation
 		End If
 		' These checks run in both modes, and also after a failed lookup, on whatever the location
 		' then holds.
-		If udtThisLocation.dblHeight < -1000 Or udtThisLocation.dblHeight > 100000 Then
+		If udtThisLocation.dblHeight < HeightMin Or udtThisLocation.dblHeight > HeightMax Then
 			Err.Raise(vbObjectError + 1, "frmLocation.GetPositionFromName", "Output height out of range: " & udtThisLocation.dblHeight)
 		End If
 		If udtThisLocation.dblLatitude < -90 Or udtThisLocation.dblLatitude > 90 Then
@@ -185,7 +185,7 @@ ErrHndl:
 				Err.Raise(vbObjectError + 1, strSubroutine, "Invalid time zone in time zone history " & intI & ": " & udtTZ(intI).dblTZ)
 			End If
 			' dblLast is checked on every entry, even when blnLast is False.
-			If Math.Abs(udtTZ(intI).dblLast) > 10592250.0 Then
+			If Math.Abs(udtTZ(intI).dblLast) > FixMax Then
 				Err.Raise(vbObjectError + 1, strSubroutine, "Invalid end date of zone in time zone history " & intI & ": " & udtTZ(intI).dblLast)
 			End If
 			' The changeover rules are checked only for entries that use daylight saving.
