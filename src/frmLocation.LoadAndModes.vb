@@ -5,10 +5,10 @@ Partial Friend Class frmLocation
 	Inherits System.Windows.Forms.Form
 	
 	Private Sub frmLocation_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-		Dim blnModified As Boolean
-		Dim intCountries, intNeighborhoods As Short
+		Dim blnValid As Boolean
+		Dim intCity, intNeighborhood As Short
 		
-		Dim i As Short
+		Dim intCountry As Short
 		Dim strCountries(0) As String
 		Dim strSortedCountries(0) As String
 		Dim udtTZHistory() As TimeZone
@@ -73,7 +73,7 @@ Partial Friend Class frmLocation
 		udtMyLocation.strCountryState = udtLocation.strCountryState
 		udtMyLocation.strTownCity = udtLocation.strTownCity
 		udtMyLocation.strNeighborhood = udtLocation.strNeighborhood
-		SetTZHistory(udtDate.dblDayNumber, blnModified, udtMyLocation)
+		SetTZHistory(udtDate.dblDayNumber, blnValid, udtMyLocation)
 		
 		optName.Checked = blnNameValid
 		optlatlong.Checked = Not blnNameValid
@@ -109,14 +109,14 @@ Partial Friend Class frmLocation
 		
 		
 		'Find user's country in database
-		i = 0
-		' Compares names in the current language. When nothing matches, i ends equal to
+		intCountry = 0
+		' Compares names in the current language. When nothing matches, intCountry ends equal to
 		' intNStatesCountries, which the next test treats as not found.
-		While i < udtLocationData.intNStatesCountries AndAlso udtLocationData.udtCountryState(i).strCountryState(CShort(intLanguage)) <> udtLocation.strCountryState(CShort(intLanguage))
-			i = i + 1
+		While intCountry < udtLocationData.intNStatesCountries AndAlso udtLocationData.udtCountryState(intCountry).strCountryState(CShort(intLanguage)) <> udtLocation.strCountryState(CShort(intLanguage))
+			intCountry = intCountry + 1
 		End While
 		
-		If i >= udtLocationData.intNStatesCountries Then
+		If intCountry >= udtLocationData.intNStatesCountries Then
 			intNTZ = 1 'not today; store today's TZ in copy 1
 			ReDim udtTZHistory(intNTZ)
 			With udtTZHistory(0)
@@ -129,20 +129,20 @@ Partial Friend Class frmLocation
 		
 		cboCountry.Items.Clear()
 		ReDim strCountries(udtLocationData.intNStatesCountries - 1)
-		For i = 0 To udtLocationData.intNStatesCountries - 1
-			strCountries(i) = udtLocationData.udtCountryState(i).strCountryState(CShort(intLanguage))
+		For intCountry = 0 To udtLocationData.intNStatesCountries - 1
+			strCountries(intCountry) = udtLocationData.udtCountryState(intCountry).strCountryState(CShort(intLanguage))
 		Next 
 		' The combo shows the countries in sorted order; intCountryIndex maps a combo position
 		' back to the database index, as ChangePosition uses it.
 		sortstrings(strCountries, strSortedCountries, intCountryIndex, intCountryInverseIndex, udtLocationData.intNStatesCountries)
-		For i = 0 To udtLocationData.intNStatesCountries - 1
-			cboCountry.Items.Add(strSortedCountries(i))
+		For intCountry = 0 To udtLocationData.intNStatesCountries - 1
+			cboCountry.Items.Add(strSortedCountries(intCountry))
 		Next 
 		
 		'find the current position in this database
-		ChangeCountry(udtLocation.strCountryState(CShort(intLanguage)), i, intCountries, intNeighborhoods, False)
-		ChangeCity(udtLocation.strTownCity(CShort(intLanguage)), i, intCountries, intNeighborhoods, False)
-		ChangeNeighborhood(udtLocation.strNeighborhood(CShort(intLanguage)), i, intCountries, intNeighborhoods)
+		ChangeCountry(udtLocation.strCountryState(CShort(intLanguage)), intCountry, intCity, intNeighborhood, False)
+		ChangeCity(udtLocation.strTownCity(CShort(intLanguage)), intCountry, intCity, intNeighborhood, False)
+		ChangeNeighborhood(udtLocation.strNeighborhood(CShort(intLanguage)), intCountry, intCity, intNeighborhood)
 		
 		optDMS.Checked = blnDMSMode
 		optDeg.Checked = Not optDMS.Checked
