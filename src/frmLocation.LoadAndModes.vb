@@ -112,7 +112,7 @@ Partial Friend Class frmLocation
 		intCountry = 0
 		' Compares names in the current language. When nothing matches, intCountry ends equal to
 		' intNStatesCountries, which the next test treats as not found.
-		While intCountry < udtLocationData.intNStatesCountries AndAlso udtLocationData.udtCountryState(intCountry).strCountryState(CShort(intLanguage)) <> udtLocation.strCountryState(CShort(intLanguage))
+		While intCountry < udtLocationData.intNStatesCountries AndAlso udtLocationData.udtCountryState(intCountry).strCountryState(intLanguage) <> udtLocation.strCountryState(intLanguage)
 			intCountry = intCountry + 1
 		End While
 		
@@ -130,7 +130,7 @@ Partial Friend Class frmLocation
 		cboCountry.Items.Clear()
 		ReDim strCountries(udtLocationData.intNStatesCountries - 1)
 		For intCountry = 0 To udtLocationData.intNStatesCountries - 1
-			strCountries(intCountry) = udtLocationData.udtCountryState(intCountry).strCountryState(CShort(intLanguage))
+			strCountries(intCountry) = udtLocationData.udtCountryState(intCountry).strCountryState(intLanguage)
 		Next 
 		' The combo shows the countries in sorted order; intCountryIndex maps a combo position
 		' back to the database index, as ChangePosition uses it.
@@ -140,9 +140,9 @@ Partial Friend Class frmLocation
 		Next 
 		
 		'find the current position in this database
-		ChangeCountry(udtLocation.strCountryState(CShort(intLanguage)), intCountry, intCity, intNeighborhood, False)
-		ChangeCity(udtLocation.strTownCity(CShort(intLanguage)), intCountry, intCity, intNeighborhood, False)
-		ChangeNeighborhood(udtLocation.strNeighborhood(CShort(intLanguage)), intCountry, intCity, intNeighborhood)
+		ChangeCountry(udtLocation.strCountryState(intLanguage), intCountry, intCity, intNeighborhood, False)
+		ChangeCity(udtLocation.strTownCity(intLanguage), intCountry, intCity, intNeighborhood, False)
+		ChangeNeighborhood(udtLocation.strNeighborhood(intLanguage), intCountry, intCity, intNeighborhood)
 		
 		optDMS.Checked = blnDMSMode
 		optDeg.Checked = Not optDMS.Checked
@@ -372,7 +372,7 @@ Partial Friend Class frmLocation
 		blnValid = True
 		
 		If udtThisLocation.blnNameValid Then
-			outstring = strTexts(366 + intLanguage) & " " & udtThisLocation.strNeighborhood(CShort(intLanguage)) & ", " & udtThisLocation.strTownCity(CShort(intLanguage)) & ", " & udtThisLocation.strCountryState(CShort(intLanguage))
+			outstring = strTexts(366 + intLanguage) & " " & udtThisLocation.strNeighborhood(intLanguage) & ", " & udtThisLocation.strTownCity(intLanguage) & ", " & udtThisLocation.strCountryState(intLanguage)
 		Else
 			outstring = strTexts(366 + intLanguage) & " " & strTexts(368 + intLanguage)
 		End If
