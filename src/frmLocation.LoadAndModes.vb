@@ -331,17 +331,17 @@ Partial Friend Class frmLocation
 	Public Sub ChangePosition()
 		Dim udtDMS As DMS
 		Dim objDMS As New clsDMS
-		Dim c1, c2, c3 As Integer
+		Dim intCountryItem, intCityItem, intNeighborhoodItem As Integer
 		' Keeps the name-mode handlers quiet while the coordinates are written.
 		blnAllowChange = False
-		c1 = cboCountry.SelectedIndex
-		c2 = cboCity.SelectedIndex
-		c3 = cboNeighborhood.SelectedIndex
+		intCountryItem = cboCountry.SelectedIndex
+		intCityItem = cboCity.SelectedIndex
+		intNeighborhoodItem = cboNeighborhood.SelectedIndex
 		' Precondition: all three combos have a selection. SelectedIndex is -1 otherwise and would
 		' index outside the maps. Each combo position goes through its index map to reach the
 		' database entry, because the lists are shown sorted.
-		txtLat.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLatitude))
-		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLatitude, udtDMS, True)
+		txtLat.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(intCountryItem)).udtCity(intCityIndex(intCityItem)).udtNeighborhood(intNeighborhoodIndex(intNeighborhoodItem)).udtPosition.dblLatitude))
+		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(intCountryItem)).udtCity(intCityIndex(intCityItem)).udtNeighborhood(intNeighborhoodIndex(intNeighborhoodItem)).udtPosition.dblLatitude, udtDMS, True)
 		' blnSign True means north here and east below, matching how Load sets the radios.
 		optNorth.Checked = udtDMS.blnSign
 		optSouth.Checked = Not udtDMS.blnSign
@@ -349,15 +349,15 @@ Partial Friend Class frmLocation
 		txtLatMin.Text = CStr(udtDMS.intMinutes)
 		txtLatSec.Text = CStr(udtDMS.dblSeconds)
 		
-		txtLong.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLongitude))
-		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblLongitude, udtDMS, True)
+		txtLong.Text = CStr(Math.Abs(udtLocationData.udtCountryState(intCountryIndex(intCountryItem)).udtCity(intCityIndex(intCityItem)).udtNeighborhood(intNeighborhoodIndex(intNeighborhoodItem)).udtPosition.dblLongitude))
+		objDMS.ToDMS(udtLocationData.udtCountryState(intCountryIndex(intCountryItem)).udtCity(intCityIndex(intCityItem)).udtNeighborhood(intNeighborhoodIndex(intNeighborhoodItem)).udtPosition.dblLongitude, udtDMS, True)
 		optEast.Checked = udtDMS.blnSign
 		optWest.Checked = Not udtDMS.blnSign
 		txtLongDeg.Text = CStr(udtDMS.intDegreesHours)
 		txtLongMin.Text = CStr(udtDMS.intMinutes)
 		txtLongSec.Text = CStr(udtDMS.dblSeconds)
 		
-		txtHeight.Text = CStr(udtLocationData.udtCountryState(intCountryIndex(c1)).udtCity(intCityIndex(c2)).udtNeighborhood(intNeighborhoodIndex(c3)).udtPosition.dblHeight)
+		txtHeight.Text = CStr(udtLocationData.udtCountryState(intCountryIndex(intCountryItem)).udtCity(intCityIndex(intCityItem)).udtNeighborhood(intNeighborhoodIndex(intNeighborhoodItem)).udtPosition.dblHeight)
 		blnAllowChange = True
 	End Sub
 	
