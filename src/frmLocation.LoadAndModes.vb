@@ -152,7 +152,7 @@ Partial Friend Class frmLocation
 		DMSChange()
 		EntryModeChange()
 		blnAllowChange = True
-		blnCancelled = False
+		blnResultSet = False
 		
 		
 	End Sub
@@ -216,8 +216,8 @@ Partial Friend Class frmLocation
 	
 	Private Sub frmLocation_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 		' Closing the window any way other than Cancel runs the OK handler, so the title-bar close
-		' also commits the edits. blnCancelled is reset to False at the end of Load.
-		If Not blnCancelled Then cmdOK_Click(cmdOK, New System.EventArgs())
+		' also commits the edits. blnResultSet is reset to False at the end of Load.
+		If Not blnResultSet Then cmdOK_Click(cmdOK, New System.EventArgs())
 	End Sub
 	
 	Private Sub optDeg_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles optDeg.CheckedChanged

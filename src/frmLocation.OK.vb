@@ -27,7 +27,7 @@ Partial Friend Class frmLocation
         ' is checked or saved.
         If Not blnChanged() Then
 
-            blnCancelled = True
+            blnResultSet = True
             Me.DialogResult = Windows.Forms.DialogResult.Cancel
 
         Else
@@ -193,7 +193,7 @@ Partial Friend Class frmLocation
 
                     SetTZHistory(dblDate, blnError, udtLocation)
 
-                    blnCancelled = True
+                    blnResultSet = True
                     Me.DialogResult = Windows.Forms.DialogResult.OK
 
                 Else
@@ -279,8 +279,8 @@ Partial Friend Class frmLocation
                     SetTZHistory(dblDate, blnError, udtLocation)
 
                     ' The result is set last: under Mono setting it closes the dialog at once,
-                    ' and FormClosed must find blnCancelled set and the location complete.
-                    blnCancelled = True
+                    ' and FormClosed must find blnResultSet set and the location complete.
+                    blnResultSet = True
                     Me.DialogResult = Windows.Forms.DialogResult.OK
                 End If
 

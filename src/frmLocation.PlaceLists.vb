@@ -231,15 +231,15 @@ Partial Friend Class frmLocation
 			' Only OK discards the changes. Any other answer leaves the dialog open with the edits
 			' intact.
 			If MyMsgBox.DialogResult = System.Windows.Forms.DialogResult.OK Then
-				blnCancelled = True
+				blnResultSet = True
 				Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-				blnCancelled = True
+				blnResultSet = True
 				blnChangedInput = False
 				Me.Close()
 			End If
 		Else
 			Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
-			blnCancelled = True
+			blnResultSet = True
 			blnChangedInput = False
 			Me.Close()
 		End If

@@ -16,7 +16,7 @@ Partial Friend Class frmLocation
     Dim blnAllowChange As Boolean
     Dim intNTZ As Short
     Dim blnNameValid As Boolean
-    Dim blnCancelled As Boolean
+    Dim blnResultSet As Boolean
     Dim udtMyLocation As Main.Location
     Dim intNeighborhoodIndex() As Integer
     Dim intNeighborhoodInverseIndex() As Integer
