@@ -1,10 +1,6 @@
 Partial Friend Class frmLocation
     Inherits System.Windows.Forms.Form
 
-#Region "Non-Windows code"
-
-#End Region
-
 #Region "Windows Code"
     Private Sub cmdDefault_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdDefault.Click
         Dim shtCountryIndex, shtCityIndex, shtNeighborhoodIndex As Short

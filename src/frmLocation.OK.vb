@@ -4,9 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class frmLocation
     Inherits System.Windows.Forms.Form
 
-#Region "Windows Form Designer generated code"
-#End Region 
-
     ''' <summary>
     ''' Checks every entry, gathers all error messages into one box instead of stopping at the
     ''' first, and stores the location only when no check fails.
