@@ -35,8 +35,7 @@ Partial Friend Class frmLocation
                 strItem &= vbNewLine & strTexts(310 + intLanguage)
                 blnHasErrors = True
             ElseIf CDbl(txtHeight.Text) < HeightMin Or CDbl(txtHeight.Text) > HeightMax Then
-                ' The limits here must match the two numbers in the check above, because the
-                ' message prints the same values.
+                ' The message prints the limits of the check above, HeightMin and HeightMax.
                 strItem &= vbNewLine & strTexts(312 + intLanguage) & " " & HeightMin & " " & strTexts(314 + intLanguage) & " " & HeightMax & "."
                 blnHasErrors = True
             End If
