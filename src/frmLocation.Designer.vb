@@ -1,12 +1,5 @@
 Partial Class frmLocation
 	Inherits System.Windows.Forms.Form
-
-	Public WithEvents cboNeighborhood As System.Windows.Forms.ComboBox
-	Public WithEvents lblCountry As System.Windows.Forms.Label
-	Public WithEvents lblCity As System.Windows.Forms.Label
-	Public WithEvents lblHeightM As System.Windows.Forms.Label
-	Public WithEvents lblHeight As System.Windows.Forms.Label
-	Public WithEvents lblNeighborhood As System.Windows.Forms.Label
 #Region "Windows Form Designer generated code "
 	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 		Me.components = New System.ComponentModel.Container()

@@ -107,6 +107,12 @@ Partial Friend Class frmLocation
     Public WithEvents Entrymode As System.Windows.Forms.GroupBox
     Public WithEvents optName As System.Windows.Forms.RadioButton
     Public WithEvents optlatlong As System.Windows.Forms.RadioButton
+    Public WithEvents cboNeighborhood As System.Windows.Forms.ComboBox
+    Public WithEvents lblCountry As System.Windows.Forms.Label
+    Public WithEvents lblCity As System.Windows.Forms.Label
+    Public WithEvents lblHeightM As System.Windows.Forms.Label
+    Public WithEvents lblHeight As System.Windows.Forms.Label
+    Public WithEvents lblNeighborhood As System.Windows.Forms.Label
 #End Region
 
 End Class
